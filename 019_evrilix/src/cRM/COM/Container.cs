@@ -1,0 +1,53 @@
+using System;
+using System.Reflection;
+
+namespace evrilix.cRM.COM
+{
+    /// <summary>
+    /// Wraps a record container of an input form; it exposes only the current record.
+    /// </summary>
+    public class Container: IDisposable
+    {
+        /// <summary>
+        /// Unlike the other wrappers there is no IsNull here, so a null container is found only
+        /// when CurrentRecord throws.
+        /// </summary>
+        private object container = null;
+    	private evrilix.cRM.COM.Finalizer finalizer;
+				
+		public Container(object  container)
+		{			
+			this.container = container;
+			this.finalizer = new evrilix.cRM.COM.Finalizer(this.container);
+			evrilix.cRM.COM.ObjectRefList.Instance.Add(this);
+			System.Diagnostics.Trace.WriteLine(">>>>>>>>>>> Creating Container!");
+		}
+		
+		~Container()
+		{
+			Dispose();
+		}
+
+		public void Dispose()
+		{
+			System.Diagnostics.Trace.WriteLine(">>>>>>>>>>> Disposing (by Dispose) Container!");
+			if (this.finalizer != null)
+			{
+				this.finalizer.Dispose();
+			}
+		}
+
+        public evrilix.cRM.COM.Record CurrentRecord 
+	    {
+	        get 
+		    {				
+				object _evrilix_cRM_COM_Record_object;
+				// Read with InvokeMethod; each access creates and registers a new Record wrapper.
+				_evrilix_cRM_COM_Record_object = container.GetType().InvokeMember("CurrentRecord",  BindingFlags.InvokeMethod , null, container , null);
+				if (_evrilix_cRM_COM_Record_object != null)
+			    return new Record(_evrilix_cRM_COM_Record_object);
+				return null;
+	        }
+        }
+    }
+}

@@ -1,0 +1,32 @@
+namespace evrilix.cRM.COM
+{
+    using System.Runtime.InteropServices;
+
+    /// <summary>
+    /// With no class interface generated, COM callers see only IDialogFormEvents.
+    /// </summary>
+    [ClassInterface(ClassInterfaceType.None)]
+    internal class DialogFormEvents : IDialogFormEvents
+    {
+        public delegate void ExecuteFctEventHandler(string name);
+
+        public event ExecuteFctEventHandler ExecuteFctEvent;
+
+        public delegate void TimerEventEventHandler(string name);
+
+        public event TimerEventEventHandler TimerEventEvent;
+
+        public void ExecuteFct(string name)
+        {
+            // A call with no subscriber is ignored rather than throwing.
+            if (ExecuteFctEvent != null)
+                ExecuteFctEvent(name);
+        }
+
+        public void TimerEvent(string name)
+        {
+            if (TimerEventEvent != null)
+                TimerEventEvent(name);
+        }
+    }
+}

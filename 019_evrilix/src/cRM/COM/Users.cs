@@ -1,0 +1,103 @@
+using System;
+using System.Diagnostics;
+using System.Reflection;
+
+namespace evrilix.cRM.COM
+{
+	/// <summary>
+	/// Wraps the user list: count, group names, current user and lookups.
+	/// </summary>
+	public class Users : IDisposable
+	{
+	    private object users = null;
+	    private evrilix.cRM.COM.Finalizer finalizer;
+
+		public Users(object users)
+		{
+			this.users = users;
+			this.finalizer = new evrilix.cRM.COM.Finalizer(this.users);
+			evrilix.cRM.COM.ObjectRefList.Instance.Add(this);
+			Trace.WriteLine(">>>>>>>>>>> Creating Users!");
+		}
+
+		~Users()
+		{
+			Dispose();
+		}
+
+		public void Dispose()
+		{
+			Trace.WriteLine(">>>>>>>>>>> Disposing (by Dispose) Users!");
+			if (this.finalizer != null)
+			{
+				this.finalizer.Dispose();
+			}
+		}
+
+		public bool IsNull()
+		{
+			return users == null;
+		}
+
+		public long Count 
+		{
+			get 
+			{
+				return (long)Int64.Parse(users.GetType().InvokeMember("Count",  BindingFlags.GetProperty , null, users , null).ToString());
+			}
+		}
+
+		public string GroupNames 
+		{
+			get 
+			{
+				// Returned as one string exactly as the automation side gives it; no splitting is
+				// done here.
+				return users.GetType().InvokeMember("GroupNames",  BindingFlags.GetProperty , null, users , null).ToString();
+			}
+		}
+
+		public evrilix.cRM.COM.User CurrentUser
+		{
+			get 
+			{
+				object _evrilix_cRM_COM_User_object; 
+				// Each access builds a new User wrapper registered in ObjectRefList.
+				_evrilix_cRM_COM_User_object = users.GetType().InvokeMember("CurrentUser",  BindingFlags.InvokeMethod , null, users , null); 
+				if (_evrilix_cRM_COM_User_object != null)
+				return new User(_evrilix_cRM_COM_User_object);
+				return null;
+			}
+		}
+
+		
+		public evrilix.cRM.COM.User Item( long index )
+		{
+			object[] args = {index};
+			object _evrilix_cRM_COM_User_object;
+			// Same null-to-null rule as the other lookups, written through a local variable.
+			_evrilix_cRM_COM_User_object = users.GetType().InvokeMember("Item",  BindingFlags.InvokeMethod , null, users , args);
+			evrilix.cRM.COM.User Item = null;
+			if (_evrilix_cRM_COM_User_object != null)
+			Item = new User(_evrilix_cRM_COM_User_object);
+			return Item;
+		}
+
+		public evrilix.cRM.COM.User ItemByName( string ViewName )
+		{
+			object[] args = {ViewName};
+			object _evrilix_cRM_COM_User_object;
+			_evrilix_cRM_COM_User_object =  users.GetType().InvokeMember("ItemByName",  BindingFlags.InvokeMethod , null, users , args );
+			if (_evrilix_cRM_COM_User_object != null)
+			return new User(_evrilix_cRM_COM_User_object);
+			return null;
+		}
+
+		public long SyncWithActiveDirectory()
+		{
+			// The result is parsed as a 64-bit integer; a non-numeric answer throws
+			// FormatException.
+			return (long)Int64.Parse(users.GetType().InvokeMember("SyncWithActiveDirectory",  BindingFlags.InvokeMethod , null, users , null).ToString());
+		}
+	}
+}

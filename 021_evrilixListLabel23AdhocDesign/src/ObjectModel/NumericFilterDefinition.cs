@@ -1,0 +1,13 @@
+namespace evrilix.ListLabel23.AdhocDesign.ObjectModel
+{
+    using System.ComponentModel;
+
+    /// <summary>
+    /// A filter for a numeric data field.
+    /// </summary>
+    [Browsable(false)]
+    [EditorBrowsable(EditorBrowsableState.Never)]
+    public sealed class NumericFilterDefinition : AutoFilterDefinition
+    {       
+    }
+}
