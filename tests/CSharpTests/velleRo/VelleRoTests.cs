@@ -1,0 +1,52 @@
+using System;
+using System.IO;
+using System.Linq;
+using TestSupport;
+using Xunit;
+
+namespace velleRoTests
+{
+    public class VelleRoTests
+    {
+        [Fact]
+        public void SendEmailSync_DeliversSubjectBodyAndAttachments()
+        {
+            string dir = Path.Combine(Path.GetTempPath(), "velleRo_" + Guid.NewGuid().ToString("N")) + Path.DirectorySeparatorChar;
+            Directory.CreateDirectory(dir);
+            File.WriteAllText(dir + "a.txt", "first");
+            File.WriteAllText(dir + "b.csv", "1;2");
+            using (var server = new SmtpSink())
+            {
+                var mail = new velleRo.velleRo
+                {
+                    pSmtp = "127.0.0.1",
+                    pAbsender = "scanner@example.com",
+                    pEmpfaenger = "office@example.com",
+                    pMailBetreff = "Scans",
+                    pMailText = "Hier die Daten",
+                    pBenutzername = "user",
+                    pPasswort = "secret",
+                    pPfad = dir + "," + dir,
+                    pDateiname = "a.txt,b.csv"
+                };
+                mail.sendEmailSync();
+
+                string raw = Assert.Single(server.Messages);
+                Assert.Contains("Subject: Scans", raw);
+                Assert.Contains("Hier die Daten", raw);
+                Assert.Contains("a.txt", raw);
+                Assert.Contains("b.csv", raw);
+            }
+        }
+
+        [Fact]
+        public void Setters_RejectLocalhostAndMissingAddresses()
+        {
+            var mail = new velleRo.velleRo { pBenutzername = "user", pPasswort = "secret" };
+            Assert.Throws<ArgumentException>(() => mail.pSmtp = "localhost");
+            Assert.Throws<ArgumentException>(() => mail.pEmpfaenger = "no address");
+            mail.pSmtp = "127.0.0.1";
+            Assert.Throws<ArgumentException>(() => mail.sendEmailSync());
+        }
+    }
+}
