@@ -1,9 +1,9 @@
 Imports System.IO
 Imports ScannerInterface
 Imports System.Text.RegularExpressions
-Imports CS4070.Utilities
-Imports CS4070.Configuration
-Imports CS4070.Data
+Imports CS3000.Utilities
+Imports CS3000.Configuration
+Imports CS3000.Data
 Imports Nini.Config
 Imports System.Data.Odbc
 Imports System.Data
@@ -33,6 +33,12 @@ Public Class CS4070 : Inherits TerminalAdapter
     Private scannerConfig As IDictionary(Of String, Parameter)
 
     Private driveLetter As String
+
+    ''' <summary>
+    ''' Setting CS4070_DRIVEROOT (environment): a folder standing for the drives, one subfolder per
+    ''' letter: "E" is its subfolder E. Unset, the letter names a real removable drive.
+    ''' </summary>
+    Private driveRoot As String
 
     Private parametersPath As String
 
@@ -348,6 +354,8 @@ Public Class CS4070 : Inherits TerminalAdapter
 
     Public Overrides Sub Init(ByVal comPort As String, ByVal baudRate As Integer, Optional ByVal delegates As IDelegates = Nothing, Optional ByVal serialPrameters As SerialParameters = Nothing)
         driveLetter = comPort
+        driveRoot = Environment.GetEnvironmentVariable("CS4070_DRIVEROOT")
+        If Not String.IsNullOrEmpty(driveRoot) Then driveLetter = Path.Combine(driveRoot, comPort)
 
         ' comPort carries a bare drive letter. "E" gives "E:\Parameters\ixsaNia.ini".
         Dim iwrCfgPath = Path.Combine(driveLetter + Path.VolumeSeparatorChar + Path.DirectorySeparatorChar + PARAMDIR, IWRCONFIG)
@@ -376,10 +384,12 @@ Public Class CS4070 : Inherits TerminalAdapter
             Throw New IOException($"Der Laufwerksbuchstabe {driveLetter} existiert nicht!")
         End If
 
-        Dim driveInfo = New DriveInfo(driveLetter)
+        If String.IsNullOrEmpty(driveRoot) Then
+            Dim driveInfo = New DriveInfo(driveLetter)
 
-        If Not (driveInfo.DriveType = DriveType.Removable And driveInfo.IsReady) Then
-            Throw New IOException($"Das Laufwerk mit dem Buchstaben {driveLetter} ist kein Wechsellaufwerk oder nicht bereit!")
+            If Not (driveInfo.DriveType = DriveType.Removable And driveInfo.IsReady) Then
+                Throw New IOException($"Das Laufwerk mit dem Buchstaben {driveLetter} ist kein Wechsellaufwerk oder nicht bereit!")
+            End If
         End If
 
         parametersPath = driveLetter + Path.VolumeSeparatorChar + Path.DirectorySeparatorChar + PARAMDIR
@@ -455,8 +465,8 @@ Public Class CS4070 : Inherits TerminalAdapter
             scPath = scPath & "\"
         End If
 
-        ' The drive letter is stored without a colon, so the colon is added here.
-        scPath = driveLetter + ":" + scPath
+        ' The drive letter is stored without a colon, so the volume separator is added here.
+        scPath = driveLetter + Path.VolumeSeparatorChar + scPath
 
         Try
             Dim Dir As New DirectoryInfo(scPath)
@@ -506,8 +516,8 @@ Public Class CS4070 : Inherits TerminalAdapter
             scPath = scPath & "\"
         End If
 
-        ' The colon is added here because the drive letter is stored without one.
-        scPath = driveLetter + ":" + scPath
+        ' The volume separator is added here because the drive letter is stored without one.
+        scPath = driveLetter + Path.VolumeSeparatorChar + scPath
 
         Try
             Dim Dir As New DirectoryInfo(pcPath)

@@ -107,7 +107,8 @@ public class OPNLAN : CollectorAdapter
             // must have run first, otherwise inhaltAll is null and the call returns false.
             inhaltAll.Clear();
             string mqttClientId = "DeviceCommunicatorOpnLanClientId";
-            string mqttBrokerIP = "192.168.91.49";
+            // Setting OPNLAN_BROKER (environment): the broker's address, by default this machine.
+            string mqttBrokerIP = Environment.GetEnvironmentVariable("OPNLAN_BROKER") ?? "127.0.0.1";
             string user = "";
             string password = "";
             bool withSSL = false;
@@ -115,10 +116,10 @@ public class OPNLAN : CollectorAdapter
 
             mqttClient = new MqttClient(mqttBrokerIP);
             mqttClient.MqttMsgPublishReceived += MqttMessageReceived;
-            // Subscribing before Connect depends on the client accepting it while disconnected;
-            // any exception leads to the false return.
-            mqttClient.Subscribe(new[] { "ixsania/opndock/scan" }, new byte[] { MqttMsgBase.QOS_LEVEL_EXACTLY_ONCE });
+            // Connect first: a client can't subscribe while disconnected. Any exception leads to
+            // the false return.
             mqttClient.Connect(mqttClientId, user, password, withSSL, maxWaitInSec);
+            mqttClient.Subscribe(new[] { "ixsania/opndock/scan" }, new byte[] { MqttMsgBase.QOS_LEVEL_EXACTLY_ONCE });
             int countdown = 0;
 
             // Polls once per second: the loop ends only after a full second in which no message

@@ -15,10 +15,10 @@ namespace zaltaRix
 		/// </summary>
 		private CSharpScriptEngine _cSharpScript;
 		/// <summary>
-		/// Native peer owned by this instance; LoadScript reads its handler counts, so it must be
+		/// Host-side peer owned by this instance; LoadScript reads its handler counts, so it must be
 		/// non-null when LoadScript runs.
 		/// </summary>
-		private unsafe CSharpScriptUnmanagedWrapper* _cSharpScriptUnmanagedWrapper = null;
+		private CSharpScriptUnmanagedWrapper _cSharpScriptUnmanagedWrapper = null;
 		public bool bIncludeDebugInformation = false;
 		static bool _hasSetRemotingLeaseTime = false;
 
@@ -41,15 +41,13 @@ namespace zaltaRix
 			var unmanagedWrapper = _cSharpScriptUnmanagedWrapper;
 			if (unmanagedWrapper != null)
 			{
-				Module1.iw(unmanagedWrapper);
-				// The native object is released before the field is nulled; reversing the order
-				// would leave a pointer to freed memory.
-				Module1.delete(unmanagedWrapper, 48u);
+				// Scripts holding a proxy to the peer lose it here.
+				System.Runtime.Remoting.RemotingServices.Disconnect(unmanagedWrapper);
 				_cSharpScriptUnmanagedWrapper = null;
 			}
 		}
 		/// <summary>
-		/// Native memory is freed only when disposing is true; there is no finalizer path that
+		/// The peer is released only when disposing is true; there is no finalizer path that
 		/// releases it.
 		/// </summary>
 		protected virtual void Dispose([MarshalAs(UnmanagedType.U1)] bool disposing)
@@ -60,7 +58,7 @@ namespace zaltaRix
 			}
 		}
 
-		public unsafe CSharpScriptUnmanagedWrapper* GetCSharpScriptUnmanagedWrapper()
+		public CSharpScriptUnmanagedWrapper GetCSharpScriptUnmanagedWrapper()
 		{
 			return _cSharpScriptUnmanagedWrapper;
 		}
@@ -68,15 +66,15 @@ namespace zaltaRix
 		{
 			// Generic handlers are registered only for kinds the native side has callbacks for, so
 			// scripts see no getter, setter or function entry without a handler behind it.
-			if (_cSharpScriptUnmanagedWrapper->varHandlerGetCount != 0)
+			if (_cSharpScriptUnmanagedWrapper.varHandlerGetCount != 0)
 			{
 				_cSharpScript.AddDelegate(Constants.PARSER.GENERICGETTERNAME, new VarHandlerGet(VarHandlerGetWrapper));
 			}
-			if (_cSharpScriptUnmanagedWrapper->varHandlerSetCount != 0)
+			if (_cSharpScriptUnmanagedWrapper.varHandlerSetCount != 0)
 			{
 				_cSharpScript.AddDelegate(Constants.PARSER.GENERICSETTERNAME, new VarHandlerSet(VarHandlerSetWrapper));
 			}
-			if (_cSharpScriptUnmanagedWrapper->functionHandlerCount != 0)
+			if (_cSharpScriptUnmanagedWrapper.functionHandlerCount != 0)
 			{
 				_cSharpScript.AddDelegate(Constants.PARSER.GENERICFUNCTIONNAME, new FunctionHandler(FunctionHandlerWrapper));
 			}

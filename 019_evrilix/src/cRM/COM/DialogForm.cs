@@ -101,7 +101,7 @@ namespace evrilix.cRM.COM
 				// only valid on that connection point. Setting the field to null makes a second
 				// Dispose skip this block.
 				connectionPoint.Unadvise(sinkCookie); // disconnect our event sink
-				Marshal.ReleaseComObject(connectionPoint);
+				if (Marshal.IsComObject(connectionPoint)) Marshal.ReleaseComObject(connectionPoint);
 				connectionPoint = null;
 			}
 

@@ -31,16 +31,16 @@ namespace evrilix.cRM.COM
             // Create cRMApplication Object
             try
             {
-                // Only GetObject and CreateAlwaysNewInstance are handled; any other value reaches
+                // Only GetActiveobject and CreateAlwaysNewInstance are handled; any other value reaches
                 // the default branch and throws before anything is created.
                 switch (eStartFlag)
                 {
                     // evrilix Relationship Manager is neither running nor registered for multiple object support.
-                    case EApplicationStartType.GetObject:
+                    case EApplicationStartType.GetActiveobject:
                         // Attaches to an already running instance registered for the ProgID and
                         // throws if none is running; that exception is caught below and turned
                         // into the generic failure message.
-                        this.application = Marshal.GetActiveObject(progID);
+                        this.application = ActiveObjects.GetActiveObject(progID);
                         break;
 
                     // evrilix Relationship Manager is registered for multiple object support.
@@ -49,7 +49,7 @@ namespace evrilix.cRM.COM
                         // GetTypeFromProgID returns null for an unregistered ProgID, and
                         // CreateInstance then throws; the catch below maps that to a null
                         // application.
-                        this.application = Activator.CreateInstance(Type.GetTypeFromProgID(progID));
+                        this.application = Activator.CreateInstance(ActiveObjects.GetTypeFromProgID(progID));
                         break;
 
                     default:
@@ -129,7 +129,7 @@ namespace evrilix.cRM.COM
             if (processID > 0)
             {
                 // Create local cRMApplication Object...
-                tmpObj = Marshal.GetActiveObject(progID);
+                tmpObj = ActiveObjects.GetActiveObject(progID);
                 // GetActiveObject throws rather than returning null when nothing is running, so
                 // that exception reaches the caller directly and is not wrapped in this branch.
                 if (tmpObj != null)
