@@ -17,21 +17,8 @@ using System.Runtime;
 using System.Security.Policy;
 using System.Security.Permissions;
 
-using evrilix.ListLabel23.AdoNet;
 using evrilix.ListLabel23.DataProviders;
 using evrilix.ListLabel23.DesignerExtensions;
-using evrilix.ListLabel23.DesignerExtensions.ProjectExtensions;
-using evrilix.ListLabel23.DesignerExtensions.PropertyEditors;
-using evrilix.ListLabel23.DesignerExtensions.Serialization;
-using evrilix.ListLabel23.LoggingHelper;
-using evrilix.ListLabel23.ObjectModel;
-using evrilix.ListLabel23.PipelineForDataSources;
-using evrilix.ListLabel23.Serialization;
-using evrilix.ListLabel23.Serialization.Surrogate;
-using evrilix.ListLabel23.Xml;
-using evrilix.Reporting.Expressions.DataObjects;
-using evrilix.Reporting.Models;
-using evrilix.Reporting.Models.ObjectModel;
 
 
 namespace evrilix.ListLabel23

@@ -13,12 +13,8 @@ using System.Windows.Forms;
 using System.Windows.Forms.Design;
 using System.Reflection;
 using evrilix.ListLabel23;
-using evrilix.ListLabel23.OleExports;
 using evrilix.ListLabel23.DataProviders;
 using evrilix.ListLabel23.DesignerExtensions;
-using evrilix.ListLabel23.Toolbox;
-using evrilix.ListLabel23.Reporting;
-using evrilix.ListLabel23.Utilities;
 
 namespace evrilix.ListLabel23
 {

@@ -20,7 +20,6 @@ namespace evrilix.ListLabel23
 		/// Only the low four bits of a project type name the base kind (list, label, card); higher
 		/// bits are flags and are stripped before the type is compared.
 		/// </summary>
-		private const int ProjectTypeMask = 0x0F;
 		private const int DialogDestinationPreview = 2;
 		private const int AllCallbacksMask = 0x7EFFFFFF;
 		#endregion Constants
@@ -76,11 +75,11 @@ namespace evrilix.ListLabel23
 			// label/card checks compare plain values. For example, List with a high flag set maps
 			// back to List. A type whose low bits match none of the three keeps its flags and
 			// fails the switch below if no extension is given.
-			if (((int)projectType & ProjectTypeMask) == (int)LlProject.Label)
+			if (((int)projectType & (int)ProjectTypeMask) == (int)LlProject.Label)
 				projectType = LlProject.Label;
-			else if (((int)projectType & ProjectTypeMask) == (int)LlProject.Card)
+			else if (((int)projectType & (int)ProjectTypeMask) == (int)LlProject.Card)
 				projectType = LlProject.Card;
-			else if (((int)projectType & ProjectTypeMask) == (int)LlProject.List)
+			else if (((int)projectType & (int)ProjectTypeMask) == (int)LlProject.List)
 				projectType = LlProject.List;
             
 			// A project name with no extension gets the default project extension for its type; an

@@ -567,7 +567,6 @@ namespace evrilix.ListLabel23
             }
         }
 
-        String m_DataMember;
         [DefaultValue("")]
         [Description("The DataMember (TableName) used for DataBinding.")]
         [LlCategory("Data")]

@@ -80,7 +80,6 @@ namespace evrilix.ListLabel23
 		internal delegate void DrillDownJobFinishedDelegate(int jobId);
 
 		// Mask selecting the basic project type bits.
-		private const int ProjectTypeMask = 0x0F;
 
 		// Dictionary to save the Dialog Core
 		static readonly object _lockForNativeFunctionAggregateCache = new object();
@@ -113,7 +112,7 @@ namespace evrilix.ListLabel23
 				// or List collapses to that plain member, which drops FileAlsoNew and other flag
 				// bits from the stored value. AutoFileAlsoNew has already been set above, so the
 				// FileAlsoNew request survives only there.
-				int baseType = (int)m_AutoProjectType & ProjectTypeMask;
+				int baseType = (int)m_AutoProjectType & (int)ProjectTypeMask;
 				if (baseType == (int)LlProject.Label)
 					m_AutoProjectType = LlProject.Label;
 				else if (baseType == (int)LlProject.Card)
@@ -206,6 +205,7 @@ namespace evrilix.ListLabel23
 				projectType |= LlProject.FileAlsoNew;
 
 			Fields.Clear();
+			UpdateLLXBase(true);
 
 			try
 			{
@@ -233,6 +233,8 @@ namespace evrilix.ListLabel23
 				// Runs on success and on failure, so the engine print job is always ended even
 				// when design throws.
 				Core.LlPrintEnd();
+				if (InplaceDesignerHandle == IntPtr.Zero)
+					RemoveLLXBase(true);
 			}
 		}
 
@@ -386,6 +388,7 @@ namespace evrilix.ListLabel23
 				boxType = Core.Options.BoxType;
 			}
 
+			UpdateLLXBase(true);
 			try
 			{
 				IDataProvider provider = GetDataProvider();
@@ -414,6 +417,7 @@ namespace evrilix.ListLabel23
 			finally
 			{
 				Core.LlPrintEnd();
+				RemoveLLXBase(true);
 			}
 		}
 
@@ -477,6 +481,16 @@ namespace evrilix.ListLabel23
 		{
 			m_DesignerFunctionEnumerator = null;
 			return 0;
+		}
+
+		int IDesignerFunctionEnumeration.Skip(int value)
+		{
+			return unchecked((int)0x80004001); // E_NOTIMPL, as DesignerObject answers
+		}
+
+		IDesignerFunctionEnumeration IDesignerFunctionEnumeration.Clone()
+		{
+			throw new NotSupportedException();
 		}
 
 		/// <summary>

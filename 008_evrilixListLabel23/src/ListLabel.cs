@@ -61,8 +61,8 @@ namespace evrilix.ListLabel23
 
         #region callback
         private LlCallbackHandler? _callbackHandler;
-        private LlDialog3DText? _dialog3DText;		// Handling on 3D text dialog event
-        private LlDialogFrame? _dialogFrame;			// Handling of Designer Frame editor event
+        private LlDialog3DText _dialog3DText;		// Handling on 3D text dialog event
+        private LlDialogFrame _dialogFrame;			// Handling of Designer Frame editor event
 
         /// <summary>
         /// Handling of the print preview event. If a printpreview control is set, it is initialized with the specified control. If the printpreview control is a PrintPreviewControl,
@@ -77,7 +77,7 @@ namespace evrilix.ListLabel23
         private DesignerObjectCollection? _designerObjects;
         private DesignerActionCollection? _designerActions;
 
-        private LlDebug? _debug;
+        private LlDebug _debug;
         private ListLabelExportOptions? _exportOptions;
         private ProjectParameters? _projectParameters;
         private FileExtensions? _fileExtensions;
@@ -952,8 +952,8 @@ namespace evrilix.ListLabel23
         #region Private data structure passing
         internal LlTableOptions GetOptionsForTable(ITable table)
         {
-            return (((table.SupportsAdvancedSorting) ? LlTableOptions.AdvancedSortings : 0) |
-                    ((table is IAdvancedFiltering) ? LlTableOptions.AdvancedFilterings : 0));
+            return (((table.SupportsAdvancedSorting) ? LlTableOptions.SupportsAdvancedSorting : 0) |
+                    ((table is IAdvancedFiltering) ? LlTableOptions.SupportsAdvancedFiltering : 0));
         }
 
         private void CleanUpDataStructure()

@@ -538,7 +538,7 @@ namespace evrilix.ListLabel23
         {
             // Nothing is sent when the parent's core reports a handle of -1. In that case
             // attachedParent is also left as it is.
-            if (attachedParent != null && attachedParent.InternalCore(false).Handle != (IntPtr)(-1))
+            if (attachedParent != null && attachedParent.InternalCore(false).Handle != -1)
             {
                 // This causes "LL: invalid document handle" to be returned by GetLastError
                 attachedParent.Core.LlAssociatePreviewControl(IntPtr.Zero, 0);
@@ -884,7 +884,7 @@ namespace evrilix.ListLabel23
             // example, 1.5 becomes 150 and 45 becomes 3000. Convert.ToInt32 rounds halves to the
             // nearest even integer. lParam 1 marks a free value, while the predefined overload
             // sends 0.
-            if (zoomMode == LlZoomMode.PERCENT)
+            if (zoomMode == LlZoomMode.Percentage)
             {
                 if (value > 30)
                 {
@@ -911,7 +911,7 @@ namespace evrilix.ListLabel23
         {
             int iValue = this.SendMessageSynchronized((int)LlPreviewMessage.PV_CONTROL_GET_ZOOM, IntPtr.Zero, (IntPtr)zoomMode);
             // This reverses the scaling in SetZoom, so a stored 150 is returned as 1.5.
-            return (zoomMode == LlZoomMode.PERCENT) ? iValue / 100.0 : iValue;
+            return (zoomMode == LlZoomMode.Percentage) ? iValue / 100.0 : iValue;
         }
         /// <summary>
         /// Set an option of the preview control

@@ -475,7 +475,7 @@ namespace evrilix.ListLabel23
 
 			    if (!forceHeadlessOperation)
 			    {
-			        if (showPrintOptions && !this.IsRunningInWebApp())
+			        if (showPrintOptions && !IsRunningInWebApp())
 			        {
 			            Core.LlPrintOptionsDialog(Core.GetActiveWindow(), dialogTitle);
 			            copies = Core.LlPrintGetOption(LlPrintOption.Copies);

@@ -163,7 +163,11 @@ namespace evrilix.ListLabel23
 		PreviewScalesRelativeToPhysicalSize = 316,
 		TreeviewFilterVisibilityFlags = 318,
 		TreeviewFilterMaximumRecursionDepth = 320,
-
+		LLXDataProvider = 400,
+		ListLabelSilentMode = 401,
+		IgnoreProjectCode = 402,
+		LL_OPTION_PROTECTROOTFUNCTIONS = 403,
+		LL_OPTION_DESIGNER_NEW_PROJECT_ON_OPEN_ERROR = 404,
 	}
 
 	/// <summary>
@@ -177,7 +181,8 @@ namespace evrilix.ListLabel23
 		Exports_Allowed = 0x12,
 		DefaultDefaultFont = 0x13, ExportFileList = 0x14,
 		MailTo = 0x18, MailTo_CC = 0x19, MailTo_BCC = 0x1A, MailTo_Subject = 0x1B, SaveAs_Path = 0x1C, Label_ProjectDescription = 0x1D, Label_ProjectFileExtension = 0, Label_SketchFileExtension = 1, Label_PrinterSettingsFileExtension = 2, Card_ProjectDescription = 0x1E, Card_ProjectFileExtension = 3, Card_SketchFileExtension = 4, Card_PrinterSettingsFileExtension = 5, List_ProjectDescription = 0x1F, List_ProjectFileExtension = 6, List_SketchFileExtension = 7, List_PrinterSettingsFileExtension = 8, LlFile_Description = 0x20, LogFilePath = 0x2B, LicensingInfo = 0x2C,
-		ProjectPassword = 0x21, Fax_RecipName = 0x22, Fax_RecipNumber = 0x23, Fax_QueueName = 0x24, Fax_SenderName = 0x25, Fax_SenderCompany = 0x26, Fax_SenderDept = 0x27, PreviewFileName = 0x2E, ExportsAllowedInPreview = 0x2F, HelpFileName = 0x30, NullValue = 0x31, OriginalProjectFileName = 0x33, DefaultDesignScheme = 0x3F, RepresentationBoolTrue = 0x4A, RepresentationBoolFalse = 0x4B
+		ProjectPassword = 0x21, Fax_RecipName = 0x22, Fax_RecipNumber = 0x23, Fax_QueueName = 0x24, Fax_SenderName = 0x25, Fax_SenderCompany = 0x26, Fax_SenderDept = 0x27, PreviewFileName = 0x2E, ExportsAllowedInPreview = 0x2F, HelpFileName = 0x30, NullValue = 0x31, OriginalProjectFileName = 0x33, DefaultDesignScheme = 0x3F, RepresentationBoolTrue = 0x4A, RepresentationBoolFalse = 0x4B,
+		LL_OPTIONSTR_PROTECTED_FUNCTIONS = 0x60,
 	}
 
 	public enum LlOrientation
@@ -214,7 +219,14 @@ namespace evrilix.ListLabel23
 		String = 4,
 		Bool = 8,
 		Drawing = 16,
-		Barcode = 32
+		Barcode = 32,
+		Numeric = Double,
+		DateTime = Date,
+		AllTypes = All,
+		Column = 0x1000,
+		ColumnAll = 0x2000,
+		OptStringCategory = 0x4000,
+		OptStringColumn = 0x8000,
 	}
 
 	public enum LlPreviewControlCloseMode
@@ -235,7 +247,8 @@ namespace evrilix.ListLabel23
 		File = 0x400,
 		Export = 0x0800,
 		MultipleJobs = 0x1000,
-		KeepJob = 0x2000
+		KeepJob = 0x2000,
+		Printer = Normal,
 	}
 
 	/// <summary>
@@ -279,7 +292,8 @@ namespace evrilix.ListLabel23
 		Export,
 		PrintJobname,
 		PageRanges = 0xA,
-		IssueRanges
+		IssueRanges,
+		PrintOptionColorMonoStyleMode,
 	}
 
 	public enum LlPrinterCmnd
@@ -359,6 +373,9 @@ namespace evrilix.ListLabel23
 		NoNameInTitle = 0x0800,
 		[System.ComponentModel.EditorBrowsableAttribute(EditorBrowsableState.Never), System.ComponentModel.Browsable(false)]
 		CreatePartsFromProject = 0x4000,
+		Type_Mask = 0x000F,
+		LL_PROJECT_INITIAL_AUTOMODE_SELECTION = 0x1000,
+		CallbackDesigner = 0x2000,
 	}
 
 	[System.ComponentModel.EditorBrowsableAttribute(EditorBrowsableState.Never), System.ComponentModel.Browsable(false)]
@@ -434,7 +451,8 @@ namespace evrilix.ListLabel23
 		/// of them.
 		/// </summary>
 		SaveDefault = 0x01 << 16,
-		Internal = 0x04
+		Internal = 0x04,
+		Text = 0x01 << 29,
 	}
 
 	public enum LlProjectParameterScope
@@ -1018,6 +1036,7 @@ namespace evrilix.ListLabel23
 		IDS_NATIVESQLAGGREGATES_NOTABLESPECIFIED_ERROR = 3848,
 		IDS_NATIVESQLAGGREGATES_TABLE_UNCLEAR_ERROR = 3849,
 		IDS_WEBDESIGNER_EXCEPTION_NO_DATA = 33527,
+		IDS_NODATA_EXCEPTION = 3850,
 	}
 #pragma warning restore 1591
 

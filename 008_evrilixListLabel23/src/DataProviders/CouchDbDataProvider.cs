@@ -1,6 +1,5 @@
 using System.Collections.ObjectModel;
 using System.IO;
-using evrilix.ListLabel23.JsonDataSource;
 
 
 namespace evrilix.ListLabel23.DataProviders

@@ -1,7 +1,6 @@
 using System;
 using System.Collections.ObjectModel;
 using System.IO;
-using evrilix.ListLabel23.JsonDataSource;
 
 
 namespace evrilix.ListLabel23.DataProviders

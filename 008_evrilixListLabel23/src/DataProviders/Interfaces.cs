@@ -4,6 +4,7 @@ using System.Collections.ObjectModel;
 using System.ComponentModel;
 using System.Linq;
 using System.Runtime.InteropServices;
+using LitJson;
 
 namespace evrilix.ListLabel23.DataProviders
 {
@@ -850,6 +851,7 @@ namespace evrilix.ListLabel23.DataProviders
         /// The row mode field
         /// </summary>
         RowModeField = 256,
+        DDM_IgnoreCrossProviders = 512,
     }
     /// <summary>
     /// Defines the thread safeness of the given data provider

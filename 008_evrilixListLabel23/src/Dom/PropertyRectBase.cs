@@ -1,6 +1,5 @@
 using System;
 using System.Globalization;
-using evrilix.Core;
 
 namespace evrilix.ListLabel23.Dom
 {

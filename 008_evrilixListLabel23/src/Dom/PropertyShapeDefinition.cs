@@ -1,4 +1,3 @@
-using evrilix.Core;
 
 namespace evrilix.ListLabel23.Dom
 {

@@ -1,5 +1,4 @@
 using System;
-using evrilix.Core;
 
 namespace evrilix.ListLabel23.Dom
 {

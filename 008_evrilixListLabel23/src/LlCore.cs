@@ -1,0 +1,523 @@
+// The wrapper's engine entry: every engine call of ListLabel goes through LlCore, which forwards it to the
+// stand-in report engine (stubs/ReportEngine) and maps its return codes through LLException.CheckReturn.
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Net.Mail;
+using evrilix.ListLabel23.DataProviders;
+using evrilix.ListLabel23.Repository;
+using ReportEngine;
+
+namespace evrilix.ListLabel23
+{
+	public delegate IntPtr LlCallbackHandler(short nMsg, IntPtr lParam, int lUserParam);
+
+	/// <summary>Result of splitting a native aggregate's first parameter "Table.Column" into its table and expression.</summary>
+	internal sealed class NativeExpressionParseResult
+	{
+		public NativeExpressionParseResult(string expression)
+		{
+			Expression = expression;
+			int dot = expression.IndexOf('.');
+			BaseTableName = dot > 0 ? expression.Substring(0, dot) : null;
+		}
+
+		public string Expression { get; }
+		public string BaseTableName { get; }
+
+		/// <summary>The expression as filter for the table: its own column names, no parameters.</summary>
+		public string GetTranslatedFilter(out object[] filterValues, string tableName)
+		{
+			filterValues = new object[0];
+			return Expression.Replace(tableName + ".", string.Empty);
+		}
+	}
+
+	/// <summary>A repository item descriptor of the stand-in engine: "type\tparent id\tdescription".</summary>
+	internal sealed class LlRepositoryItemDescriptorBlob : ILlRepositoryItemDescriptor
+	{
+		private readonly string[] _parts;
+		public LlRepositoryItemDescriptorBlob(string blob) { _parts = ((blob ?? string.Empty) + "\t\t").Split('\t'); }
+		public int GetItemType(out object type) { type = _parts[0]; return 0; }
+		public int GetUIDescription(int lcid, out object description) { description = _parts[2]; return 0; }
+		public int SetUIDescription(int lcid, object description) { _parts[2] = Convert.ToString(description); return 0; }
+		public int GetBLOB(out object descriptor) { descriptor = string.Join("\t", _parts, 0, 3); return 0; }
+		public int GetParentId(out object description) { description = _parts[1]; return 0; }
+	}
+
+	public sealed class LlCore : IDisposable
+	{
+		public enum ProcessType { pt32Bit, pt64Bit }
+
+		public static ProcessType CurrentProcessType => IntPtr.Size == 4 ? ProcessType.pt32Bit : ProcessType.pt64Bit;
+
+		private static LlDebug _debug;
+		private static int _dialogMode;
+		private static int _nextSinkHandle;
+		private static readonly Dictionary<IntPtr, ILlLogger> DebugSinks = new Dictionary<IntPtr, ILlLogger>();
+
+		private readonly ListLabel _parent;
+		private ReportJob _job;
+		private LlCallbackHandler _callback;
+		private readonly Dictionary<IntPtr, string> _expressions = new Dictionary<IntPtr, string>();
+		private readonly Dictionary<IntPtr, string> _rtfTexts = new Dictionary<IntPtr, string>();
+		private readonly Dictionary<int, object> _aggregateCache = new Dictionary<int, object>();
+		private string _exprError = string.Empty;
+		private int _nextHandle = 1;
+
+		internal LlCore() { }
+
+		internal LlCore(ListLabel parent)
+		{
+			_parent = parent;
+			Fields = new FieldCollection(parent);
+			Variables = new VariableCollection(parent);
+			ChartFields = new ChartFieldCollection(parent);
+		}
+
+		internal LlCore(ListLabel parent, int jobHandle) : this(parent)
+		{
+			_job = ReportJob.Get(jobHandle);
+			OwnsJob = false;
+		}
+
+		/// <summary>A core for another thread of the same component: shares the job and the data collections.</summary>
+		internal LlCore(LlCore other)
+		{
+			_parent = other._parent;
+			_job = other._job;
+			_callback = other._callback;
+			Fields = other.Fields;
+			Variables = other.Variables;
+			ChartFields = other.ChartFields;
+		}
+
+		private ReportJob Job => _job ?? throw new LL_Bad_JobHandle_Exception("No job is open.");
+
+		public int Handle => _job?.Handle ?? -1;
+		public bool OwnsJob { get; private set; }
+		public int Language => _job?.Language ?? -1;
+		internal PrintJobOptions Options { get; set; }
+		public FieldCollection Fields { get; }
+		public VariableCollection Variables { get; }
+		public ChartFieldCollection ChartFields { get; }
+		public List<string> PassedTables { get; } = new List<string>();
+		public List<string> PassedRelations { get; } = new List<string>();
+		public List<string> SuppressedTables { get; } = new List<string>();
+		public List<string> VisitedRelations { get; } = new List<string>();
+		public List<ITableRelation> DelayedRelations { get; } = new List<ITableRelation>();
+		public List<string> RootTables { get; } = new List<string>();
+		public bool DomActive => false;
+		public bool IsPrinting => _job != null && _job.IsPrinting;
+		public bool NeedsScalingInCallback => false;
+		public bool IsDesigningFromStream { get; set; }
+		public bool IsDrilldownDenied { get; set; }
+		public IntPtr ParentHandle { get; set; }
+		public string FileNamePendingPrint { get; set; }
+		public string TempPath { get; set; }
+		public IRepository FileRepository { get; private set; }
+		public string FixedPrinterName
+		{
+			get => Job.FixedPrinterName;
+			set => Job.FixedPrinterName = value;
+		}
+
+		public event EventHandler<DrilldownJobEventArgs> DrilldownJob;
+		public void OnDrilldownJob(object sender, DrilldownJobEventArgs e) => DrilldownJob?.Invoke(sender, e);
+
+		public IntPtr GetActiveWindow() => ParentHandle;
+
+		public void CleanUpDataStructure()
+		{
+			PassedTables.Clear();
+			PassedRelations.Clear();
+			SuppressedTables.Clear();
+			VisitedRelations.Clear();
+			DelayedRelations.Clear();
+			RootTables.Clear();
+		}
+
+		public IList<string> GetUsedTables() => null;
+		public bool UsedIdentifiersContainTable(string tableName) => Job.IsFieldUsed(tableName + "*") || Job.IsVariableUsed(tableName + "*");
+
+		public void SetFileRepository(IRepository repository) => FileRepository = repository;
+
+		#region job
+
+		public void LlJobOpen(int language)
+		{
+			_job = ReportJob.Open(language);
+			OwnsJob = true;
+		}
+
+		public void LlJobOpenLCID(int lcid) => LlJobOpen(lcid == 1031 ? 0 : 1);
+
+		public void LlJobClose()
+		{
+			if (OwnsJob) _job?.Close();
+			_job = null;
+		}
+
+		public void Dispose()
+		{
+			if (OwnsJob) LlJobClose();
+		}
+
+		public void LlSetNotificationCallback(LlCallbackHandler callback) => _callback = callback;
+
+		public static void LlSetDebug(LlDebug debug) => _debug = debug;
+		public static void LlSetDlgboxMode(int mode) => _dialogMode = mode;
+
+		public static IntPtr SetDebugSinkForCurrentThreadFromLogger(ILlLogger logger)
+		{
+			lock (DebugSinks)
+			{
+				var handle = (IntPtr)(++_nextSinkHandle);
+				DebugSinks[handle] = logger;
+				return handle;
+			}
+		}
+
+		public static void LlRemoveDebugSinkForCurrentThread(IntPtr handle)
+		{
+			lock (DebugSinks) DebugSinks.Remove(handle);
+		}
+
+		public static string LlGetErrortext(int errorCode) => ReportJob.ErrorText(errorCode);
+
+		public static string LlGetTempFileName(string prefix, string extension, int options) =>
+			Path.Combine(Path.GetTempPath(), prefix + Guid.NewGuid().ToString("N") + "." + extension.TrimStart('.'));
+
+		/// <summary>Repository ids of the stand-in engine start with "repository://".</summary>
+		public static bool IsRepositoryID(string projectFile) => projectFile != null && projectFile.StartsWith("repository://", StringComparison.OrdinalIgnoreCase);
+
+		public static string LlRepositoryGetNewId() => "repository://" + Guid.NewGuid().ToString("N");
+		public static ILlRepositoryItemDescriptor LlRepositoryCreateItemFromBLOB(string descriptor) => new LlRepositoryItemDescriptorBlob(descriptor);
+
+		/// <summary>The engine keeps no string resources here: an empty text for every id.</summary>
+		public string LoadString(int id) => string.Empty;
+		public static string LoadString(int job, int id) => string.Empty;
+
+		#endregion
+
+		#region options
+
+		public void LlSetOption(LlOption option, int value)
+		{
+			if (option == LlOption.LLXDataProvider && value == 0) Job.DataSource = null;
+			LlSetOption((int)option, value);
+		}
+		public void LlSetOption(int option, int value) => Job.Options[option] = value;
+		/// <summary>LLXDataProvider hands the engine the wrapper's data provider (an IUnknown); the engine then pulls the rows itself.</summary>
+		public void LlSetOption(LlOption option, IntPtr value)
+		{
+			if (option == LlOption.LLXDataProvider)
+				Job.DataSource = value == IntPtr.Zero ? null : new ProviderData(ProviderFromUnknown(value));
+			LlSetOption((int)option, (int)value);
+		}
+
+		private ILlDataProvider ProviderFromUnknown(IntPtr unknown)
+		{
+			try
+			{
+				if (System.Runtime.InteropServices.Marshal.GetObjectForIUnknown(unknown) is ILlDataProvider provider) return provider;
+			}
+			catch (NotSupportedException) { }
+			return new DataProviderInterfaceProxyRoot(_parent);
+		}
+
+		/// <summary>The engine's view of a data provider: open a table, step through its rows, define a row's fields.</summary>
+		private sealed class ProviderData : IReportData
+		{
+			private readonly ILlDataProvider _root;
+			private ILlDataProvider _table;
+			internal ProviderData(ILlDataProvider root) { _root = root; }
+
+			public bool OpenTable(string table)
+			{
+				if (_root.OpenTable(table, out object provider) != 0 || !(provider is ILlDataProvider opened)) return false;
+				_table = opened;
+				return true;
+			}
+
+			public bool MoveNext() => _table.MoveNext() == 0;
+
+			public void DefineRow(bool forDesign)
+			{
+				object parentPath = null;
+				var mode = DataDefinitionModes.BaseIdentifiers | DataDefinitionModes.RowModeField | (forDesign ? DataDefinitionModes.SyntaxParsingForDesign : DataDefinitionModes.RealDataForPrint);
+				_table.DefineRow((int)mode, ref parentPath);
+			}
+
+			public void CloseTable()
+			{
+				_table?.Dispose();
+				_table = null;
+			}
+		}
+		public void LlSetOption(int option, IntPtr value) => LlSetOption(option, (int)value);
+		public int LlGetOption(LlOption option) => Job.Options.TryGetValue((int)option, out int value) ? value : 0;
+		public static int LlGetOption(int job, int option) => ReportJob.Get(job)?.Options.TryGetValue(option, out int value) == true ? value : 0;
+
+		/// <summary>Option strings (LicensingInfo among them) go to the engine untouched.</summary>
+		public void LlSetOptionString(LlOptionString option, string value) => LlSetOptionString((int)option, value);
+		public void LlSetOptionString(int option, string value) => Job.OptionStrings[option] = value;
+		public string LlGetOptionString(LlOptionString option) => Job.OptionStrings.TryGetValue((int)option, out string value) ? value : string.Empty;
+
+		public void LlXSetParameter(LlExtensionType type, string target, string key, string value) => Job.ExportParameters[key] = value;
+
+		public string LlGetProjectParameter(string name) => Job.ProjectParameters.TryGetValue(name, out string value) ? value : string.Empty;
+		public void LlSetProjectParameter(string name, string value) => Job.ProjectParameters[name] = value;
+
+		public void LlLocAddDictionaryEntry(int lcid, string key, string value, LlDictionaryType type) { }
+		public void LlDesignerAddAction(int id, int flags, string menuText, string menuHierarchy, string tooltip, int icon, IntPtr reserved) { }
+		public void LlDesignerProhibitFunction(string function) { }
+		public void LlViewerProhibitAction() { }
+
+		#endregion
+
+		#region data structure
+
+		public void LlDefineVariableStart() => Job.Variables.Clear();
+		public void LlDefineVariableExt(string name, string value, LlFieldType type) => Job.DefineVariable(name, value, (int)type);
+		public void LlDefineVariableExtHandle(string name, nint value, LlFieldType type) => Job.DefineVariable(name, value.ToString(), (int)type);
+		public void LlDefineFieldStart() => Job.Fields.Clear();
+		public void LlDefineFieldExt(string name, string value, LlFieldType type) => Job.DefineField(name, value, (int)type);
+		public void LlDefineFieldExtHandle(string name, nint value, LlFieldType type) => Job.DefineField(name, value.ToString(), (int)type);
+		public void LlDefineChartFieldStart() => Job.ChartFields.Clear();
+		public void LlDefineChartFieldExt(string name, string value, LlFieldType type) => Job.DefineChartField(name, value, (int)type);
+
+		public void LlDbAddTable(string tableName) => Job.AddTable(tableName);
+		public void LlDbAddTable(string tableName, LlTableOptions options) => Job.AddTable(tableName);
+		public void LlDbAddTableRelation(string childTable, string parentTable, string relationName, string childColumns, string parentColumns) =>
+			Job.Relations.Add(new[] { childTable, parentTable, relationName, childColumns, parentColumns });
+		public void LlDbAddTableSortOrder(string tableName, string sortOrder, string displayName) => Job.SortOrders.Add(new[] { tableName, sortOrder, displayName });
+		public void LlDbSetMasterTable(string tableName) => Job.MasterTable = tableName;
+
+		public bool LlPrintIsFieldUsed(string name) => Job.IsFieldUsed(name);
+		public bool LlPrintIsVariableUsed(string name) => Job.IsVariableUsed(name);
+		public string LlUtilsIDFromOrgID(string name) => name;
+
+		public string LlGetFieldContents(string name, bool evaluate)
+		{
+			foreach (var field in Job.Fields)
+				if (string.Equals(field.Name, name, StringComparison.OrdinalIgnoreCase)) return field.Value;
+			return string.Empty;
+		}
+
+		public IntPtr LlEnumGetFirstField(LlFieldType fieldType) => LlEnumGetNextEntry(IntPtr.Zero, fieldType);
+
+		public IntPtr LlEnumGetNextEntry(IntPtr handle, LlFieldType fieldType)
+		{
+			for (int i = (int)handle; i < Job.Fields.Count; i++)
+				if (fieldType == LlFieldType.Unknown || (Job.Fields[i].Type & 0x7FF00000) == ((int)fieldType & 0x7FF00000))
+					return (IntPtr)(i + 1);
+			return IntPtr.Zero;
+		}
+
+		public void LlEnumGetEntry(IntPtr handle, ref string name, ref string varType, ref IntPtr value, ref LlFieldType type)
+		{
+			int index = (int)handle - 1;
+			if (index < 0 || index >= Job.Fields.Count) { name = string.Empty; return; }
+			name = Job.Fields[index].Name;
+			type = (LlFieldType)Job.Fields[index].Type;
+		}
+
+		#endregion
+
+		#region print loop
+
+		public void LlPrintWithBoxStart(LlProject projectType, string projectFile, LlPrintMode printMode, LlBoxType boxType, IntPtr parentWindow, string title) =>
+			LLException.CheckReturn(Job.PrintStart((int)projectType & 0x0F, projectFile, (int)printMode));
+
+		/// <summary>Prints the page's variables; false when the engine asks to repeat (page full).</summary>
+		public bool LlPrint() => LLException.CheckReturn(Job.Print()) != ReportJob.RepeatData;
+
+		public int LlPrintFields() => LLException.CheckReturn(Job.PrintFields());
+		public int LlPrintFieldsEnd() => LLException.CheckReturn(Job.PrintFieldsEnd());
+		public void LlPrintResetProjectState() => Job.ResetProjectState();
+		public void LlPrintDeclareChartRow(int flags) { }
+		public string LlPrintDbGetCurrentTable() => Job.CurrentTable;
+		public string LlPrintDbGetCurrentTableSortOrder() => string.Empty;
+		public string LlPrintDbGetCurrentTableRelation() => string.Empty;
+		public int LlPrintDbGetRootTableCount() => Job.RootTableCount;
+		public void LlPrintDbGetCurrentTableFilter(ref object filter, ref object arguments) { filter = string.Empty; arguments = null; }
+		public void LlPrintSetBoxText(string text, int percentage) { }
+		public void LlPrintAbort() => Job.Abort();
+		public int LlPrintEnd() => LlPrintEnd(0);
+		public int LlPrintEnd(int pages) => _job == null ? 0 : LLException.CheckReturn(_job.PrintEnd(LlGetOptionString(LlOptionString.PreviewFileName)));
+
+		public int LlPrintGetOption(LlPrintOption option) => option switch
+		{
+			LlPrintOption.PageIndex => Job.PageIndex,
+			LlPrintOption.LastPage => Job.LastPage,
+			LlPrintOption.Copies => Job.PrintOptions.TryGetValue((int)option, out int copies) ? copies : 1,
+			_ => Job.PrintOptions.TryGetValue((int)option, out int value) ? value : 0
+		};
+
+		public void LlPrintSetOption(LlPrintOption option, int value)
+		{
+			if (option == LlPrintOption.LastPage) Job.LastPage = value;
+			Job.PrintOptions[(int)option] = value;
+		}
+
+		public void LlPrintSetOptionString(LlPrintOptionString option, string value)
+		{
+			if (option == LlPrintOptionString.Export) Job.ExportTarget = value;
+		}
+
+		public void LlPrintGetPrinterInfo(ref string printerName, ref string printerPort)
+		{
+			printerName = string.IsNullOrEmpty(Job.FixedPrinterName) ? "ReportEngine" : Job.FixedPrinterName;
+			printerPort = ReportWriter.PrinterFolder;
+		}
+
+		public int LlPrintOptionsDialog(IntPtr parentWindow, string title) => 0;
+		public int LlSelectFileDlgTitleEx(IntPtr parentWindow, string title, LlProject projectType, ref string projectFile) => 0;
+
+		public void LlPreviewSetTempPath(string path) => TempPath = path;
+		public int LlPreviewDisplay(string previewFile, string tempPath, IntPtr parentWindow) => 0;
+
+		public void LlPreviewDeleteFiles(string previewFile, string tempPath)
+		{
+			string file = string.IsNullOrEmpty(tempPath) ? previewFile : Path.Combine(tempPath, Path.GetFileName(previewFile));
+			if (File.Exists(file)) File.Delete(file);
+		}
+
+		public int LlAssociatePreviewControl(IntPtr control, int flags) => 0;
+
+		public void LlTriggerExport(int sessionHandle, string reportId, string exportFormat, int flags) => LLException.CheckReturn(-57);
+
+		#endregion
+
+		#region design and project files
+
+		public int LlDefineLayout(IntPtr parentWindow, string title, LlProject projectType, string projectFile) =>
+			LLException.CheckReturn(Job.DefineLayout(parentWindow, title, (int)projectType & 0x0F, projectFile));
+
+		public int LlUtilsGetProjectType(string projectFile) => ReportJob.ProjectTypeOf(projectFile);
+
+		#endregion
+
+		#region expressions
+
+		public IntPtr LlExprParse(string expression, bool includeFields)
+		{
+			try
+			{
+				Job.Evaluate(expression, includeFields);
+			}
+			catch (FormatException ex)
+			{
+				_exprError = ex.Message;
+				return IntPtr.Zero;
+			}
+			var handle = (IntPtr)_nextHandle++;
+			_expressions[handle] = (includeFields ? "F" : "V") + expression;
+			return handle;
+		}
+
+		public object LlExprEvaluateVar(IntPtr handle)
+		{
+			string expression = _expressions[handle];
+			return Job.Evaluate(expression.Substring(1), expression[0] == 'F');
+		}
+
+		public void LlExprFree(IntPtr handle) => _expressions.Remove(handle);
+		public string LlExprError() => _exprError;
+
+		public System.Collections.ObjectModel.ReadOnlyCollection<string> LlExprGetUsedVars(string expression, bool includeFields)
+		{
+			var used = new List<string>();
+			foreach (var item in includeFields ? Job.Fields : Job.Variables)
+				if (expression.IndexOf(item.Name, StringComparison.OrdinalIgnoreCase) >= 0) used.Add(item.Name);
+			return used.AsReadOnly();
+		}
+
+		internal NativeExpressionParseResult GetParsedNativeAggregateExpression(string expression) => new NativeExpressionParseResult(expression);
+
+		internal object TryGetCachedNativeAggregateResult(int hash, Func<object> compute)
+		{
+			if (!_aggregateCache.TryGetValue(hash, out object result))
+				_aggregateCache[hash] = result = compute();
+			return result;
+		}
+
+		#endregion
+
+		#region rtf
+
+		public IntPtr LlRTFCreateObject()
+		{
+			var handle = (IntPtr)_nextHandle++;
+			_rtfTexts[handle] = string.Empty;
+			return handle;
+		}
+
+		public void LlRTFDeleteObject(IntPtr handle) => _rtfTexts.Remove(handle);
+		public string LlRTFGetText(IntPtr handle, int flags) => LlRTFGetText(handle, LlRTFTextMode.RTF, LlRTFContentMode.Raw);
+		public string LlRTFGetText(IntPtr handle, LlRTFTextMode textMode, LlRTFContentMode contentMode) => _rtfTexts.TryGetValue(handle, out string text) ? text : string.Empty;
+		public void LlRTFSetText(IntPtr handle, string text) => _rtfTexts[handle] = text;
+		public void LlRTFSetText(IntPtr handle, string text, int flags) => _rtfTexts[handle] = text;
+		public void LlRTFCopyToClipboard(IntPtr handle) => System.Windows.Forms.Clipboard.SetText(LlRTFGetText(handle, LlRTFTextMode.RTF, LlRTFContentMode.Raw));
+		public int LlRTFEditObject(IntPtr handle, IntPtr window, IntPtr printerDC, LlProject projectType, bool modal) => 0;
+		public int LlRTFEditorGetRTFControlHandle(IntPtr handle) => 0;
+		public void LlRTFEditorInvokeAction(IntPtr handle, int action) { }
+		public void LlRTFEditorProhibitAction(IntPtr handle, int action) { }
+		public void LlRTFEditorSetEventSink(IntPtr handle, IntPtr sink) { }
+
+		#endregion
+
+		#region mail
+
+		private static readonly Dictionary<IntPtr, Dictionary<string, string>> MailJobs = new Dictionary<IntPtr, Dictionary<string, string>>();
+
+		public static IntPtr LsMailJobOpen(int language)
+		{
+			lock (MailJobs)
+			{
+				var handle = (IntPtr)(MailJobs.Count + 1);
+				while (MailJobs.ContainsKey(handle)) handle += 1;
+				MailJobs[handle] = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
+				return handle;
+			}
+		}
+
+		public static void LsMailJobClose(IntPtr job)
+		{
+			lock (MailJobs) MailJobs.Remove(job);
+		}
+
+		public static void LsMailSetOptionString(IntPtr job, string key, string value)
+		{
+			lock (MailJobs) MailJobs[job][key] = value;
+		}
+
+		public static int LsMailSendFile(IntPtr job) => LsMailSendFile(job, IntPtr.Zero);
+
+		/// <summary>Sends the mail over the SMTP server the options name (Export.Mail.SMTP.ServerAddress/ServerPort).</summary>
+		public static int LsMailSendFile(IntPtr job, IntPtr parentWindow)
+		{
+			Dictionary<string, string> o;
+			lock (MailJobs) o = MailJobs[job];
+			string Get(string key) => o.TryGetValue(key, out string v) ? v : null;
+			if (string.IsNullOrEmpty(Get("Export.Mail.SMTP.ServerAddress")) || string.IsNullOrEmpty(Get("Export.Mail.TO")))
+				return LLException.CheckReturn(-18);
+			using (var message = new MailMessage(Get("Export.Mail.From") ?? Get("Export.Mail.SMTP.SenderAddress"), Get("Export.Mail.TO")))
+			using (var client = new SmtpClient(Get("Export.Mail.SMTP.ServerAddress"), int.TryParse(Get("Export.Mail.SMTP.ServerPort"), out int port) ? port : 25))
+			{
+				message.Subject = Get("Export.Mail.Subject") ?? string.Empty;
+				message.Body = Get("Export.Mail.Body:text/html") ?? Get("Export.Mail.Body") ?? string.Empty;
+				message.IsBodyHtml = Get("Export.Mail.Body:text/html") != null;
+				if (!string.IsNullOrEmpty(Get("Export.Mail.CC"))) message.CC.Add(Get("Export.Mail.CC"));
+				if (!string.IsNullOrEmpty(Get("Export.Mail.BCC"))) message.Bcc.Add(Get("Export.Mail.BCC"));
+				foreach (string file in (Get("Export.Mail.AttachmentList") ?? string.Empty).Split(new[] { '\t' }, StringSplitOptions.RemoveEmptyEntries))
+					message.Attachments.Add(new Attachment(file));
+				client.Send(message);
+			}
+			return 0;
+		}
+
+		#endregion
+	}
+}

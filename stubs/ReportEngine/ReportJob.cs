@@ -1,0 +1,363 @@
+// Stand-in for the native report engine that the 008 wrapper (LlCore) drives: keeps a job's options and
+// defined data, runs the print loop (current table, rows per page, -998 page full, -996 table change) and
+// writes real output from the values it was given (see ReportWriter).
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+
+namespace ReportEngine
+{
+	public sealed class ReportItem
+	{
+		public string Name;
+		public string Value;
+		public int Type;
+	}
+
+	/// <summary>One printed section: the variables at its start and the rows printed in it, page by page.</summary>
+	public sealed class ReportSection
+	{
+		public List<ReportItem> Variables = new List<ReportItem>();
+		public List<string> Columns = new List<string>();
+		public List<List<string[]>> Pages = new List<List<string[]>> { new List<string[]>() };
+	}
+
+	/// <summary>Rows the engine pulls itself (delay-load binding): one open table at a time.</summary>
+	public interface IReportData
+	{
+		bool OpenTable(string table);
+		bool MoveNext();
+		/// <summary>Defines the current row's fields (for design: the table's schema row).</summary>
+		void DefineRow(bool forDesign);
+		void CloseTable();
+	}
+
+	public sealed class ReportJob
+	{
+		public const string StaticTable = "LLStaticTable";
+		public const int Ok = 0, RepeatData = -998, TableChange = -996;
+		public const int ErrBadJob = -1, ErrAlreadyPrinting = -6, ErrNotYetPrinting = -7, ErrExporting = -13,
+			ErrParameter = -18, ErrCfgBadFile = -24, ErrNoDestination = -47;
+		public const int ModePrinter = 0x100, ModePreview = 0x200, ModeFile = 0x400, ModeExport = 0x800;
+		public const int RowsPerPage = 50;
+
+		private static readonly Dictionary<int, ReportJob> Jobs = new Dictionary<int, ReportJob>();
+		private static int _nextHandle = 1;
+
+		public int Handle { get; private set; }
+		public int Language { get; private set; }
+		public Dictionary<int, int> Options { get; } = new Dictionary<int, int>();
+		public Dictionary<int, string> OptionStrings { get; } = new Dictionary<int, string>();
+		public Dictionary<int, int> PrintOptions { get; } = new Dictionary<int, int>();
+		public Dictionary<int, string> PrintOptionStrings { get; } = new Dictionary<int, string>();
+		public Dictionary<string, string> ExportParameters { get; } = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
+		public Dictionary<string, string> ProjectParameters { get; } = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
+		public List<ReportItem> Variables { get; } = new List<ReportItem>();
+		public List<ReportItem> Fields { get; } = new List<ReportItem>();
+		public List<ReportItem> ChartFields { get; } = new List<ReportItem>();
+		public List<string> Tables { get; } = new List<string>();
+		public List<string[]> Relations { get; } = new List<string[]>();
+		public List<string[]> SortOrders { get; } = new List<string[]>();
+		public string MasterTable { get; set; }
+		public string FixedPrinterName { get; set; }
+		public string ExportTarget { get; set; }
+		public IReportData DataSource { get; set; }
+
+		public bool IsPrinting { get; private set; }
+		public int ProjectType { get; private set; }
+		public string ProjectFile { get; private set; }
+		public int Mode { get; private set; }
+		public ReportLayout Layout { get; private set; }
+		public List<ReportSection> Sections { get; } = new List<ReportSection>();
+		public int PageIndex { get; private set; }
+		public string CurrentTable => _tableIndex < _rootTables.Count ? _rootTables[_tableIndex] : string.Empty;
+		public int RootTableCount => _rootTables.Count;
+		public string LastOutputFile { get; private set; }
+
+		private List<string> _rootTables = new List<string>();
+		private int _tableIndex;
+		private bool _pageFull, _newSection = true;
+		private bool _dataOpen, _dataDone, _rowPending;
+
+		public static ReportJob Open(int language)
+		{
+			lock (Jobs)
+			{
+				var job = new ReportJob { Handle = _nextHandle++, Language = language };
+				// project, sketch and printer-settings file extensions of labels, cards and lists
+				string[] extensions = { "lbl", "lbm", "lbp", "crd", "crm", "crp", "lst", "lsm", "lsp" };
+				for (int i = 0; i < extensions.Length; i++) job.OptionStrings[i] = extensions[i];
+				Jobs[job.Handle] = job;
+				return job;
+			}
+		}
+
+		public static ReportJob Get(int handle)
+		{
+			lock (Jobs) return Jobs.TryGetValue(handle, out var job) ? job : null;
+		}
+
+		public void Close()
+		{
+			lock (Jobs) Jobs.Remove(Handle);
+		}
+
+		public static string ErrorText(int code) => code switch
+		{
+			ErrBadJob => "Bad job handle.",
+			ErrAlreadyPrinting => "A print job is already running.",
+			ErrNotYetPrinting => "No print job has been started.",
+			ErrExporting => "The export target is not supported.",
+			ErrParameter => "Bad parameter.",
+			ErrCfgBadFile => "The layout file is not a layout of this engine.",
+			ErrNoDestination => "No export file or path was given.",
+			_ => "Report engine error " + code + "."
+		};
+
+		private static void Define(List<ReportItem> list, string name, string value, int type)
+		{
+			var item = list.FirstOrDefault(i => string.Equals(i.Name, name, StringComparison.OrdinalIgnoreCase));
+			if (item == null) list.Add(item = new ReportItem { Name = name });
+			item.Value = value ?? string.Empty;
+			item.Type = type;
+		}
+
+		public void DefineVariable(string name, string value, int type) => Define(Variables, name, value, type);
+		public void DefineField(string name, string value, int type) => Define(Fields, name, value, type);
+		public void DefineChartField(string name, string value, int type) => Define(ChartFields, name, value, type);
+
+		public void AddTable(string name)
+		{
+			if (!Tables.Contains(name, StringComparer.OrdinalIgnoreCase)) Tables.Add(name);
+		}
+
+		/// <summary>True when the layout names the identifier; a trailing * matches every name it starts.</summary>
+		private static bool Uses(List<string> names, string name)
+		{
+			if (names == null) return true;
+			if (name.EndsWith("*"))
+				return names.Any(n => n.StartsWith(name.TrimEnd('*'), StringComparison.OrdinalIgnoreCase));
+			return names.Contains(name, StringComparer.OrdinalIgnoreCase);
+		}
+
+		public bool IsFieldUsed(string name) => Uses(Layout?.Columns, name);
+		public bool IsVariableUsed(string name) => Uses(Layout?.Variables, name);
+
+		/// <summary>Loads the layout the job is to use: a missing or empty file means "all variables, all fields".</summary>
+		public int LoadLayout(string projectFile)
+		{
+			Layout = null;
+			if (string.IsNullOrEmpty(projectFile) || !File.Exists(projectFile) || new FileInfo(projectFile).Length == 0)
+				return Ok;
+			Layout = ReportLayout.Load(projectFile);
+			return Layout == null ? ErrCfgBadFile : Ok;
+		}
+
+		public int PrintStart(int projectType, string projectFile, int mode)
+		{
+			if (IsPrinting) return ErrAlreadyPrinting;
+			int result = LoadLayout(projectFile);
+			if (result != Ok) return result;
+			ProjectType = projectType;
+			ProjectFile = projectFile;
+			Mode = mode;
+			Sections.Clear();
+			PageIndex = 1;
+			LastPage = int.MaxValue;
+			_pageFull = false;
+			_newSection = true;
+			_tableIndex = 0;
+			_dataOpen = _dataDone = _rowPending = false;
+			_rootTables = new List<string>();
+			string root = Layout?.Table;
+			if (string.IsNullOrEmpty(root)) root = !string.IsNullOrEmpty(MasterTable) ? MasterTable : Tables.FirstOrDefault(t => t != StaticTable);
+			if (!string.IsNullOrEmpty(root)) _rootTables.Add(root);
+			IsPrinting = true;
+			return Ok;
+		}
+
+		private ReportSection Current => Sections.LastOrDefault();
+
+		/// <summary>Prints the page's variables: starts a page (or a new section after a reset). Labels print one record per call.</summary>
+		public int Print()
+		{
+			if (!IsPrinting) return ErrNotYetPrinting;
+			bool record = ProjectType != 2;
+			if (_newSection || record)
+				StartSection(record);
+			else if (_pageFull)
+			{
+				Current.Pages.Add(new List<string[]>());
+				PageIndex++;
+			}
+			_pageFull = false;
+			return DataSource != null && ProjectType == 2 ? PrintData() : Ok;
+		}
+
+		private void StartSection(bool newPage)
+		{
+			var section = new ReportSection();
+			foreach (var v in Variables.Where(v => IsVariableUsed(v.Name)))
+				section.Variables.Add(new ReportItem { Name = v.Name, Value = v.Value, Type = v.Type });
+			if (newPage && Current != null)
+				PageIndex++;
+			Sections.Add(section);
+			_newSection = false;
+		}
+
+		/// <summary>With a data source, a list's rows are pulled here, table by table; -998 when the page is full (LlPrint goes on with the next page).</summary>
+		private int PrintData()
+		{
+			while (!_dataDone)
+			{
+				string table = CurrentTable;
+				if (!_dataOpen)
+				{
+					if (string.IsNullOrEmpty(table) || !DataSource.OpenTable(table)) { _dataDone = true; break; }
+					_dataOpen = true;
+				}
+				while (_rowPending || DataSource.MoveNext())
+				{
+					if (!_rowPending) DataSource.DefineRow(false);
+					_rowPending = PrintFields() == RepeatData;
+					if (_rowPending) return RepeatData;
+				}
+				DataSource.CloseTable();
+				_dataOpen = false;
+				if (PrintFieldsEnd() != TableChange) _dataDone = true;
+			}
+			return Ok;
+		}
+
+		/// <summary>Prints one row of the current fields; -998 when the page is full (the row is kept for the next page).</summary>
+		public int PrintFields()
+		{
+			if (!IsPrinting) return ErrNotYetPrinting;
+			if (Current == null || _newSection) StartSection(false);
+			var section = Current;
+			if (section.Columns.Count == 0)
+			{
+				IEnumerable<ReportItem> fields = Fields;
+				if (Layout?.Columns != null)
+					section.Columns.AddRange(Layout.Columns);
+				else
+				{
+					string table = CurrentTable;
+					if (!string.IsNullOrEmpty(table) && Fields.Any(f => f.Name.StartsWith(table + ".", StringComparison.OrdinalIgnoreCase)))
+						fields = Fields.Where(f => f.Name.StartsWith(table + ".", StringComparison.OrdinalIgnoreCase));
+					section.Columns.AddRange(fields.Select(f => f.Name));
+				}
+			}
+			var page = section.Pages[section.Pages.Count - 1];
+			int capacity = RowsPerPage - (section.Pages.Count == 1 ? section.Variables.Count + 2 : 0);
+			if (page.Count >= Math.Max(capacity, 1) || _pageFull)
+			{
+				_pageFull = true;
+				return RepeatData;
+			}
+			page.Add(section.Columns.Select(c => Fields.FirstOrDefault(f => string.Equals(f.Name, c, StringComparison.OrdinalIgnoreCase))?.Value ?? string.Empty).ToArray());
+			return Ok;
+		}
+
+		/// <summary>Ends the current table: -996 when another root table follows, else 0.</summary>
+		public int PrintFieldsEnd()
+		{
+			if (!IsPrinting) return ErrNotYetPrinting;
+			if (_tableIndex + 1 < _rootTables.Count)
+			{
+				_tableIndex++;
+				_newSection = true;
+				return TableChange;
+			}
+			return Ok;
+		}
+
+		public void ResetProjectState() => _newSection = true;
+
+		public int LastPage { get; set; } = int.MaxValue;
+
+		public void Abort() => IsPrinting = false;
+
+		/// <summary>Ends the job and writes its output: the export file, a printer job, or the preview file.</summary>
+		public int PrintEnd(string previewFile)
+		{
+			if (!IsPrinting) return Ok;
+			IsPrinting = false;
+			try
+			{
+				string title = Layout?.Title;
+				if (string.IsNullOrEmpty(title)) title = string.IsNullOrEmpty(ProjectFile) ? "Report" : Path.GetFileNameWithoutExtension(ProjectFile);
+				var writer = new ReportWriter(title, Sections);
+				if ((Mode & ModeExport) != 0)
+				{
+					string target = ExportTarget;
+					if (string.IsNullOrEmpty(target)) ExportParameters.TryGetValue("Export.Target", out target);
+					ExportParameters.TryGetValue("Export.Path", out string path);
+					ExportParameters.TryGetValue("Export.File", out string file);
+					if (string.IsNullOrEmpty(file)) return ErrNoDestination;
+					string fullPath = Path.Combine(path ?? string.Empty, file);
+					if (!writer.Write(target, fullPath)) return ErrExporting;
+					LastOutputFile = fullPath;
+				}
+				else if ((Mode & ModePreview) != 0)
+				{
+					string file = string.IsNullOrEmpty(previewFile) ? Path.ChangeExtension(string.IsNullOrEmpty(ProjectFile) ? Path.GetTempFileName() : ProjectFile, ".ll") : previewFile;
+					writer.Write("PRV", file);
+					LastOutputFile = file;
+				}
+				else
+					LastOutputFile = writer.PrintTo(FixedPrinterName);
+				return Ok;
+			}
+			catch (IOException)
+			{
+				return -46;
+			}
+			catch (UnauthorizedAccessException)
+			{
+				return -46;
+			}
+		}
+
+		/// <summary>Shows the designer dialog on the job's data and writes the layout file; -99 when the user cancels.</summary>
+		public int DefineLayout(IntPtr owner, string title, int projectType, string projectFile)
+		{
+			int result = LoadLayout(projectFile);
+			if (result != Ok) return result;
+			if (DataSource != null)
+				foreach (string table in Tables.Where(t => t != StaticTable).ToList())
+					if (DataSource.OpenTable(table))
+					{
+						DataSource.DefineRow(true);
+						DataSource.CloseTable();
+					}
+			var layout = Layout ?? new ReportLayout { Title = Path.GetFileNameWithoutExtension(projectFile) };
+			layout.ProjectType = projectType;
+			using (var form = new DesignerForm(title, this, layout))
+			{
+				if (form.ShowDialog() != System.Windows.Forms.DialogResult.OK)
+					return -99;
+			}
+			layout.Save(projectFile);
+			Layout = layout;
+			return Ok;
+		}
+
+		/// <summary>Evaluates an expression over the job's variables (and fields when asked).</summary>
+		public object Evaluate(string expression, bool includeFields)
+		{
+			var values = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
+			foreach (var v in Variables) values[v.Name] = v.Value;
+			if (includeFields)
+				foreach (var f in Fields) values[f.Name] = f.Value;
+			return new ExpressionEvaluator(expression, values).Evaluate();
+		}
+
+		public static int ProjectTypeOf(string file)
+		{
+			var layout = File.Exists(file) ? ReportLayout.Load(file) : null;
+			return layout?.ProjectType ?? -22;
+		}
+	}
+}

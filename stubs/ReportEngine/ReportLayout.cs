@@ -1,0 +1,53 @@
+// The stand-in engine's own plain layout file (title, table, variables, columns), read and written as key=value lines.
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+
+namespace ReportEngine
+{
+	public sealed class ReportLayout
+	{
+		public const string Header = "# ReportEngine layout";
+		public int ProjectType = 2;
+		public string Title;
+		public string Table;
+		/// <summary>Null means all variables / all fields of the current table.</summary>
+		public List<string> Variables;
+		public List<string> Columns;
+
+		public static ReportLayout Load(string path)
+		{
+			var lines = File.ReadAllLines(path);
+			if (lines.Length == 0 || lines[0].Trim() != Header) return null;
+			var layout = new ReportLayout();
+			foreach (var line in lines.Skip(1))
+			{
+				int eq = line.IndexOf('=');
+				if (eq < 0) continue;
+				string key = line.Substring(0, eq).Trim(), value = line.Substring(eq + 1).Trim();
+				switch (key)
+				{
+					case "Type": int.TryParse(value, out layout.ProjectType); break;
+					case "Title": layout.Title = value; break;
+					case "Table": layout.Table = value; break;
+					case "Variables": layout.Variables = Split(value); break;
+					case "Columns": layout.Columns = Split(value); break;
+				}
+			}
+			return layout;
+		}
+
+		private static List<string> Split(string value) => value.Split(new[] { ';' }, StringSplitOptions.RemoveEmptyEntries).Select(s => s.Trim()).ToList();
+
+		public void Save(string path)
+		{
+			var lines = new List<string> { Header, "Type=" + ProjectType, "Title=" + Title, "Table=" + Table };
+			if (Variables != null) lines.Add("Variables=" + string.Join(";", Variables));
+			if (Columns != null) lines.Add("Columns=" + string.Join(";", Columns));
+			string dir = Path.GetDirectoryName(Path.GetFullPath(path));
+			Directory.CreateDirectory(dir);
+			File.WriteAllLines(path, lines);
+		}
+	}
+}

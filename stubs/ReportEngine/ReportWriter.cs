@@ -1,0 +1,227 @@
+// Writes the stand-in engine's printed sections as real files: PDF (a minimal PDF written here), text, HTML, CSV,
+// XML; and prints them through System.Drawing.Printing, or into a folder when the machine has no printer.
+using System;
+using System.Collections.Generic;
+using System.Drawing;
+using System.Drawing.Printing;
+using System.Globalization;
+using System.IO;
+using System.Linq;
+using System.Net;
+using System.Text;
+
+namespace ReportEngine
+{
+	public sealed class ReportWriter
+	{
+		/// <summary>Folder that takes print jobs on a machine without a printer (REPORTENGINE_PRINTER_FOLDER overrides it).</summary>
+		public static string PrinterFolder =>
+			Environment.GetEnvironmentVariable("REPORTENGINE_PRINTER_FOLDER") ?? Path.Combine(Path.GetTempPath(), "ReportEngine", "Printer");
+
+		public const string PreviewHeader = "# ReportEngine preview";
+
+		/// <summary>Reads a preview file (target PRV) back into its pages' text lines; null when it is none.</summary>
+		public static List<List<string>> ReadPreview(string path)
+		{
+			string text = File.ReadAllText(path, Encoding.UTF8);
+			if (!text.StartsWith(PreviewHeader)) return null;
+			return text.Substring(PreviewHeader.Length).TrimStart('\n').Split('\f').Select(p => p.TrimStart('\n').Split('\n').ToList()).ToList();
+		}
+
+		private readonly string _title;
+		private readonly List<ReportSection> _sections;
+
+		public ReportWriter(string title, List<ReportSection> sections) { _title = title; _sections = sections; }
+
+		public bool Write(string target, string path)
+		{
+			string dir = Path.GetDirectoryName(Path.GetFullPath(path));
+			Directory.CreateDirectory(dir);
+			switch ((target ?? "PDF").ToUpperInvariant())
+			{
+				case "PDF": File.WriteAllBytes(path, Pdf()); return true;
+				case "TXT": case "TXT_LAYOUT": File.WriteAllText(path, string.Join(Environment.NewLine, Pages().SelectMany(p => p)), Encoding.UTF8); return true;
+				case "HTML": case "XHTML": case "MHTML": case "JQM": File.WriteAllText(path, Html(), Encoding.UTF8); return true;
+				case "CSV": case "XLS": File.WriteAllText(path, Csv(), Encoding.UTF8); return true;
+				case "XML": File.WriteAllText(path, Xml(), Encoding.UTF8); return true;
+				case "PRV": File.WriteAllText(path, PreviewHeader + "\n" + string.Join("\f\n", Pages().Select(p => string.Join("\n", p))), Encoding.UTF8); return true;
+				default: return false;
+			}
+		}
+
+		/// <summary>Text lines of each page: title and variables on a section's first page, then the column header and rows.</summary>
+		public List<List<string>> Pages()
+		{
+			var pages = new List<List<string>>();
+			foreach (var section in _sections)
+			{
+				int[] widths = section.Columns.Select((c, i) => Math.Min(30, Math.Max(Short(c).Length,
+					section.Pages.SelectMany(p => p).Select(r => r[i].Length).DefaultIfEmpty(0).Max()))).ToArray();
+				for (int p = 0; p < section.Pages.Count; p++)
+				{
+					var lines = new List<string>();
+					if (p == 0)
+					{
+						lines.Add(_title);
+						lines.AddRange(section.Variables.Select(v => v.Name + ": " + v.Value));
+						lines.Add(string.Empty);
+					}
+					if (section.Columns.Count > 0)
+					{
+						lines.Add(Row(section.Columns.Select(Short).ToArray(), widths));
+						lines.AddRange(section.Pages[p].Select(r => Row(r, widths)));
+					}
+					pages.Add(lines);
+				}
+			}
+			if (pages.Count == 0) pages.Add(new List<string> { _title });
+			return pages;
+		}
+
+		private static string Short(string column) => column.Substring(column.LastIndexOf('.') + 1);
+
+		private static string Row(string[] cells, int[] widths) =>
+			string.Join("  ", cells.Select((c, i) => (c.Length > widths[i] ? c.Substring(0, widths[i]) : c).PadRight(widths[i]))).TrimEnd();
+
+		private string Html()
+		{
+			var sb = new StringBuilder("<!DOCTYPE html>\n<html><head><meta charset=\"utf-8\"><title>").Append(WebUtility.HtmlEncode(_title)).Append("</title></head><body>\n");
+			foreach (var s in _sections)
+			{
+				sb.Append("<h1>").Append(WebUtility.HtmlEncode(_title)).Append("</h1>\n<dl>\n");
+				foreach (var v in s.Variables) sb.Append("<dt>").Append(WebUtility.HtmlEncode(v.Name)).Append("</dt><dd>").Append(WebUtility.HtmlEncode(v.Value)).Append("</dd>\n");
+				sb.Append("</dl>\n<table border=\"1\">\n<tr>");
+				foreach (var c in s.Columns) sb.Append("<th>").Append(WebUtility.HtmlEncode(Short(c))).Append("</th>");
+				sb.Append("</tr>\n");
+				foreach (var r in s.Pages.SelectMany(p => p))
+					sb.Append("<tr>").Append(string.Concat(r.Select(c => "<td>" + WebUtility.HtmlEncode(c) + "</td>"))).Append("</tr>\n");
+				sb.Append("</table>\n");
+			}
+			return sb.Append("</body></html>\n").ToString();
+		}
+
+		private static string CsvCell(string s) => s.IndexOfAny(new[] { ';', '"', '\n', '\r' }) >= 0 ? "\"" + s.Replace("\"", "\"\"") + "\"" : s;
+
+		private string Csv()
+		{
+			var sb = new StringBuilder();
+			foreach (var s in _sections)
+			{
+				sb.AppendLine(string.Join(";", s.Columns.Select(CsvCell)));
+				foreach (var r in s.Pages.SelectMany(p => p)) sb.AppendLine(string.Join(";", r.Select(CsvCell)));
+			}
+			return sb.ToString();
+		}
+
+		private string Xml()
+		{
+			var sb = new StringBuilder("<?xml version=\"1.0\" encoding=\"utf-8\"?>\n<report title=\"").Append(WebUtility.HtmlEncode(_title)).Append("\">\n");
+			foreach (var s in _sections)
+			{
+				sb.Append("<section>\n");
+				foreach (var v in s.Variables) sb.Append("<variable name=\"").Append(WebUtility.HtmlEncode(v.Name)).Append("\">").Append(WebUtility.HtmlEncode(v.Value)).Append("</variable>\n");
+				foreach (var r in s.Pages.SelectMany(p => p))
+					sb.Append("<row>").Append(string.Concat(r.Select((c, i) => "<field name=\"" + WebUtility.HtmlEncode(s.Columns[i]) + "\">" + WebUtility.HtmlEncode(c) + "</field>"))).Append("</row>\n");
+				sb.Append("</section>\n");
+			}
+			return sb.Append("</report>\n").ToString();
+		}
+
+		/// <summary>A PDF 1.4 file: A4 pages, Helvetica 9pt (Courier for the tables), Latin-1 text.</summary>
+		public byte[] Pdf()
+		{
+			var pages = Pages();
+			var objects = new List<string>();
+			int pageCount = pages.Count;
+			// 1 catalog, 2 pages, 3 font, 4 font, then page + content pairs
+			objects.Add("<< /Type /Catalog /Pages 2 0 R >>");
+			objects.Add("<< /Type /Pages /Kids [" + string.Join(" ", Enumerable.Range(0, pageCount).Select(i => (5 + 2 * i) + " 0 R")) + "] /Count " + pageCount + " >>");
+			objects.Add("<< /Type /Font /Subtype /Type1 /BaseFont /Helvetica-Bold /Encoding /WinAnsiEncoding >>");
+			objects.Add("<< /Type /Font /Subtype /Type1 /BaseFont /Courier /Encoding /WinAnsiEncoding >>");
+			foreach (var lines in pages)
+			{
+				var content = new StringBuilder("BT\n/F2 9 Tf\n11 TL\n40 800 Td\n");
+				for (int i = 0; i < lines.Count; i++)
+					content.Append(i == 0 ? "/F1 12 Tf " : i == 1 ? "/F2 9 Tf " : string.Empty).Append('(').Append(Escape(lines[i])).Append(") Tj T*\n");
+				content.Append("ET");
+				int contentObj = objects.Count + 2;
+				objects.Add("<< /Type /Page /Parent 2 0 R /MediaBox [0 0 595 842] /Resources << /Font << /F1 3 0 R /F2 4 0 R >> >> /Contents " + contentObj + " 0 R >>");
+				string stream = content.ToString();
+				objects.Add("<< /Length " + stream.Length + " >>\nstream\n" + stream + "\nendstream");
+			}
+			var ms = new MemoryStream();
+			void Put(string s) { foreach (char c in s) ms.WriteByte((byte)c); }
+			Put("%PDF-1.4\n%\xe2\xe3\xcf\xd3\n");
+			var offsets = new List<long>();
+			for (int i = 0; i < objects.Count; i++)
+			{
+				offsets.Add(ms.Position);
+				Put((i + 1) + " 0 obj\n" + objects[i] + "\nendobj\n");
+			}
+			long xref = ms.Position;
+			Put("xref\n0 " + (objects.Count + 1) + "\n0000000000 65535 f \n");
+			foreach (long o in offsets) Put(o.ToString("D10", CultureInfo.InvariantCulture) + " 00000 n \n");
+			Put("trailer\n<< /Size " + (objects.Count + 1) + " /Root 1 0 R >>\nstartxref\n" + xref + "\n%%EOF\n");
+			return ms.ToArray();
+		}
+
+		private static string Escape(string s)
+		{
+			var sb = new StringBuilder();
+			foreach (char c in s)
+			{
+				if (c == '(' || c == ')' || c == '\\') sb.Append('\\').Append(c);
+				else if (c < 32) sb.Append(' ');
+				else if (c > 255) sb.Append('?');
+				else sb.Append(c);
+			}
+			return sb.ToString();
+		}
+
+		private static bool HasPrinter(string name)
+		{
+			try
+			{
+				var installed = PrinterSettings.InstalledPrinters.Cast<string>().ToList();
+				return string.IsNullOrEmpty(name) ? installed.Count > 0 : installed.Contains(name);
+			}
+			catch (Exception)
+			{
+				return false;
+			}
+		}
+
+		/// <summary>Prints the pages on the named (or default) printer; with no such printer, writes a PDF into PrinterFolder. Returns where it went.</summary>
+		public string PrintTo(string printerName)
+		{
+			if (!HasPrinter(printerName))
+			{
+				Directory.CreateDirectory(PrinterFolder);
+				string safe = string.Concat((string.IsNullOrEmpty(printerName) ? "printer" : printerName).Select(c => Path.GetInvalidFileNameChars().Contains(c) ? '_' : c));
+				string file = Path.Combine(PrinterFolder, safe + "_" + DateTime.Now.ToString("yyyyMMdd_HHmmss_fff", CultureInfo.InvariantCulture) + ".pdf");
+				File.WriteAllBytes(file, Pdf());
+				return file;
+			}
+			var pages = Pages();
+			int index = 0;
+			using (var doc = new PrintDocument())
+			using (var font = new Font(FontFamily.GenericMonospace, 9))
+			{
+				if (!string.IsNullOrEmpty(printerName)) doc.PrinterSettings.PrinterName = printerName;
+				doc.DocumentName = _title;
+				doc.PrintPage += (s, e) =>
+				{
+					float y = e.MarginBounds.Top;
+					foreach (var line in pages[index])
+					{
+						e.Graphics.DrawString(line, font, Brushes.Black, e.MarginBounds.Left, y);
+						y += font.GetHeight(e.Graphics);
+					}
+					e.HasMorePages = ++index < pages.Count;
+				};
+				doc.Print();
+				return doc.PrinterSettings.PrinterName;
+			}
+		}
+	}
+}

@@ -1,0 +1,139 @@
+using System;
+using System.Data;
+using System.IO;
+using System.Linq;
+using System.Text;
+using System.Windows.Forms;
+using Xunit;
+
+namespace ListLabel
+{
+    using evrilix.ListLabel23;
+    using evrilix.ListLabel23.DataProviders;
+
+    public class ListLabelTests : IDisposable
+    {
+        private readonly string _dir = Path.Combine(Path.GetTempPath(), "lltest_" + Guid.NewGuid().ToString("N"));
+
+        public ListLabelTests() => Directory.CreateDirectory(_dir);
+        public void Dispose() => Directory.Delete(_dir, true);
+
+        private static DataTable Scans()
+        {
+            var table = new DataTable("Scans");
+            table.Columns.Add("Barcode", typeof(string));
+            table.Columns.Add("Menge", typeof(int));
+            table.Rows.Add("4711-A", 3);
+            table.Rows.Add("0815-B", 5);
+            return table;
+        }
+
+        private static string Text(string file) => Encoding.GetEncoding("ISO-8859-1").GetString(File.ReadAllBytes(file));
+
+        [Fact]
+        public void BoundDataTableIsReadBackThroughGetDataProvider()
+        {
+            using var ll = new ListLabel();
+            ll.SetDataBinding(Scans(), "Scans");
+            var rows = ll.GetDataProvider().GetTable("Scans").Rows.ToList();
+            Assert.Equal(new[] { "4711-A", "0815-B" }, rows.Select(r => (string)r.Columns.First(c => c.ColumnName == "Barcode").Content));
+        }
+
+        [Fact]
+        public void ExportWritesPdfWithRowsAndVariables()
+        {
+            using var ll = new ListLabel();
+            ll.SetDataBinding(Scans().DefaultView, "Scans");
+            ll.AutoShowSelectFile = false;
+            ll.AutoShowPrintOptions = false;
+            ll.AutoDestination = (LlPrintMode)4096;
+            ll.Variables.Add("Referenz", "R-42");
+            string pdf = Path.Combine(_dir, "out.pdf");
+            ll.Export(new ExportConfiguration(LlExportTarget.Pdf, pdf, Path.Combine(_dir, "report.lst")) { ShowResult = false });
+            string text = Text(pdf);
+            Assert.StartsWith("%PDF-1.4", text);
+            Assert.Contains("4711-A", text);
+            Assert.Contains("0815-B", text);
+            Assert.Contains("R-42", text);
+        }
+
+        [Fact]
+        public void PrintWithoutPrinterWritesJobIntoPrinterFolder()
+        {
+            Environment.SetEnvironmentVariable("REPORTENGINE_PRINTER_FOLDER", _dir);
+            using var ll = new ListLabel();
+            ll.SetDataBinding(Scans().DefaultView, "Scans");
+            ll.AutoProjectFile = Path.Combine(_dir, "report.lst");
+            ll.AutoProjectType = LlProject.List;
+            ll.AutoShowSelectFile = false;
+            ll.AutoDestination = LlPrintMode.Printer;
+            ll.AutoShowPrintOptions = false;
+            ll.Print("No Such Printer");
+            string job = Directory.GetFiles(_dir, "No Such Printer_*.pdf").Single();
+            Assert.Contains("0815-B", Text(job));
+        }
+
+        [Fact]
+        public void DesignWritesLayoutThatLimitsTheExport()
+        {
+            using var ll = new ListLabel();
+            ll.SetDataBinding(Scans().DefaultView, "Scans");
+            ll.AutoShowSelectFile = false;
+            string layout = Path.Combine(_dir, "design.lst");
+            using var timer = new Timer { Interval = 200 };
+            timer.Tick += (s, e) =>
+            {
+                var form = Application.OpenForms["ReportEngineDesigner"];
+                if (form == null) return;
+                timer.Stop();
+                var columns = form.Controls.OfType<TableLayoutPanel>().Single().Controls[1].Controls.OfType<CheckedListBox>().Single();
+                columns.SetItemChecked(columns.Items.IndexOf("Scans.Menge"), false);
+                ((Button)form.AcceptButton).PerformClick();
+            };
+            timer.Start();
+            ll.Design(LlProject.List, layout);
+            Assert.Contains("Columns=Scans.Barcode", File.ReadAllLines(layout));
+
+            string txt = Path.Combine(_dir, "out.txt");
+            ll.Export(new ExportConfiguration(LlExportTarget.Text, txt, layout));
+            Assert.DoesNotContain("Menge", File.ReadAllText(txt));
+        }
+
+        [Fact]
+        public void UnboundPrintTakesDataFromDefineEvents()
+        {
+            using var ll = new ListLabel();
+            int row = 0;
+            ll.DefineVariables += (s, e) => ll.Variables.Add("Kunde", "Muster GmbH");
+            ll.DefineFields += (s, e) =>
+            {
+                ll.Fields.Add("Pos", e.IsDesignMode ? "0" : (++row).ToString());
+                e.IsLastRecord = row == 3;
+            };
+            string txt = Path.Combine(_dir, "unbound.txt");
+            ll.Export(new ExportConfiguration(LlExportTarget.Text, txt, string.Empty));
+            var lines = File.ReadAllLines(txt);
+            Assert.Contains("Kunde: Muster GmbH", lines);
+            Assert.Equal(new[] { "1", "2", "3" }, lines.SkipWhile(l => l != "Pos").Skip(1).ToArray());
+        }
+
+        [Fact]
+        public void EvaluateExpressionUsesVariables()
+        {
+            using var ll = new ListLabel();
+            ll.Variables.Add("Menge", 3);
+            Assert.Equal(7.0, ll.EvaluateExpression("Menge * 2 + 1", false));
+            Assert.Throws<LL_Expression_Exception>(() => ll.EvaluateExpression("Menge *", false));
+        }
+
+        [Fact]
+        public void EngineErrorCodeBecomesMappedException()
+        {
+            using var ll = new ListLabel();
+            ll.SetDataBinding(Scans(), "Scans");
+            string layout = Path.Combine(_dir, "foreign.lst");
+            File.WriteAllText(layout, "[Layout of another program]");
+            Assert.Throws<LL_CfgBadFile_Exception>(() => ll.Export(new ExportConfiguration(LlExportTarget.Pdf, Path.Combine(_dir, "x.pdf"), layout)));
+        }
+    }
+}
