@@ -79,8 +79,10 @@ namespace Logging
                 lock (sync)
                 {
                     Directory.CreateDirectory(Path.GetDirectoryName(path));
-                    File.AppendAllText(path, string.Format("{0:yyyy-MM-dd HH:mm:ss,fff} {1} {2} - {3}{4}",
-                        DateTime.Now, level, source, text, Environment.NewLine));
+                    using (var stream = new FileStream(path, FileMode.Append, FileAccess.Write, FileShare.ReadWrite | FileShare.Delete))
+                    using (var writer = new StreamWriter(stream))
+                        writer.Write(string.Format("{0:yyyy-MM-dd HH:mm:ss,fff} {1} {2} - {3}{4}",
+                            DateTime.Now, level, source, text, Environment.NewLine));
                 }
             }
         }
