@@ -118,6 +118,7 @@ namespace evrilix.ListLabel23
 	public class ExpressionErrorEventArgs : CallbackEventArgs<NtfyExprErrorEx>
 	{
 		internal ExpressionErrorEventArgs(NtfyExprErrorEx data) : base(data) { }
+		public string ErrorText => CallbackData._pszError;
 	}
 
 	public class VariableHelpTextEventArgs : EventArgs

@@ -147,7 +147,24 @@ namespace evrilix.ListLabel23
 		public void LlJobOpen(int language)
 		{
 			_job = ReportJob.Open(language);
+			_job.Functions = CallDesignerFunction;
 			OwnsJob = true;
+		}
+
+		/// <summary>The engine calls the component's designer functions by name through IDesignerFunction.Execute.</summary>
+		private object CallDesignerFunction(string name, object[] args)
+		{
+			if (_parent == null) return null;
+			foreach (DesignerFunction function in _parent.DesignerFunctions)
+			{
+				if (!string.Equals(function.FunctionName, name, StringComparison.OrdinalIgnoreCase)) continue;
+				var a = new object[4];
+				Array.Copy(args, a, Math.Min(4, args.Length));
+				int decimals = 0;
+				LLException.CheckReturn(((DesignerExtensions.IDesignerFunction)function).Execute(out object result, out int type, out int typeLL, ref decimals, args.Length, a[0], a[1], a[2], a[3]));
+				return result;
+			}
+			return null;
 		}
 
 		public void LlJobOpenLCID(int lcid) => LlJobOpen(lcid == 1031 ? 0 : 1);
@@ -191,7 +208,31 @@ namespace evrilix.ListLabel23
 		/// <summary>Repository ids of the stand-in engine start with "repository://".</summary>
 		public static bool IsRepositoryID(string projectFile) => projectFile != null && projectFile.StartsWith("repository://", StringComparison.OrdinalIgnoreCase);
 
-		public static string LlRepositoryGetNewId() => "repository://" + Guid.NewGuid().ToString("N");
+		public static string LlRepositoryGetNewId() => "repository://" + Guid.NewGuid().ToString("B");
+
+		/// <summary>A repository item as the engine reads it: loaded through the repository into a temporary file.</summary>
+		private string RepositoryFile(string projectFile)
+		{
+			if (!IsRepositoryID(projectFile) || FileRepository == null) return projectFile;
+			string file = LlGetTempFileName("repo", "lst", 0);
+			using (var stream = new FileStream(file, FileMode.Create, FileAccess.ReadWrite))
+			using (var repository = new LlCoreRepository(FileRepository))
+				LLException.CheckReturn(repository.Load(IntPtr.Zero, projectFile, NativeStream.Pointer(stream)));
+			return file;
+		}
+
+		/// <summary>Stores a file as repository item (descriptor "type\tparent id\tfile name") through the repository's COM wrapper.</summary>
+		public void LlRepositoryCreateItemFromFile(IntPtr repository, string type, string itemId, string parentId, string filePath, string userImportData)
+		{
+			using (var stream = File.OpenRead(filePath))
+				LLException.CheckReturn(((ILlRepository)System.Runtime.InteropServices.Marshal.GetObjectForIUnknown(repository))
+					.Save(IntPtr.Zero, itemId, type, userImportData, NativeStream.Pointer(stream), string.Join("\t", type, parentId, Path.GetFileName(filePath))));
+		}
+
+		/// <summary>Stores an empty repository item of a type.</summary>
+		public static void LlRepositoryCreateItemForType(IntPtr repository, string type, string itemId, string parentId) =>
+			LLException.CheckReturn(((ILlRepository)System.Runtime.InteropServices.Marshal.GetObjectForIUnknown(repository))
+				.Save(IntPtr.Zero, itemId, type, null, IntPtr.Zero, string.Join("\t", type, parentId, string.Empty)));
 		public static ILlRepositoryItemDescriptor LlRepositoryCreateItemFromBLOB(string descriptor) => new LlRepositoryItemDescriptorBlob(descriptor);
 
 		/// <summary>The engine keeps no string resources here: an empty text for every id.</summary>
@@ -257,6 +298,7 @@ namespace evrilix.ListLabel23
 		}
 		public void LlSetOption(int option, IntPtr value) => LlSetOption(option, (int)value);
 		public int LlGetOption(LlOption option) => Job.Options.TryGetValue((int)option, out int value) ? value : 0;
+		public IntPtr LlGetOption(LlConfigurationOption option) => option == LlConfigurationOption.ListLabelResourcesDLL ? EngineStrings.Module : IntPtr.Zero;
 		public static int LlGetOption(int job, int option) => ReportJob.Get(job)?.Options.TryGetValue(option, out int value) == true ? value : 0;
 
 		/// <summary>Option strings (LicensingInfo among them) go to the engine untouched.</summary>
@@ -328,7 +370,7 @@ namespace evrilix.ListLabel23
 		#region print loop
 
 		public void LlPrintWithBoxStart(LlProject projectType, string projectFile, LlPrintMode printMode, LlBoxType boxType, IntPtr parentWindow, string title) =>
-			LLException.CheckReturn(Job.PrintStart((int)projectType & 0x0F, projectFile, (int)printMode));
+			LLException.CheckReturn(Job.PrintStart((int)projectType & 0x0F, RepositoryFile(projectFile), (int)printMode));
 
 		/// <summary>Prints the page's variables; false when the engine asks to repeat (page full).</summary>
 		public bool LlPrint() => LLException.CheckReturn(Job.Print()) != ReportJob.RepeatData;
@@ -395,7 +437,124 @@ namespace evrilix.ListLabel23
 		public int LlDefineLayout(IntPtr parentWindow, string title, LlProject projectType, string projectFile) =>
 			LLException.CheckReturn(Job.DefineLayout(parentWindow, title, (int)projectType & 0x0F, projectFile));
 
-		public int LlUtilsGetProjectType(string projectFile) => ReportJob.ProjectTypeOf(projectFile);
+		public LlProject LlUtilsGetProjectType(string projectFile) => (LlProject)ReportJob.ProjectTypeOf(projectFile);
+
+		public void LlSetPrinterInPrinterFile(LlProject projectType, string projectFile, string printerName) =>
+			ReportJob.SetPrinterInPrinterFile(projectFile, printerName);
+
+		public void LlDesignerShowMessage(string title, string text, int flags) =>
+			NativeMethods.CtlMessageBoxEx64(ParentHandle, text, title, flags, 0);
+
+		public void LlJobStateSave(Stream stream, bool includeProject, JobStateFlags flags) => Job.SaveState(stream, (int)flags);
+		public void LlJobStateRestore(Stream stream, JobStateFlags flags) => Job.RestoreState(stream, (int)flags);
+
+		/// <summary>A stored profile value as variant: empty is DBNull, ISO date/time a DateTime, a number a double, else the text.</summary>
+		public static object GetVariantFromProfContents(string contents)
+		{
+			if (string.IsNullOrEmpty(contents)) return DBNull.Value;
+			var invariant = System.Globalization.CultureInfo.InvariantCulture;
+			if (System.Text.RegularExpressions.Regex.IsMatch(contents, @"^\d{4}-\d{2}-\d{2}") && DateTime.TryParse(contents, invariant, System.Globalization.DateTimeStyles.RoundtripKind, out DateTime date)) return date;
+			if (double.TryParse(contents, System.Globalization.NumberStyles.Float, invariant, out double number)) return number;
+			return contents;
+		}
+
+		#endregion
+
+		#region project DOM
+
+		public void LlProjectOpen(LlProject projectType, string projectFile, int mode) =>
+			LLException.CheckReturn(Job.ProjectOpen((int)projectType & 0x0F, RepositoryFile(projectFile), mode));
+
+		/// <summary>From streams: the project is read from (and saved back to) a temporary file of the stand-in.</summary>
+		public void LlProjectOpen(LlProject projectType, Stream projectStream, Stream printerSettingsStream, int mode)
+		{
+			string file = LlGetTempFileName("prj", "lst", 0);
+			if (projectStream != null && projectStream.Length > 0)
+				using (var target = File.Create(file)) projectStream.CopyTo(target);
+			LlProjectOpen(projectType, file, projectStream != null && projectStream.Length > 0 ? mode : (mode & ~0x0F) | 1);
+			_projectStream = projectStream;
+		}
+
+		private Stream _projectStream;
+
+		public void LlProjectSave(string projectFile)
+		{
+			LLException.CheckReturn(Job.ProjectSave(projectFile));
+			if (_projectStream != null && _projectStream.CanWrite && string.IsNullOrEmpty(projectFile))
+			{
+				_projectStream.SetLength(0);
+				using (var source = File.OpenRead(Job.ProjectPath)) source.CopyTo(_projectStream);
+			}
+		}
+
+		public void LlProjectClose()
+		{
+			Job.ProjectClose();
+			_projectStream = null;
+		}
+
+		public IntPtr LlDomGetProject() => Job.Project?.Handle ?? IntPtr.Zero;
+
+		/// <summary>The stand-in has no designer selection: no current object.</summary>
+		public IntPtr LlDomGetCurrentObject(Dom.LlDomCurrentObjectLevel level) => (IntPtr)LLException.CheckReturn(-26);
+
+		private static DomNode Node(IntPtr handle) => DomNode.FromHandle(handle) ?? throw new LL_Bad_JobHandle_Exception("Unknown DOM handle.");
+
+		/// <summary>The property names the DOM knows: those of the wrapper's DOM classes (a property not set yet reads empty).</summary>
+		private static HashSet<string> _domPropertyNames;
+
+		private static bool IsDomProperty(string name)
+		{
+			if (_domPropertyNames == null)
+			{
+				var names = new HashSet<string>(StringComparer.OrdinalIgnoreCase);
+				foreach (var type in typeof(Dom.DomItem).Assembly.GetTypes())
+					if (typeof(Dom.DomItem).IsAssignableFrom(type))
+						foreach (var property in type.GetProperties(System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.DeclaredOnly))
+							names.Add(property.Name);
+				_domPropertyNames = names;
+			}
+			// Formatter properties are named after their formatter, e.g. "Double.CountOfDecimals".
+			return _domPropertyNames.Contains(name.Substring(name.LastIndexOf('.') + 1));
+		}
+
+		/// <summary>"_Type" reads the engine's type name of the object; an unknown name is LL_UnknownProperty_Exception.</summary>
+		public static string LlDomGetProperty(IntPtr handle, string name)
+		{
+			var node = Node(handle);
+			if (name == "_Type") return node.Type;
+			string value = node.Get(name);
+			if (value == null && !IsDomProperty(name)) LLException.CheckReturn(DomNode.ErrUnknownProperty);
+			return value ?? string.Empty;
+		}
+
+		public static void LlDomSetProperty(IntPtr handle, string name, string value)
+		{
+			var node = Node(handle);
+			if (node.Get(name) == null && !IsDomProperty(name)) LLException.CheckReturn(DomNode.ErrUnknownProperty);
+			node.Properties[name] = value ?? string.Empty;
+		}
+		public static bool PropertyExists(IntPtr handle, string name) => DomNode.FromHandle(handle)?.Properties.ContainsKey(name) == true;
+		public static bool ObjectExists(IntPtr handle, string name) => DomNode.FromHandle(handle)?.Objects.ContainsKey(name) == true;
+		public static IntPtr LlDomGetObject(IntPtr handle, string name)
+		{
+			var node = Node(handle);
+			bool isNew = !node.Objects.ContainsKey(name);
+			var obj = node.Object(name);
+			// A chart engine's axis list starts with its default axis, as the engine's does.
+			if (isNew && name.EndsWith("Axes")) obj.Insert(0, name.Replace("Axes", "Axis"));
+			return obj.Handle;
+		}
+		public static int LlDomGetSubObjectCount(IntPtr handle) => Node(handle).Items.Count;
+
+		public static IntPtr LlDomGetSubObject(IntPtr handle, int index)
+		{
+			var items = Node(handle).Items;
+			if (index >= items.Count) LLException.CheckReturn(DomNode.ErrUnknownProperty);
+			return items[index].Handle;
+		}
+
+		public static IntPtr LlDomCreateSubObject(IntPtr handle, int index, string type) => Node(handle).Insert(index, type).Handle;
 
 		#endregion
 

@@ -3,6 +3,8 @@ using System;
 using System.Collections.Generic;
 using System.Diagnostics;
 
+[assembly: System.Runtime.CompilerServices.InternalsVisibleTo("evrilixListLabel23AdhocDesign")]
+
 namespace evrilix.ListLabel23
 {
 	public interface ILlLogger
@@ -82,8 +84,6 @@ namespace evrilix.ListLabel23
 	{
 		void Add(string itemName, string itemDisplayName);
 		void Add(string itemName, string itemDisplayName, int LCID);
-		bool Contains(string itemName);
-		UniqueValueDictionary<string, string> this[int LCID] { get; }
 	}
 
 	public interface IQueryableTranslationList

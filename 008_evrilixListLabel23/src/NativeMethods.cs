@@ -1,5 +1,5 @@
 // Native entry points the wrapper calls directly: the engine's control and viewer functions go to the
-// stand-in report engine (stubs/ReportEngine); window messages and events are the operating system's.
+// stand-in report engine (stubs/ReportEngine), window messages to its viewer control (PreviewViewer); events are the operating system's.
 using System;
 using System.Runtime.InteropServices;
 using System.Text;
@@ -36,25 +36,18 @@ namespace evrilix.ListLabel23
 		internal static void LlPrintAbort32(int job) => ReportJob.Get(job)?.Abort();
 		internal static void LlPrintAbort64(int job) => ReportJob.Get(job)?.Abort();
 
-		[DllImport("user32.dll", CharSet = CharSet.Unicode)]
-		internal static extern IntPtr SendMessage(IntPtr hWnd, uint msg, IntPtr wParam, IntPtr lParam);
-		[DllImport("user32.dll", CharSet = CharSet.Unicode)]
-		internal static extern IntPtr SendMessage(IntPtr hWnd, uint msg, IntPtr wParam, string lParam);
-		[DllImport("user32.dll", CharSet = CharSet.Unicode)]
-		internal static extern IntPtr SendMessage(IntPtr hWnd, uint msg, string wParam, string lParam);
-		[DllImport("user32.dll", CharSet = CharSet.Unicode)]
-		internal static extern IntPtr SendMessage(IntPtr hWnd, uint msg, IntPtr wParam, StringBuilder lParam);
-		[DllImport("user32.dll", CharSet = CharSet.Unicode)]
-		internal static extern IntPtr SendMessage(IntPtr hWnd, uint msg, string wParam, StringBuilder lParam);
-		[DllImport("user32.dll", CharSet = CharSet.Unicode)]
-		internal static extern IntPtr SendMessage(IntPtr hWnd, uint msg, IntPtr wParam, LlStgsysCallbackHandler lParam);
-		[DllImport("user32.dll")]
-		internal static extern bool PostMessage(IntPtr hWnd, uint msg, IntPtr wParam, IntPtr lParam);
+		/// <summary>Window messages go to the stand-in's viewer control (PreviewViewer); other windows get 0.</summary>
+		internal static IntPtr SendMessage(IntPtr hWnd, uint msg, IntPtr wParam, IntPtr lParam) => (IntPtr)PreviewViewer.Send(hWnd, msg, wParam, lParam);
+		internal static IntPtr SendMessage(IntPtr hWnd, uint msg, IntPtr wParam, string lParam) => (IntPtr)PreviewViewer.Send(hWnd, msg, wParam, lParam);
+		internal static IntPtr SendMessage(IntPtr hWnd, uint msg, string wParam, string lParam) => (IntPtr)PreviewViewer.Send(hWnd, msg, IntPtr.Zero, lParam);
+		internal static IntPtr SendMessage(IntPtr hWnd, uint msg, IntPtr wParam, StringBuilder lParam) => (IntPtr)PreviewViewer.Send(hWnd, msg, wParam, lParam);
+		internal static IntPtr SendMessage(IntPtr hWnd, uint msg, string wParam, StringBuilder lParam) => (IntPtr)PreviewViewer.Send(hWnd, msg, IntPtr.Zero, lParam);
+		internal static IntPtr SendMessage(IntPtr hWnd, uint msg, IntPtr wParam, LlStgsysCallbackHandler lParam) => (IntPtr)PreviewViewer.Send(hWnd, msg, wParam, lParam);
+		internal static bool PostMessage(IntPtr hWnd, uint msg, IntPtr wParam, IntPtr lParam) => PreviewViewer.Send(hWnd, msg, wParam, lParam) >= 0;
 		[DllImport("kernel32.dll")]
 		internal static extern bool SetEvent(IntPtr hEvent);
-		[DllImport("kernel32.dll", CharSet = CharSet.Unicode)]
-		internal static extern IntPtr LoadLibrary(string fileName);
-		[DllImport("kernel32.dll", CharSet = CharSet.Ansi)]
-		internal static extern IntPtr GetProcAddress(IntPtr module, string procName);
+		/// <summary>The engine's modules are the managed stand-in: no library to load, no entry point to find.</summary>
+		internal static IntPtr LoadLibrary(string fileName) => IntPtr.Zero;
+		internal static IntPtr GetProcAddress(IntPtr module, string procName) => IntPtr.Zero;
 	}
 }

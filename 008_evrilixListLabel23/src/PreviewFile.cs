@@ -1,65 +1,48 @@
-// A preview file of the report engine (written in preview mode) opened for drawing and printing its pages.
+// The rest of PreviewFile (024_evrilixListLabel23Wpf/src/PreviewFile.cs, built here) for its callers in 008 and 023:
+// the (file, willBeDeleted) constructor, the file name and the pages, drawn by the stand-in engine's preview storage.
 using System;
 using System.Collections;
-using System.Collections.Generic;
 using System.Drawing;
 using System.Drawing.Printing;
 using ReportEngine;
 
 namespace evrilix.ListLabel23
 {
-	public class PreviewFile : IDisposable, IEnumerable
+	public partial class PreviewFile
 	{
-		private readonly List<List<string>> _pages;
-
-		public PreviewFile(string fileName, bool willBeDeleted)
+		/// <summary>Opens the file; with willBeDeleted it is deleted when closed.</summary>
+		public PreviewFile(string fileName, bool willBeDeleted) : this(fileName)
 		{
-			FileName = fileName;
-			WillBeDeleted = willBeDeleted;
-			_pages = ReportWriter.ReadPreview(fileName) ?? throw new LL_No_PreviewFiles_Exception(fileName);
+			Filename = fileName;
+			if (willBeDeleted) PreviewStorage.DeleteOnClose(fileHandle);
 		}
 
-		public string FileName { get; }
-		/// <summary>The file is deleted when this object is disposed.</summary>
-		public bool WillBeDeleted { get; }
-		public int PageCount => _pages.Count;
-
-		public IEnumerator GetEnumerator() => new PreviewFileEnumerator(_pages);
-		public void Dispose()
-		{
-			if (WillBeDeleted && System.IO.File.Exists(FileName)) System.IO.File.Delete(FileName);
-		}
+		public string Filename { get; }
+		public int Count => PreviewStorage.PageCount(fileHandle);
+		public PreviewPage this[int index] => new PreviewPage(fileHandle, index);
+		public IEnumerator GetEnumerator() => new PreviewFileEnumerator(this);
 	}
 
 	public class PreviewPage
 	{
-		private readonly List<string> _lines;
-		internal PreviewPage(List<string> lines) { _lines = lines; }
+		private readonly IntPtr _handle;
+		private readonly int _index;
+		internal PreviewPage(IntPtr handle, int index) { _handle = handle; _index = index; }
 
-		public PageSettings PageSettings { get; } = new PageSettings { Landscape = false };
-
-		public void Draw(Graphics graphics)
-		{
-			using (var font = new Font(FontFamily.GenericMonospace, 9))
-			{
-				float y = 40;
-				foreach (string line in _lines)
-				{
-					graphics.DrawString(line, font, Brushes.Black, 40, y);
-					y += font.GetHeight(graphics);
-				}
-			}
-		}
+		public PageSettings PageSettings => new PageSettings();
+		public void Draw(Graphics graphics) => PreviewStorage.Draw(_handle, _index, graphics);
+		/// <summary>The page as a bitmap size pixels high.</summary>
+		public Bitmap GetBitmap(int size) => PreviewStorage.Render(_handle, _index, size);
 	}
 
 	public class PreviewFileEnumerator : IEnumerator
 	{
-		private readonly List<List<string>> _pages;
+		private readonly PreviewFile _file;
 		private int _index = -1;
-		internal PreviewFileEnumerator(List<List<string>> pages) { _pages = pages; }
-		public PreviewPage Current => new PreviewPage(_pages[_index]);
+		internal PreviewFileEnumerator(PreviewFile file) { _file = file; }
+		public PreviewPage Current => _file[_index];
 		object IEnumerator.Current => Current;
-		public bool MoveNext() => ++_index < _pages.Count;
+		public bool MoveNext() => ++_index < _file.Count;
 		public void Reset() => _index = -1;
 	}
 }

@@ -899,7 +899,15 @@ namespace evrilix.ListLabel23
 		Storage,
 		ObjectStates,
 		Export,
-		Webdesigner
+		Webdesigner,
+		LlCore,
+		Repository,
+		TableAccess,
+		Controller,
+		TraceCaching,
+		WebDesignerDataProvider,
+		Exception,
+		OperativeData
 	}
 
 	public enum LogLevels

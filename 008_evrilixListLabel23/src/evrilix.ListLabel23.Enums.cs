@@ -104,4 +104,40 @@ namespace evrilix.ListLabel23
 
 	[Flags]
 	public enum LlNewExpressions { None = 0, Formula = 1 }
+
+	/// <summary>Chart types of the DOM's chart object; the Engine_ and LL_CHARTTYPE_ names callers use are aliases of the chart they make.</summary>
+	public enum LlChartType
+	{
+		Bar2D, Bar2DClustered, Bar2DStacked, Bar2DStackedRelative, Bar3D, Bar3DClustered, Bar3DMultiRow, Bar3DStacked, Bar3DStackedRelative,
+		Pie2D, Pie3D, LineSimple, LineMultiRow, LineStacked, LineStackedRelative, AreaSimple, AreaStacked, AreaStackedRelative,
+		BubbleSorted, BubbleScattered, FunnelHorizontal, FunnelVertical, Donut2D, Donut3D,
+		RadarSimple, RadarClustered, RadarStacked, RadarStackedRelative, ShapeFile, TreeMapSimple, TreeMapClustered,
+		Engine_Bar2D = Bar2D, Engine_Bar3D = Bar3D, Engine_Pie2D = Pie2D, Engine_Pie3D = Pie3D, Engine_Donut2D = Donut2D, Engine_Donut3D = Donut3D,
+		LL_CHARTTYPE_BAR_SIMPLE = Bar2D, LL_CHARTTYPE_BAR_CLUSTERED = Bar2DClustered, LL_CHARTTYPE_BAR_STACKED = Bar2DStacked,
+		LL_CHARTTYPE_BAR_RELATIVE = Bar2DStackedRelative, LL_CHARTTYPE_BAR_SIMPLE3D = Bar3D, LL_CHARTTYPE_BAR_CLUSTERED3D = Bar3DClustered,
+		LL_CHARTTYPE_BAR_MULTIROW3D = Bar3DMultiRow, LL_CHARTTYPE_BAR_STACKED3D = Bar3DStacked, LL_CHARTTYPE_BAR_RELATIVE3D = Bar3DStackedRelative,
+		LL_CHARTTYPE_PIE = Pie2D, LL_CHARTTYPE_PIE_ROUND = Pie2D, LL_CHARTTYPE_PIE_ROUND3D = Pie3D, LL_CHARTTYPE_RING_ROUND = Donut2D,
+		LL_CHARTTYPE_LINE = LineSimple, LL_CHARTTYPE_LINE_MULTIROW = LineMultiRow, LL_CHARTTYPE_LINE_STACKED = LineStacked,
+		LL_CHARTTYPE_LINE_RELATIVE = LineStackedRelative, LL_CHARTTYPE_AREA_SIMPLE = AreaSimple, LL_CHARTTYPE_AREA_STACKED = AreaStacked,
+		LL_CHARTTYPE_AREA_RELATIVE = AreaStackedRelative, LL_CHARTTYPE_FUNNEL_HORIZONTAL = FunnelHorizontal, LL_CHARTTYPE_FUNNEL_VERTICAL = FunnelVertical,
+		LL_CHARTTYPE_RADAR_SIMPLE = RadarSimple, LL_CHARTTYPE_RADAR_CLUSTERED = RadarClustered, LL_CHARTTYPE_RADAR_STACKED = RadarStacked,
+		LL_CHARTTYPE_RADAR_RELATIVE = RadarStackedRelative, LL_CHARTTYPE_TREEMAP_SIMPLE = TreeMapSimple, LL_CHARTTYPE_TREEMAP_MULTIROW = TreeMapClustered
+	}
+
+	/// <summary>Barcode types as LLConst's LL_BARCODE_ values (the DOM stores them less 0x40000000).</summary>
+	public enum LlBarcodeType
+	{
+		EAN13 = 1073741824, EAN8, UPCA, UPCE, Code3of9, Code25Industrial, Code25Interleaved, Code25Datalogic, Code25Matrix, Postnet, FIM,
+		Codabar, EAN128, Code128, DP_Leitcode, DP_Identcode, German_Parcel, Code93, MSI, Code11, MSI_10_CD, MSI_10_10, MSI_11_10, MSI_Plain,
+		EAN14, UCC14, Code39, Code39_CRC43, PZN, Code39_Ext, Japanese_Postal, RM4SCC, RM4SCC_CRC, SSCC, ISBN,
+		PDF417 = 1073741888, Maxicode, Maxicode_UPS, Japan_Postal, Datamatrix, Aztec, QRCode
+	}
+
+
+	/// <summary>Parts of a job's state that LlJobStateSave/LlJobStateRestore keep.</summary>
+	[Flags]
+	public enum JobStateFlags { None = 0, Datasource = 1, Structure = 2, FontCollection = 4, ProjectSetup = 8 }
+
+	/// <summary>Handles of the engine that LlGetOption(LlConfigurationOption) returns.</summary>
+	public enum LlConfigurationOption { ListLabelResourcesDLL = 1 }
 }

@@ -2,8 +2,9 @@ using System;
 using System.Collections.Generic;
 using System.Runtime.InteropServices;
 using System.Drawing.Imaging;
+using ReportEngine;
 
-namespace evrilix.ListLabel23.Wpf
+namespace evrilix.ListLabel23
 {
     /// <summary>
     /// Holds page indexes for the thumbnail view; IntToThumbnailConverter turns each index into an
@@ -48,7 +49,7 @@ namespace evrilix.ListLabel23.Wpf
         }
     }
 
-    internal class PreviewFile : IDisposable
+    public partial class PreviewFile : IDisposable
     {
         bool disposed = false;
 
@@ -112,37 +113,25 @@ namespace evrilix.ListLabel23.Wpf
         #region DllImport Stuff
 
         /// <summary>
-        /// Each native call has a 32-bit and a 64-bit binding to different libraries; callers must
-        /// pick by CurrentProcessType, since loading the wrong library fails in the process.
+        /// Each storage call has a 32-bit and a 64-bit binding, picked by CurrentProcessType; both go
+        /// to the stand-in report engine's preview storage (stubs/ReportEngine).
         /// </summary>
         static class NativeMethods
         {
-            [DllImport("cmls23.dll", CharSet = CharSet.Unicode, EntryPoint = "LlStgsysStorageOpenW", ExactSpelling = true)]
-            public static extern IntPtr LlStgsysStorageOpen32([MarshalAs(UnmanagedType.LPWStr)] string lpszFilename,
-                [MarshalAs(UnmanagedType.LPWStr)] string pszTempPath, [MarshalAs(UnmanagedType.Bool)] bool bReadOnly, [MarshalAs(UnmanagedType.Bool)] bool bOneJobTranslation);
-            [DllImport("cmls23.dll", EntryPoint = "LlStgsysStorageClose", ExactSpelling = true)]
-            public static extern void LlStgsysStorageClose32(IntPtr hStg);
-            [DllImport("cmls23.dll", CharSet = CharSet.Unicode, EntryPoint = "LlStgsysConvertW", ExactSpelling = true)]
-            public static extern int LlStgsysConvert32(IntPtr hStg,
-                [MarshalAs(UnmanagedType.LPWStr)] string pszDestFilename, [MarshalAs(UnmanagedType.LPWStr)] string pszFormat);
-            [DllImport("cmls23.dll", CharSet = CharSet.Unicode, EntryPoint = "LlStgsysPrintW", ExactSpelling = true)]
-            public static extern int LlStgsysPrint32(IntPtr hStg, [MarshalAs(UnmanagedType.LPWStr)] string pszPrinterName1, [MarshalAs(UnmanagedType.LPWStr)] string pszPrinterName2,
-                int nStartPageIndex, int nEndPageIndex, int nCopies, int nFlags, [MarshalAs(UnmanagedType.LPWStr)] string pszMessage, IntPtr hWndParent);
+            public static IntPtr LlStgsysStorageOpen32(string lpszFilename, string pszTempPath, bool bReadOnly, bool bOneJobTranslation) => PreviewStorage.Open(lpszFilename);
+            public static void LlStgsysStorageClose32(IntPtr hStg) => PreviewStorage.Close(hStg);
+            public static int LlStgsysConvert32(IntPtr hStg, string pszDestFilename, string pszFormat) => PreviewStorage.Convert(hStg, pszDestFilename, pszFormat);
+            public static int LlStgsysPrint32(IntPtr hStg, string pszPrinterName1, string pszPrinterName2,
+                int nStartPageIndex, int nEndPageIndex, int nCopies, int nFlags, string pszMessage, IntPtr hWndParent) => PreviewStorage.Print(hStg, pszPrinterName1, nStartPageIndex, nEndPageIndex, nCopies);
 
             [DllImport("cmls23.dll", CharSet = CharSet.Unicode, EntryPoint = "LsSetDebug", ExactSpelling = true)]
             public static extern int LsSetDebug32(int nEnable);
 
-            [DllImport("cxls23.dll", CharSet = CharSet.Unicode, EntryPoint = "LlStgsysStorageOpenW", ExactSpelling = true)]
-            public static extern IntPtr LlStgsysStorageOpen64([MarshalAs(UnmanagedType.LPWStr)] string lpszFilename,
-                [MarshalAs(UnmanagedType.LPWStr)] string pszTempPath, [MarshalAs(UnmanagedType.Bool)] bool bReadOnly, [MarshalAs(UnmanagedType.Bool)] bool bOneJobTranslation);
-            [DllImport("cxls23.dll", EntryPoint = "LlStgsysStorageClose", ExactSpelling = true)]
-            public static extern void LlStgsysStorageClose64(IntPtr hStg);
-            [DllImport("cxls23.dll", CharSet = CharSet.Unicode, EntryPoint = "LlStgsysConvertW", ExactSpelling = true)]
-            public static extern int LlStgsysConvert64(IntPtr hStg,
-                [MarshalAs(UnmanagedType.LPWStr)] string pszDestFilename, [MarshalAs(UnmanagedType.LPWStr)] string pszFormat);
-            [DllImport("cxls23.dll", CharSet = CharSet.Unicode, EntryPoint = "LlStgsysPrintW", ExactSpelling = true)]
-            public static extern int LlStgsysPrint64(IntPtr hStg, [MarshalAs(UnmanagedType.LPWStr)] string pszPrinterName1, [MarshalAs(UnmanagedType.LPWStr)] string pszPrinterName2,
-                int nStartPageIndex, int nEndPageIndex, int nCopies, int nFlags, [MarshalAs(UnmanagedType.LPWStr)] string pszMessage, IntPtr hWndParent);
+            public static IntPtr LlStgsysStorageOpen64(string lpszFilename, string pszTempPath, bool bReadOnly, bool bOneJobTranslation) => PreviewStorage.Open(lpszFilename);
+            public static void LlStgsysStorageClose64(IntPtr hStg) => PreviewStorage.Close(hStg);
+            public static int LlStgsysConvert64(IntPtr hStg, string pszDestFilename, string pszFormat) => PreviewStorage.Convert(hStg, pszDestFilename, pszFormat);
+            public static int LlStgsysPrint64(IntPtr hStg, string pszPrinterName1, string pszPrinterName2,
+                int nStartPageIndex, int nEndPageIndex, int nCopies, int nFlags, string pszMessage, IntPtr hWndParent) => PreviewStorage.Print(hStg, pszPrinterName1, nStartPageIndex, nEndPageIndex, nCopies);
 
             [DllImport("cxls23.dll", CharSet = CharSet.Unicode, EntryPoint = "LsSetDebug", ExactSpelling = true)]
             public static extern int LsSetDebug64(int nEnable);

@@ -1,5 +1,5 @@
 // Expression evaluation of the stand-in engine: numbers, "strings", identifiers (variables/fields), + - * /,
-// comparisons (= <> < <= > >=), And/Or/Not and parentheses.
+// comparisons (= <> < <= > >=), And/Or/Not, parentheses and calls of the application's functions.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -10,9 +10,16 @@ namespace ReportEngine
 	{
 		private readonly string _text;
 		private readonly IDictionary<string, string> _values;
+		private readonly Func<string, object[], object> _functions;
 		private int _pos;
 
-		public ExpressionEvaluator(string text, IDictionary<string, string> values) { _text = text ?? string.Empty; _values = values; }
+		/// <summary>functions: the application's functions by name (null result: unknown function).</summary>
+		public ExpressionEvaluator(string text, IDictionary<string, string> values, Func<string, object[], object> functions = null)
+		{
+			_text = text ?? string.Empty;
+			_values = values;
+			_functions = functions;
+		}
 
 		/// <summary>Evaluates the whole text; throws FormatException with a message on a syntax error or unknown name.</summary>
 		public object Evaluate()
@@ -118,10 +125,27 @@ namespace ReportEngine
 			while (_pos < _text.Length && (char.IsLetterOrDigit(_text[_pos]) || _text[_pos] == '.' || _text[_pos] == '_' || _text[_pos] == '@')) _pos++;
 			string name = _text.Substring(start, _pos - start);
 			if (name.Length == 0) throw new FormatException("Unexpected '" + c + "'.");
+			if (Take("(")) return Call(name);
 			if (name.Equals("True", StringComparison.OrdinalIgnoreCase)) return true;
 			if (name.Equals("False", StringComparison.OrdinalIgnoreCase)) return false;
 			if (!_values.TryGetValue(name, out string value)) throw new FormatException("Unknown identifier '" + name + "'.");
 			return double.TryParse(value, NumberStyles.Float, CultureInfo.InvariantCulture, out double d) ? d : (object)value;
+		}
+
+		private object Call(string name)
+		{
+			var args = new List<object>();
+			if (!Take(")"))
+				do args.Add(Or()); while (Take(","));
+			else return Result(name, args);
+			if (!Take(")")) throw new FormatException("Missing ')'.");
+			return Result(name, args);
+		}
+
+		private object Result(string name, List<object> args)
+		{
+			object result = _functions?.Invoke(name, args.ToArray()) ?? throw new FormatException("Unknown function '" + name + "'.");
+			return result is bool || result is string ? result : result is IConvertible && !(result is DateTime) ? Convert.ToDouble(result, CultureInfo.InvariantCulture) : (object)result.ToString();
 		}
 
 		private static double ToNumber(object o) => o is double d ? d : o is bool b ? (b ? 1 : 0)

@@ -157,6 +157,7 @@ namespace ReportEngine
 		public int PrintStart(int projectType, string projectFile, int mode)
 		{
 			if (IsPrinting) return ErrAlreadyPrinting;
+			if (_abortPending) { _abortPending = false; return ErrUserAborted; }
 			int result = LoadLayout(projectFile);
 			if (result != Ok) return result;
 			ProjectType = projectType;
@@ -174,6 +175,7 @@ namespace ReportEngine
 			if (string.IsNullOrEmpty(root)) root = !string.IsNullOrEmpty(MasterTable) ? MasterTable : Tables.FirstOrDefault(t => t != StaticTable);
 			if (!string.IsNullOrEmpty(root)) _rootTables.Add(root);
 			IsPrinting = true;
+			_aborted = false;
 			return Ok;
 		}
 
@@ -182,7 +184,7 @@ namespace ReportEngine
 		/// <summary>Prints the page's variables: starts a page (or a new section after a reset). Labels print one record per call.</summary>
 		public int Print()
 		{
-			if (!IsPrinting) return ErrNotYetPrinting;
+			if (!IsPrinting) return _aborted ? ErrUserAborted : ErrNotYetPrinting;
 			bool record = ProjectType != 2;
 			if (_newSection || record)
 				StartSection(record);
@@ -233,7 +235,7 @@ namespace ReportEngine
 		/// <summary>Prints one row of the current fields; -998 when the page is full (the row is kept for the next page).</summary>
 		public int PrintFields()
 		{
-			if (!IsPrinting) return ErrNotYetPrinting;
+			if (!IsPrinting) return _aborted ? ErrUserAborted : ErrNotYetPrinting;
 			if (Current == null || _newSection) StartSection(false);
 			var section = Current;
 			if (section.Columns.Count == 0)
@@ -263,7 +265,7 @@ namespace ReportEngine
 		/// <summary>Ends the current table: -996 when another root table follows, else 0.</summary>
 		public int PrintFieldsEnd()
 		{
-			if (!IsPrinting) return ErrNotYetPrinting;
+			if (!IsPrinting) return _aborted ? ErrUserAborted : ErrNotYetPrinting;
 			if (_tableIndex + 1 < _rootTables.Count)
 			{
 				_tableIndex++;
@@ -277,7 +279,10 @@ namespace ReportEngine
 
 		public int LastPage { get; set; } = int.MaxValue;
 
-		public void Abort() => IsPrinting = false;
+		/// <summary>Stops the print job, or the next one when none runs: its print calls report the user's abort (-99).</summary>
+		public void Abort() { _abortPending = !IsPrinting; _aborted = true; IsPrinting = false; }
+		private bool _aborted, _abortPending;
+		private const int ErrUserAborted = -99;
 
 		/// <summary>Ends the job and writes its output: the export file, a printer job, or the preview file.</summary>
 		public int PrintEnd(string previewFile)
@@ -286,7 +291,7 @@ namespace ReportEngine
 			IsPrinting = false;
 			try
 			{
-				string title = Layout?.Title;
+				string title = Layout?.Texts == null ? Layout?.Title : string.Join(" ", Layout.Texts.Select(Text));
 				if (string.IsNullOrEmpty(title)) title = string.IsNullOrEmpty(ProjectFile) ? "Report" : Path.GetFileNameWithoutExtension(ProjectFile);
 				var writer = new ReportWriter(title, Sections);
 				if ((Mode & ModeExport) != 0)
@@ -307,7 +312,7 @@ namespace ReportEngine
 					LastOutputFile = file;
 				}
 				else
-					LastOutputFile = writer.PrintTo(FixedPrinterName);
+					LastOutputFile = writer.PrintTo(PrinterOf(ProjectFile));
 				return Ok;
 			}
 			catch (IOException)
@@ -344,6 +349,9 @@ namespace ReportEngine
 			return Ok;
 		}
 
+		/// <summary>The application's functions (designer functions) expressions may call, by name.</summary>
+		public Func<string, object[], object> Functions { get; set; }
+
 		/// <summary>Evaluates an expression over the job's variables (and fields when asked).</summary>
 		public object Evaluate(string expression, bool includeFields)
 		{
@@ -351,7 +359,87 @@ namespace ReportEngine
 			foreach (var v in Variables) values[v.Name] = v.Value;
 			if (includeFields)
 				foreach (var f in Fields) values[f.Name] = f.Value;
-			return new ExpressionEvaluator(expression, values).Evaluate();
+			return new ExpressionEvaluator(expression, values, Functions).Evaluate();
+		}
+
+		private string Text(string expression)
+		{
+			try { return Convert.ToString(Evaluate(expression, false)); }
+			catch (FormatException) { return expression; }
+		}
+
+		/// <summary>The project opened for editing through the DOM (LlProjectOpen) and the file it saves to.</summary>
+		public DomNode Project { get; private set; }
+		public string ProjectPath { get; private set; }
+
+		/// <summary>Opens a project: mode's low bits 0 open, 1 create, 2 create new, 3 open or create.</summary>
+		public int ProjectOpen(int projectType, string path, int mode)
+		{
+			int fileMode = mode & 0x0F;
+			bool exists = !string.IsNullOrEmpty(path) && File.Exists(path);
+			if (fileMode == 0 && !exists) return -22;
+			if (fileMode == 2 && exists) return -59;
+			var project = fileMode == 1 || !exists ? DomNode.NewProject(projectType) : DomNode.Load(path);
+			if (project == null) return ErrCfgBadFile;
+			Project = project;
+			ProjectPath = path;
+			return Ok;
+		}
+
+		public int ProjectSave(string path)
+		{
+			if (Project == null) return -26;
+			if (!string.IsNullOrEmpty(path)) ProjectPath = path;
+			if (string.IsNullOrEmpty(ProjectPath)) return ErrParameter;
+			Project.Save(ProjectPath);
+			return Ok;
+		}
+
+		public void ProjectClose() => Project = null;
+
+		/// <summary>The printer a project prints on when none is fixed: kept in its printer file (project file + ".printer").</summary>
+		public static void SetPrinterInPrinterFile(string projectFile, string printerName) => File.WriteAllText(projectFile + ".printer", printerName);
+
+		private string PrinterOf(string projectFile) =>
+			!string.IsNullOrEmpty(FixedPrinterName) || string.IsNullOrEmpty(projectFile) || !File.Exists(projectFile + ".printer")
+				? FixedPrinterName : File.ReadAllText(projectFile + ".printer").Trim();
+
+		/// <summary>Job state flags: 1 data source (not kept: it is the caller's object), 2 structure, 4 fonts (none here), 8 project setup.</summary>
+		public void SaveState(Stream stream, int flags)
+		{
+			var writer = new StreamWriter(stream);
+			if ((flags & 2) != 0)
+			{
+				foreach (var v in Variables) writer.WriteLine(string.Join("\t", "V", v.Name, v.Value, v.Type));
+				foreach (var f in Fields) writer.WriteLine(string.Join("\t", "F", f.Name, f.Value, f.Type));
+				foreach (var t in Tables) writer.WriteLine("T\t" + t);
+				foreach (var r in Relations) writer.WriteLine("R\t" + string.Join("\t", r));
+			}
+			if ((flags & 8) != 0)
+			{
+				foreach (var o in Options) writer.WriteLine("O\t" + o.Key + "\t" + o.Value);
+				foreach (var p in ProjectParameters) writer.WriteLine("P\t" + p.Key + "\t" + p.Value);
+			}
+			writer.Flush();
+		}
+
+		public void RestoreState(Stream stream, int flags)
+		{
+			var reader = new StreamReader(stream);
+			for (string line; (line = reader.ReadLine()) != null;)
+			{
+				var part = line.Split('\t');
+				bool structure = (flags & 2) != 0, setup = (flags & 8) != 0;
+				switch (part[0])
+				{
+					case "V" when structure: DefineVariable(part[1], part[2], int.Parse(part[3])); break;
+					case "F" when structure: DefineField(part[1], part[2], int.Parse(part[3])); break;
+					case "T" when structure: AddTable(part[1]); break;
+					case "R" when structure: Relations.Add(part.Skip(1).ToArray()); break;
+					case "O" when setup: Options[int.Parse(part[1])] = int.Parse(part[2]); break;
+					case "P" when setup: ProjectParameters[part[1]] = part[2]; break;
+				}
+			}
 		}
 
 		public static int ProjectTypeOf(string file)

@@ -15,11 +15,13 @@ namespace ReportEngine
 		/// <summary>Null means all variables / all fields of the current table.</summary>
 		public List<string> Variables;
 		public List<string> Columns;
+		/// <summary>Text objects of a DOM project: expressions printed (evaluated) as the title.</summary>
+		public List<string> Texts;
 
 		public static ReportLayout Load(string path)
 		{
 			var lines = File.ReadAllLines(path);
-			if (lines.Length == 0 || lines[0].Trim() != Header) return null;
+			if (lines.Length == 0 || lines[0].Trim() != Header) return FromProject(DomNode.Load(path));
 			var layout = new ReportLayout();
 			foreach (var line in lines.Skip(1))
 			{
@@ -33,6 +35,27 @@ namespace ReportEngine
 					case "Table": layout.Table = value; break;
 					case "Variables": layout.Variables = Split(value); break;
 					case "Columns": layout.Columns = Split(value); break;
+				}
+			}
+			return layout;
+		}
+
+		/// <summary>A DOM project as layout: its text objects' paragraphs, its table's id and data line fields.</summary>
+		public static ReportLayout FromProject(DomNode project)
+		{
+			if (project == null) return null;
+			var layout = new ReportLayout { Texts = new List<string>() };
+			int.TryParse(project.Get("ProjectType"), out layout.ProjectType);
+			foreach (var obj in project.Object("Objects").Items)
+			{
+				if (obj.Type == "Text")
+					layout.Texts.AddRange(obj.Object("Paragraphs").Items.Select(p => p.Get("Contents")).Where(c => !string.IsNullOrEmpty(c)));
+				foreach (var table in obj.Object("SubItems").Items.Where(i => i.Type == "Table"))
+				{
+					layout.Table = layout.Table ?? table.Get("TableId");
+					layout.Columns = layout.Columns ?? new List<string>();
+					foreach (var line in table.Object("Lines").Object("Data").Items)
+						layout.Columns.AddRange(line.Object("Fields").Items.Select(f => f.Get("Contents")).Where(c => !string.IsNullOrEmpty(c)));
 				}
 			}
 			return layout;

@@ -1,5 +1,5 @@
 // Writes the stand-in engine's printed sections as real files: PDF (a minimal PDF written here), text, HTML, CSV,
-// XML; and prints them through System.Drawing.Printing, or into a folder when the machine has no printer.
+// XML, a picture or SVG of the first page; and prints them through System.Drawing.Printing, or into a folder when the machine has no printer.
 using System;
 using System.Collections.Generic;
 using System.Drawing;
@@ -32,6 +32,9 @@ namespace ReportEngine
 		private readonly List<ReportSection> _sections;
 
 		public ReportWriter(string title, List<ReportSection> sections) { _title = title; _sections = sections; }
+		/// <summary>A writer over pages already laid out (a preview file's): PDF, text and printing only.</summary>
+		public ReportWriter(string title, List<List<string>> pages) { _title = title; _pages = pages; }
+		private readonly List<List<string>> _pages;
 
 		public bool Write(string target, string path)
 		{
@@ -45,13 +48,34 @@ namespace ReportEngine
 				case "CSV": case "XLS": File.WriteAllText(path, Csv(), Encoding.UTF8); return true;
 				case "XML": File.WriteAllText(path, Xml(), Encoding.UTF8); return true;
 				case "PRV": File.WriteAllText(path, PreviewHeader + "\n" + string.Join("\f\n", Pages().Select(p => string.Join("\n", p))), Encoding.UTF8); return true;
+				case "PICTURE_PNG": case "PICTURE_JPEG": case "SVG": return Picture(target.ToUpperInvariant(), path);
 				default: return false;
 			}
+		}
+
+		/// <summary>The first page as a preview page draws it: a PNG or JPEG picture, or an SVG with its text lines.</summary>
+		private bool Picture(string target, string path)
+		{
+			if (target == "SVG")
+			{
+				var lines = Pages().FirstOrDefault() ?? new List<string>();
+				File.WriteAllText(path, $"<svg xmlns=\"http://www.w3.org/2000/svg\" width=\"{PreviewStorage.PageWidth}\" height=\"{PreviewStorage.PageHeight}\">" +
+					"<rect width=\"100%\" height=\"100%\" fill=\"white\"/>" + string.Concat(lines.Select((l, i) =>
+					$"<text x=\"60\" y=\"{72 + 14 * i}\" font-family=\"monospace\" font-size=\"12.5\" xml:space=\"preserve\">{WebUtility.HtmlEncode(l)}</text>")) + "</svg>", Encoding.UTF8);
+				return true;
+			}
+			string preview = Path.GetTempFileName();
+			Write("PRV", preview);
+			var handle = PreviewStorage.Open(preview);
+			PreviewStorage.DeleteOnClose(handle);
+			try { return PreviewStorage.Convert(handle, path, target) == ReportJob.Ok; }
+			finally { PreviewStorage.Close(handle); }
 		}
 
 		/// <summary>Text lines of each page: title and variables on a section's first page, then the column header and rows.</summary>
 		public List<List<string>> Pages()
 		{
+			if (_pages != null) return _pages;
 			var pages = new List<List<string>>();
 			foreach (var section in _sections)
 			{

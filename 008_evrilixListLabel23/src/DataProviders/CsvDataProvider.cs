@@ -214,4 +214,101 @@ namespace evrilix.ListLabel23.DataProviders
 
     #endregion
 
+    #region Provider class
+
+    /// <summary>
+    /// One table read from CSV data: the header line (or numbered columns) gives the column names, every further
+    /// line a row of text values. The data is read once and kept, so Count and Rows can both go over it.
+    /// </summary>
+    public sealed class CsvDataProvider : IDataProvider
+    {
+        private readonly Stream _stream;
+        private readonly bool _firstRowContainsColumnNames;
+        private readonly char _separator;
+        private readonly int _skipLines;
+        private byte[] _data;
+        private List<string> _columnNames;
+
+        public CsvDataProvider(Stream stream, bool firstRowContainsColumnNames, string tableName, char separator, int skipLines, bool supportsCount)
+        {
+            _stream = stream;
+            _firstRowContainsColumnNames = firstRowContainsColumnNames;
+            TableName = tableName;
+            _separator = separator;
+            _skipLines = skipLines;
+            SupportsCount = supportsCount;
+        }
+
+        public string TableName { get; private set; }
+        public bool SupportsCount { get; private set; }
+        public System.Text.Encoding ContentEncoding { get; set; } = System.Text.Encoding.Default;
+
+        internal List<string> ColumnNames
+        {
+            get
+            {
+                if (_columnNames == null)
+                {
+                    StreamReader reader = GetReader();
+                    string header = reader.ReadLine() ?? string.Empty;
+                    _columnNames = CustomizeSplit(header);
+                    if (!_firstRowContainsColumnNames)
+                        for (int i = 0; i < _columnNames.Count; i++)
+                            _columnNames[i] = "Column" + (i + 1);
+                }
+                return _columnNames;
+            }
+        }
+
+        private StreamReader GetReader()
+        {
+            if (_data == null)
+            {
+                var buffer = new MemoryStream();
+                _stream.CopyTo(buffer);
+                _stream.Dispose();
+                _data = buffer.ToArray();
+            }
+            var reader = new StreamReader(new MemoryStream(_data), ContentEncoding, true);
+            for (int i = 0; i < _skipLines; i++)
+                reader.ReadLine();
+            return reader;
+        }
+
+        /// <summary>A reader on the first data line (after the skipped lines and the header line).</summary>
+        internal StreamReader GetStreamReaderOnDataPosition()
+        {
+            var unused = ColumnNames;
+            StreamReader reader = GetReader();
+            if (_firstRowContainsColumnNames)
+                reader.ReadLine();
+            return reader;
+        }
+
+        /// <summary>Splits a line at the separator; values in double quotes may hold the separator and doubled quotes.</summary>
+        internal List<string> CustomizeSplit(string line)
+        {
+            var values = new List<string>();
+            var value = new System.Text.StringBuilder();
+            bool quoted = false;
+            for (int i = 0; i < line.Length; i++)
+            {
+                char c = line[i];
+                if (c == '"' && quoted && i + 1 < line.Length && line[i + 1] == '"') { value.Append('"'); i++; }
+                else if (c == '"') quoted = !quoted;
+                else if (c == _separator && !quoted) { values.Add(value.ToString()); value.Clear(); }
+                else value.Append(c);
+            }
+            values.Add(value.ToString());
+            return values;
+        }
+
+        bool IDataProvider.SupportsAnyBaseTable => false;
+        ReadOnlyCollection<ITable> IDataProvider.Tables => new List<ITable> { new CsvTable(this) }.AsReadOnly();
+        ReadOnlyCollection<ITableRelation> IDataProvider.Relations => new List<ITableRelation>().AsReadOnly();
+        ITable IDataProvider.GetTable(string tableName) => string.Equals(tableName, TableName, StringComparison.OrdinalIgnoreCase) ? new CsvTable(this) : null;
+        ITableRelation IDataProvider.GetRelation(string relationName) => null;
+    }
+
+    #endregion
 }

@@ -1,4 +1,4 @@
-// Providers that GetDataProvider() creates for commands, connections, XML and object collections: each loads
+// Providers that GetDataProvider() creates for commands, connections and object collections: each loads
 // its source into ADO.NET tables and serves them through the part's DataView providers.
 using System;
 using System.Collections;
@@ -10,10 +10,7 @@ using System.Data.Common;
 using System.Data.Odbc;
 using System.Data.OleDb;
 using System.Data.SqlClient;
-using System.IO;
 using System.Linq;
-using System.Xml;
-using System.Xml.XPath;
 
 namespace evrilix.ListLabel23.DataProviders
 {
@@ -37,6 +34,9 @@ namespace evrilix.ListLabel23.DataProviders
 	public class DbCommandSetDataProvider : DataSetBackedDataProvider
 	{
 		private readonly List<KeyValuePair<string, IDbCommand>> _commands = new List<KeyValuePair<string, IDbCommand>>();
+
+		/// <summary>Reuses the column objects of the first row for the following ones.</summary>
+		public bool ColumnCaching { get; set; } = true;
 
 		public void AddCommand(IDbCommand command, string tableName) => _commands.Add(new KeyValuePair<string, IDbCommand>(tableName, command));
 
@@ -127,21 +127,6 @@ namespace evrilix.ListLabel23.DataProviders
 			var connection = DbProviderFactories.GetFactory("Oracle.ManagedDataAccess.Client").CreateConnection();
 			connection.ConnectionString = connectionString;
 			return connection;
-		}
-	}
-
-	/// <summary>An XML document read as a DataSet: elements become tables, nested ones related to their parents.</summary>
-	public sealed class XmlDataProvider : DataSetBackedDataProvider
-	{
-		private readonly IXPathNavigable _document;
-		public XmlDataProvider(IXPathNavigable document) { _document = document; }
-
-		protected override DataSet Load()
-		{
-			var set = new DataSet();
-			using (var reader = new StringReader(_document.CreateNavigator().OuterXml))
-				set.ReadXml(reader, XmlReadMode.InferSchema);
-			return set;
 		}
 	}
 

@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.Net;
+using LitJson;
 
 namespace evrilix.ListLabel23.DataProviders
 {

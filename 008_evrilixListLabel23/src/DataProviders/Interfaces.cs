@@ -1069,6 +1069,10 @@ namespace evrilix.ListLabel23.DataProviders
         /// Use in printer
         /// </summary>
 		Print = 0x2,
+		/// <summary>
+		/// Fetched when the engine queries it
+		/// </summary>
+		GetOnLLQuery = 0x4,
 	}
 
 	/// <summary>

@@ -1,5 +1,4 @@
 using evrilix.ListLabel23.Dom;
-using static evrilix.ListLabel23.Helper;
 
 namespace evrilix.ListLabel23.Dom
 {

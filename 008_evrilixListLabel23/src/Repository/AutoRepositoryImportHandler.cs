@@ -319,7 +319,7 @@ namespace evrilix.ListLabel23.Repository
 
                 string itemType = RepositoryItemType.FromLlProject(llProject).Value;
 
-                string llRepoId = _importContext.RepositoryImportUtil.SetItemFromFile(_importContext.RootListLabelInstance, destinationFile, itemType, predefinedRepositoryId);
+                string llRepoId = _importContext.RepositoryImportUtil.SetItemFromFile(_importContext.RootListLabelInstance, destinationFile, itemType, predefinedRepositoryId, null);
 
                 _importContext.Log.Debug(LogCategory.Net,
                     "[AutoRepositoryImportHandler] Finished repository import of sub project '{0}', Repository ID is '{1}'.", sourceFilePath, llRepoId);

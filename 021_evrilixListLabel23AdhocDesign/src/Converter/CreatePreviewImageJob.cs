@@ -31,7 +31,7 @@ namespace evrilix.ListLabel23.AdhocDesign.Converter
             {
                 // Sets the default printer in the printer file before exporting.
                 ll.Core.LlSetPrinterInPrinterFile(_llProjectType, LlProjectFile, ProjectConverterUtils.DefaultPrinterName);
-                var exportConfig = new Export.ExportConfiguration(_options.FileFormat, OutputFile, LlProjectFile);
+                var exportConfig = new ExportConfiguration(_options.FileFormat, OutputFile, LlProjectFile);
                 // Forces the preview to render at 200 dpi.
                 exportConfig.ExportOptions.Add(LlExportOption.ExportOptionForcedDpi, "200");
                 exportConfig.ProjectType = _llProjectType;

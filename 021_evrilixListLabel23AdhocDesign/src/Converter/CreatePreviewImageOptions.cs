@@ -2,7 +2,6 @@ namespace evrilix.ListLabel23.AdhocDesign.Converter
 {
     using System;
     using System.ComponentModel;
-    using Export;
 
     [Browsable(false)]
     [EditorBrowsable(EditorBrowsableState.Never)]

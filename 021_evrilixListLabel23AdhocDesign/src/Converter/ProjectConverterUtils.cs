@@ -110,7 +110,7 @@ namespace evrilix.ListLabel23.AdhocDesign.Converter
         /// <summary>
         /// This is an internal method not intended to be used by any user code. It can be modified or removed at any time without prior notice. 
         /// </summary>
-        public ObjectText CreateText(CollectionObjectBases parent, string text, bool onlyOnFirstPage)
+        public ObjectText CreateText(CollectionObjectBases parent, string text, bool onlyOnFirstPage = false)
         {
             ObjectText objectText = new ObjectText(parent);
             if (onlyOnFirstPage)

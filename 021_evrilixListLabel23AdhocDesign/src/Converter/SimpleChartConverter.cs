@@ -431,6 +431,23 @@ namespace evrilix.ListLabel23.AdhocDesign.Converter
             return result;
         }
 
+        private ObjectChart RenderFunnelChart(FunnelChartDefinition chartDef, CollectionObjectBases objectList)
+        {
+            // A funnel is a side view of a pie, so its axes are set like the pie's.
+            var result = CreateChart(chartDef, objectList, out var chartType);
+            var engine = (PropertyChartEngineFunnelBase)result.Definition.ChartEngine;
+            engine.UseLightEffect = chartDef.UseLightEffect.ToString();
+            engine.XAxis.Value = ApplyGrouping(chartDef.AxisX.GroupingFunction, chartDef.AxisX.Content, false);
+            engine.XAxis.CoordinateLabelPie.Contents = ApplyGrouping(chartDef.AxisX.GroupingFunction, chartDef.AxisX.Content, true);
+
+            engine.YAxis.Value = ApplyAggregate(chartDef.AxisY.AggregateFunction, chartDef.AxisY.Content);
+            engine.YAxis.CoordinateLabelOnObject.Placement = "1";
+            engine.YAxis.CoordinateLabelOnObject.Contents = chartDef.SegmentLabelPercent ? "Str$(LL.ChartObject.ArcPerc,0,0) + \" %\"" : "LL.ChartObject.ArcValue";
+            engine.YAxis.ExplosionPercentage = chartDef.ExplosionDistance.ToString();
+
+            return result;
+        }
+
         private ObjectChart RenderTreeMapChart(ChartProjectLayout layout, TreeMapChartDefinition chartDef, CollectionObjectBases objectList)
         {
             void ApplyMaxEntryCount(PropertyMaxEntryCount prop)

@@ -388,8 +388,8 @@ namespace evrilix.ListLabel23.AdhocDesign.Converter
                 }
 
                 valueField.Width = captionField.Width = _utils.PercentToAbs(dataColumn.Width, maxTableWidth);
-                _design.ApplyFontStyle(isGroupFooter ? StyleTypes.TableFooterGroup : StyleTypes.TableFooter, valueField.Font);
-                _design.ApplyFontStyle(isGroupFooter ? StyleTypes.TableFooterGroup : StyleTypes.TableFooter, captionField.Font);
+                _design.ApplyFontStyle(isGroupFooter ? StyleTypes.TableGroupFooter : StyleTypes.TableFooter, valueField.Font);
+                _design.ApplyFontStyle(isGroupFooter ? StyleTypes.TableGroupFooter : StyleTypes.TableFooter, captionField.Font);
 
                 valueField.AlignmentHorizontal.Alignment = _utils.GetLlAlignment(dataColumn.Alignment);
 

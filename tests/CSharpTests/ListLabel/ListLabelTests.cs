@@ -127,6 +127,51 @@ namespace ListLabel
         }
 
         [Fact]
+        public void PreviewControlShowsExportedPreviewPages()
+        {
+            using var ll = new ListLabel();
+            ll.SetDataBinding(Scans(), "Scans");
+            string preview = Path.Combine(_dir, "scans.ll");
+            ll.Export(new ExportConfiguration(LlExportTarget.Preview, preview, Path.Combine(_dir, "report.lst")) { ShowResult = false });
+            using var form = new Form { Width = 400, Height = 500 };
+            using var control = new ListLabelPreviewControl { Dock = DockStyle.Fill };
+            form.Controls.Add(control);
+            form.Show();
+            control.FileName = preview;
+            Assert.Equal(1, control.PageCount);
+            Assert.Equal(preview, control.FileName);
+            using var shot = new System.Drawing.Bitmap(control.Width, control.Height);
+            control.DrawToBitmap(shot, new System.Drawing.Rectangle(0, 0, shot.Width, shot.Height));
+            Assert.Equal(System.Drawing.Color.White.ToArgb(), shot.GetPixel(2, 2).ToArgb());
+        }
+
+        [Fact]
+        public void MailJobSendsExportedFileOverSmtp()
+        {
+            string txt = Path.Combine(_dir, "scans.txt");
+            File.WriteAllText(txt, "4711-A");
+            using var sink = new TestSupport.SmtpSink(2525);
+            using var mail = new MailJob { From = "lager@example.org", To = "chef@example.org", Subject = "Scan-Export", Body = "Anbei." };
+            mail.AdditionalOptions["SMTP.ServerAddress"] = "127.0.0.1";
+            mail.AdditionalOptions["SMTP.ServerPort"] = "2525";
+            mail.AttachmentList.Add(txt);
+            mail.Send();
+            Assert.True(sink.WaitFor(1));
+            Assert.Contains("Subject: Scan-Export", sink.Messages[0]);
+            Assert.Contains("scans.txt", sink.Messages[0]);
+        }
+
+        [Fact]
+        public void ExpressionCallsDesignerFunction()
+        {
+            using var ll = new ListLabel();
+            var function = new DesignerFunction { FunctionName = "Doppelt", ResultType = LlParamType.Double };
+            function.EvaluateFunction += (s, e) => e.ResultValue = Convert.ToDouble(e.Parameter1) * 2;
+            ll.DesignerFunctions.Add(function);
+            Assert.Equal(8.0, ll.EvaluateExpression("Doppelt(3) + 2", false));
+        }
+
+        [Fact]
         public void EngineErrorCodeBecomesMappedException()
         {
             using var ll = new ListLabel();

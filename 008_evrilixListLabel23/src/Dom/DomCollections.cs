@@ -1,0 +1,599 @@
+// Collections of the project DOM, written from their callers: each mirrors the items of its native DOM object
+// (InitializeList), gives typed indexed access and enumeration, and creates new items through NewItem/Insert.
+using System;
+using System.CodeDom;
+using System.Collections;
+
+namespace evrilix.ListLabel23.Dom
+{
+	/// <summary>
+	/// Base of the DOM collections: the wrapped DOM object and the list of item wrappers in native order.
+	/// </summary>
+	public abstract class DomCollectionBase : CollectionBase
+	{
+		internal DomCollectionBase(DomItem item)
+		{
+			DomItem = item;
+		}
+
+		internal DomItem DomItem { get; }
+
+		internal abstract void InitializeList();
+
+		internal void Insert(int index, DomItem item) => InnerList.Insert(Math.Min(index, InnerList.Count), item);
+
+		internal DomItem NewItem(int index, string objectName) => DomItem.CreateSubobject(index, objectName);
+
+		public DomItem this[int index] => (DomItem)List[index];
+
+		internal virtual void GenerateCode(CodeMemberMethod method, string prefix, ref Hashtable objectNames)
+		{
+			for (int index = 0; index < Count; index++)
+				this[index].GenerateCode(method, prefix + "[" + index + "]", objectNames);
+		}
+
+		/// <summary>Creates the source's items anew in this collection, then copies their properties.</summary>
+		public virtual void CopyFrom(DomCollectionBase source)
+		{
+			for (int index = Count; index < source.Count; index++)
+				NewItem(index, source[index].InternalObjectType);
+			InitializeList();
+			for (int index = 0; index < source.Count; index++)
+				this[index].CopyFrom(source[index]);
+		}
+	}
+
+	public class CollectionBackgroundShapesItems : DomCollectionBase
+	{
+		internal CollectionBackgroundShapesItems(DomItem item) : base(item) { }
+
+		internal override void InitializeList()
+		{
+			Clear();
+			int count = DomItem.ItemCount;
+			for (int index = 0; index < count; index++)
+				Insert(index, new PropertyBackgroundShapesItem(DomItem[index]));
+		}
+
+		public new PropertyBackgroundShapesItem this[int index] => (PropertyBackgroundShapesItem)List[index];
+
+		public new CollectionEnumerator<PropertyBackgroundShapesItem> GetEnumerator() => new CollectionEnumerator<PropertyBackgroundShapesItem>(this);
+	}
+
+	public class CollectionForegroundShapesItems : DomCollectionBase
+	{
+		internal CollectionForegroundShapesItems(DomItem item) : base(item) { }
+
+		internal override void InitializeList()
+		{
+			Clear();
+			int count = DomItem.ItemCount;
+			for (int index = 0; index < count; index++)
+				Insert(index, new PropertyForegroundShapesItem(DomItem[index]));
+		}
+
+		public new PropertyForegroundShapesItem this[int index] => (PropertyForegroundShapesItem)List[index];
+
+		public new CollectionEnumerator<PropertyForegroundShapesItem> GetEnumerator() => new CollectionEnumerator<PropertyForegroundShapesItem>(this);
+	}
+
+	public class CollectionChartConditionalColors : DomCollectionBase
+	{
+		internal CollectionChartConditionalColors(DomItem item) : base(item) { }
+
+		internal override void InitializeList()
+		{
+			Clear();
+			int count = DomItem.ItemCount;
+			for (int index = 0; index < count; index++)
+				Insert(index, new PropertyChartConditionalColor(DomItem[index]));
+		}
+
+		public new PropertyChartConditionalColor this[int index] => (PropertyChartConditionalColor)List[index];
+
+		public new CollectionEnumerator<PropertyChartConditionalColor> GetEnumerator() => new CollectionEnumerator<PropertyChartConditionalColor>(this);
+	}
+
+	public class CollectionChartRows : DomCollectionBase
+	{
+		internal CollectionChartRows(DomItem item) : base(item) { }
+
+		internal override void InitializeList()
+		{
+			Clear();
+			int count = DomItem.ItemCount;
+			for (int index = 0; index < count; index++)
+				Insert(index, new ChartRow(DomItem[index]));
+		}
+
+		public new ChartRow this[int index] => (ChartRow)List[index];
+
+		public new CollectionEnumerator<ChartRow> GetEnumerator() => new CollectionEnumerator<ChartRow>(this);
+	}
+
+	public class CollectionCrosstabCellGroupLabels : DomCollectionBase
+	{
+		internal CollectionCrosstabCellGroupLabels(DomItem item) : base(item) { }
+
+		internal override void InitializeList()
+		{
+			Clear();
+			int count = DomItem.ItemCount;
+			for (int index = 0; index < count; index++)
+				Insert(index, new CrosstabCellGroupLabel(DomItem[index]));
+		}
+
+		public new CrosstabCellGroupLabel this[int index] => (CrosstabCellGroupLabel)List[index];
+
+		public new CollectionEnumerator<CrosstabCellGroupLabel> GetEnumerator() => new CollectionEnumerator<CrosstabCellGroupLabel>(this);
+	}
+
+	public class CollectionCrosstabCellSumLabels : DomCollectionBase
+	{
+		internal CollectionCrosstabCellSumLabels(DomItem item) : base(item) { }
+
+		internal override void InitializeList()
+		{
+			Clear();
+			int count = DomItem.ItemCount;
+			for (int index = 0; index < count; index++)
+				Insert(index, new CrosstabCellSumLabel(DomItem[index]));
+		}
+
+		public new CrosstabCellSumLabel this[int index] => (CrosstabCellSumLabel)List[index];
+
+		public new CollectionEnumerator<CrosstabCellSumLabel> GetEnumerator() => new CollectionEnumerator<CrosstabCellSumLabel>(this);
+	}
+
+	public class CollectionParagraphs : DomCollectionBase
+	{
+		internal CollectionParagraphs(DomItem item) : base(item) { }
+
+		internal override void InitializeList()
+		{
+			Clear();
+			int count = DomItem.ItemCount;
+			for (int index = 0; index < count; index++)
+				Insert(index, new Paragraph(DomItem[index]));
+		}
+
+		public new Paragraph this[int index] => (Paragraph)List[index];
+
+		public new CollectionEnumerator<Paragraph> GetEnumerator() => new CollectionEnumerator<Paragraph>(this);
+	}
+
+	public class CollectionPropertyShapeAxis : DomCollectionBase
+	{
+		internal CollectionPropertyShapeAxis(DomItem item) : base(item) { }
+
+		internal override void InitializeList()
+		{
+			Clear();
+			int count = DomItem.ItemCount;
+			for (int index = 0; index < count; index++)
+				Insert(index, new PropertyShapeYAxis(DomItem[index]));
+		}
+
+		public new PropertyShapeYAxis this[int index] => (PropertyShapeYAxis)List[index];
+
+		public new CollectionEnumerator<PropertyShapeYAxis> GetEnumerator() => new CollectionEnumerator<PropertyShapeYAxis>(this);
+	}
+
+	public class CollectionRegions : DomCollectionBase
+	{
+		internal CollectionRegions(DomItem item) : base(item) { }
+
+		internal override void InitializeList()
+		{
+			Clear();
+			int count = DomItem.ItemCount;
+			for (int index = 0; index < count; index++)
+				Insert(index, new Region(DomItem[index]));
+		}
+
+		public new Region this[int index] => (Region)List[index];
+
+		public new CollectionEnumerator<Region> GetEnumerator() => new CollectionEnumerator<Region>(this);
+	}
+
+	public class CollectionReportParameters : DomCollectionBase
+	{
+		internal CollectionReportParameters(DomItem item) : base(item) { }
+
+		internal override void InitializeList()
+		{
+			Clear();
+			int count = DomItem.ItemCount;
+			for (int index = 0; index < count; index++)
+				Insert(index, new ReportParameter(DomItem[index]));
+		}
+
+		public new ReportParameter this[int index] => (ReportParameter)List[index];
+
+		public new CollectionEnumerator<ReportParameter> GetEnumerator() => new CollectionEnumerator<ReportParameter>(this);
+	}
+
+	public class CollectionReportParametersFromTemplates : DomCollectionBase
+	{
+		internal CollectionReportParametersFromTemplates(DomItem item) : base(item) { }
+
+		internal override void InitializeList()
+		{
+			Clear();
+			int count = DomItem.ItemCount;
+			for (int index = 0; index < count; index++)
+				Insert(index, new ReportParameter(DomItem[index]));
+		}
+
+		public new ReportParameter this[int index] => (ReportParameter)List[index];
+
+		public new CollectionEnumerator<ReportParameter> GetEnumerator() => new CollectionEnumerator<ReportParameter>(this);
+	}
+
+	public class CollectionRulerGuides : DomCollectionBase
+	{
+		internal CollectionRulerGuides(DomItem item) : base(item) { }
+
+		internal override void InitializeList()
+		{
+			Clear();
+			int count = DomItem.ItemCount;
+			for (int index = 0; index < count; index++)
+				Insert(index, new RulerGuide(DomItem[index]));
+		}
+
+		public new RulerGuide this[int index] => (RulerGuide)List[index];
+
+		public new CollectionEnumerator<RulerGuide> GetEnumerator() => new CollectionEnumerator<RulerGuide>(this);
+	}
+
+	public class CollectionSignalItems : DomCollectionBase
+	{
+		internal CollectionSignalItems(DomItem item) : base(item) { }
+
+		internal override void InitializeList()
+		{
+			Clear();
+			int count = DomItem.ItemCount;
+			for (int index = 0; index < count; index++)
+				Insert(index, new SignalItem(DomItem[index]));
+		}
+
+		public new SignalItem this[int index] => (SignalItem)List[index];
+
+		public new CollectionEnumerator<SignalItem> GetEnumerator() => new CollectionEnumerator<SignalItem>(this);
+	}
+
+	public class CollectionSumVariables : DomCollectionBase
+	{
+		internal CollectionSumVariables(DomItem item) : base(item) { }
+
+		internal override void InitializeList()
+		{
+			Clear();
+			int count = DomItem.ItemCount;
+			for (int index = 0; index < count; index++)
+				Insert(index, new SumVariable(DomItem[index]));
+		}
+
+		public new SumVariable this[int index] => (SumVariable)List[index];
+
+		public new CollectionEnumerator<SumVariable> GetEnumerator() => new CollectionEnumerator<SumVariable>(this);
+	}
+
+	public class CollectionTextItems : DomCollectionBase
+	{
+		internal CollectionTextItems(DomItem item) : base(item) { }
+
+		internal override void InitializeList()
+		{
+			Clear();
+			int count = DomItem.ItemCount;
+			for (int index = 0; index < count; index++)
+				Insert(index, new TextItem(DomItem[index]));
+		}
+
+		public new TextItem this[int index] => (TextItem)List[index];
+
+		public new CollectionEnumerator<TextItem> GetEnumerator() => new CollectionEnumerator<TextItem>(this);
+	}
+
+	public class CollectionUserVariables : DomCollectionBase
+	{
+		internal CollectionUserVariables(DomItem item) : base(item) { }
+
+		internal override void InitializeList()
+		{
+			Clear();
+			int count = DomItem.ItemCount;
+			for (int index = 0; index < count; index++)
+				Insert(index, new UserVariable(DomItem[index]));
+		}
+
+		public new UserVariable this[int index] => (UserVariable)List[index];
+
+		public new CollectionEnumerator<UserVariable> GetEnumerator() => new CollectionEnumerator<UserVariable>(this);
+	}
+
+	public class CollectionTableLinesHeader : DomCollectionBase
+	{
+		internal CollectionTableLinesHeader(DomItem item) : base(item) { }
+
+		internal override void InitializeList()
+		{
+			Clear();
+			int count = DomItem.ItemCount;
+			for (int index = 0; index < count; index++)
+				Insert(index, new TableLineHeader(DomItem[index]));
+		}
+
+		public new TableLineHeader this[int index] => (TableLineHeader)List[index];
+
+		public new CollectionEnumerator<TableLineHeader> GetEnumerator() => new CollectionEnumerator<TableLineHeader>(this);
+	}
+
+	public class CollectionTableLinesData : DomCollectionBase
+	{
+		internal CollectionTableLinesData(DomItem item) : base(item) { }
+
+		internal override void InitializeList()
+		{
+			Clear();
+			int count = DomItem.ItemCount;
+			for (int index = 0; index < count; index++)
+				Insert(index, new TableLineData(DomItem[index]));
+		}
+
+		public new TableLineData this[int index] => (TableLineData)List[index];
+
+		public new CollectionEnumerator<TableLineData> GetEnumerator() => new CollectionEnumerator<TableLineData>(this);
+	}
+
+	public class CollectionTableLinesFooter : DomCollectionBase
+	{
+		internal CollectionTableLinesFooter(DomItem item) : base(item) { }
+
+		internal override void InitializeList()
+		{
+			Clear();
+			int count = DomItem.ItemCount;
+			for (int index = 0; index < count; index++)
+				Insert(index, new TableLineFooter(DomItem[index]));
+		}
+
+		public new TableLineFooter this[int index] => (TableLineFooter)List[index];
+
+		public new CollectionEnumerator<TableLineFooter> GetEnumerator() => new CollectionEnumerator<TableLineFooter>(this);
+	}
+
+	public class CollectionTableLinesGroupHeader : DomCollectionBase
+	{
+		internal CollectionTableLinesGroupHeader(DomItem item) : base(item) { }
+
+		internal override void InitializeList()
+		{
+			Clear();
+			int count = DomItem.ItemCount;
+			for (int index = 0; index < count; index++)
+				Insert(index, new TableLineGroupHeader(DomItem[index]));
+		}
+
+		public new TableLineGroupHeader this[int index] => (TableLineGroupHeader)List[index];
+
+		public new CollectionEnumerator<TableLineGroupHeader> GetEnumerator() => new CollectionEnumerator<TableLineGroupHeader>(this);
+	}
+
+	public class CollectionTableLinesGroupFooter : DomCollectionBase
+	{
+		internal CollectionTableLinesGroupFooter(DomItem item) : base(item) { }
+
+		internal override void InitializeList()
+		{
+			Clear();
+			int count = DomItem.ItemCount;
+			for (int index = 0; index < count; index++)
+				Insert(index, new TableLineGroupFooter(DomItem[index]));
+		}
+
+		public new TableLineGroupFooter this[int index] => (TableLineGroupFooter)List[index];
+
+		public new CollectionEnumerator<TableLineGroupFooter> GetEnumerator() => new CollectionEnumerator<TableLineGroupFooter>(this);
+	}
+
+	public class CollectionDrillDownLinks : DomCollectionBase
+	{
+		internal CollectionDrillDownLinks(DomItem item) : base(item) { }
+
+		internal override void InitializeList()
+		{
+			Clear();
+			int count = DomItem.ItemCount;
+			for (int index = 0; index < count; index++)
+				Insert(index, DomItem[index]);
+		}
+	}
+
+	public class CollectionFormulas : DomCollectionBase
+	{
+		internal CollectionFormulas(DomItem item) : base(item) { }
+
+		internal override void InitializeList()
+		{
+			Clear();
+			int count = DomItem.ItemCount;
+			for (int index = 0; index < count; index++)
+				Insert(index, DomItem[index]);
+		}
+	}
+
+	public class CollectionLayers : DomCollectionBase
+	{
+		internal CollectionLayers(DomItem item) : base(item) { }
+
+		internal override void InitializeList()
+		{
+			Clear();
+			int count = DomItem.ItemCount;
+			for (int index = 0; index < count; index++)
+				Insert(index, DomItem[index]);
+		}
+	}
+
+	public class CollectionTemplates : DomCollectionBase
+	{
+		internal CollectionTemplates(DomItem item) : base(item) { }
+
+		internal override void InitializeList()
+		{
+			Clear();
+			int count = DomItem.ItemCount;
+			for (int index = 0; index < count; index++)
+				Insert(index, DomItem[index]);
+		}
+	}
+
+	public class CollectionObjectBases : DomCollectionBase
+	{
+		internal CollectionObjectBases(DomItem item) : base(item) { }
+
+		/// <summary>Wraps each native object in the class of its engine type name ("_Type").</summary>
+		internal override void InitializeList()
+		{
+			Clear();
+			int count = DomItem.ItemCount;
+			for (int index = 0; index < count; index++)
+			{
+				DomItem item = DomItem[index];
+				string type = item.GetProperty("_Type");
+				ObjectBase obj;
+				switch (type)
+				{
+					case "Text": obj = new ObjectText(item); break;
+					case "Barcode": obj = new ObjectBarcode(item); break;
+					case "Drawing": obj = new ObjectDrawing(item); break;
+					case "Ellipse": obj = new ObjectEllipse(item); break;
+					case "Line": obj = new ObjectLine(item); break;
+					case "Rectangle": obj = new ObjectRectangle(item); break;
+					case "RTFText": obj = new ObjectRtf(item); break;
+					case "Input": obj = new ObjectInputEdit(item); break;
+					case "ReportContainer": obj = new ObjectReportContainer(item); break;
+					case "Template": obj = new ObjectTemplate(item); break;
+					case "PDF": obj = new ObjectPdf(item); break;
+					case "Gauge": obj = new ObjectGauge(item); break;
+					case "DataGraphic": obj = new ObjectDataGraphic(item); break;
+					case "LLX:LLChart": obj = new ObjectChart(item); break;
+					case "LLX:LLCheckbox": obj = new ObjectCheckbox(item); break;
+					case "LLX:LLCrosstab": obj = new ObjectCrosstab(item); break;
+					case "LLX:LlHTMLObject": obj = new ObjectHtml(item); break;
+					default: obj = type.StartsWith("LLX:") ? new ExtensionObject(type.Substring(4), item) : new ObjectBase(type, item); break;
+				}
+				Insert(index, obj);
+			}
+		}
+
+		public new ObjectBase this[int index] => (ObjectBase)List[index];
+
+		public new CollectionEnumerator<ObjectBase> GetEnumerator() => new CollectionEnumerator<ObjectBase>(this);
+	}
+
+	public class CollectionSubItemBases : DomCollectionBase
+	{
+		internal CollectionSubItemBases(DomItem item) : base(item) { }
+
+		internal override void InitializeList()
+		{
+			Clear();
+			int count = DomItem.ItemCount;
+			for (int index = 0; index < count; index++)
+			{
+				DomItem item = DomItem[index];
+				Insert(index, item.GetProperty("_Type") == "Table" ? new SubItemTable(item) : new SubItemBase(item));
+			}
+		}
+
+		public new SubItemBase this[int index] => (SubItemBase)List[index];
+
+		public new CollectionEnumerator<SubItemBase> GetEnumerator() => new CollectionEnumerator<SubItemBase>(this);
+	}
+
+	/// <summary>The fields of a table line.</summary>
+	public class CollectionTableFields : DomCollectionBase
+	{
+		internal CollectionTableFields(DomItem item) : base(item) { }
+
+		internal override void InitializeList()
+		{
+			Clear();
+			int count = DomItem.ItemCount;
+			for (int index = 0; index < count; index++)
+			{
+				DomItem item = DomItem[index];
+				string type = item.GetProperty("_Type");
+				Insert(index, type == "Text" ? new TableFieldText(item) : type == "LLX:LLCheckbox" ? new TableFieldCheckbox(item) : new TableFieldBase(item));
+			}
+		}
+
+		public new TableFieldBase this[int index] => (TableFieldBase)List[index];
+
+		public new CollectionEnumerator<TableFieldBase> GetEnumerator() => new CollectionEnumerator<TableFieldBase>(this);
+	}
+
+	public class CollectionProjectParameters : DomCollectionBase
+	{
+		internal CollectionProjectParameters(DomItem item) : base(item) { }
+
+		internal override void InitializeList()
+		{
+			Clear();
+			int count = DomItem.ItemCount;
+			for (int index = 0; index < count; index++)
+				Insert(index, new ProjectParameter(DomItem[index]));
+		}
+
+		public new ProjectParameter this[int index] => (ProjectParameter)List[index];
+
+		public ProjectParameter this[LlProjectParameter parameter] => this["LL." + parameter];
+
+		/// <summary>The parameter of that name; created when the project has none yet.</summary>
+		public ProjectParameter this[string name]
+		{
+			get
+			{
+				foreach (ProjectParameter parameter in List)
+					if (parameter.Name == name)
+						return parameter;
+				return new ProjectParameter(this) { Name = name };
+			}
+		}
+	}
+
+	/// <summary>The columns of a collection variable's item.</summary>
+	public class CollectionCollectionVariableColumns : DomCollectionBase
+	{
+		CollectionVariable _parent;
+
+		internal CollectionCollectionVariableColumns(DomItem item, CollectionVariable parent) : base(item)
+		{
+			_parent = parent;
+		}
+
+		internal override void InitializeList()
+		{
+			Clear();
+			int count = DomItem.ItemCount;
+			for (int index = 0; index < count; index++)
+				Insert(index, new CollectionVariableColumn(DomItem[index]));
+		}
+
+		public new CollectionVariableColumn this[int index] => (CollectionVariableColumn)List[index];
+
+		/// <summary>Adds a column with the name postfix and no condition of its own.</summary>
+		public CollectionVariableColumn AddNewUnconditional(string namePostfix)
+		{
+			DomItem item = NewItem(Count, "");
+			var column = new CollectionVariableColumn(item) { NamePostfix = namePostfix };
+			Insert(Count, column);
+			return column;
+		}
+	}
+}

@@ -1,0 +1,54 @@
+using System;
+using System.Data;
+using System.IO;
+using Xunit;
+
+namespace ListLabel
+{
+    using evrilix.ListLabel23;
+    using evrilix.ListLabel23.Dom;
+
+    public class DomTests : IDisposable
+    {
+        private readonly string _dir = Path.Combine(Path.GetTempPath(), "lldom_" + Guid.NewGuid().ToString("N"));
+
+        public DomTests() => Directory.CreateDirectory(_dir);
+        public void Dispose() => Directory.Delete(_dir, true);
+
+        [Fact]
+        public void ProjectEditedThroughDomIsSavedReopenedAndExported()
+        {
+            string file = Path.Combine(_dir, "dom.lst");
+            using var ll = new evrilix.ListLabel23.ListLabel();
+            var table = new DataTable("Scans");
+            table.Columns.Add("Barcode");
+            table.Columns.Add("Menge");
+            table.Rows.Add("4711-A", "3");
+            ll.SetDataBinding(table, "Scans");
+            using (var project = new ProjectList(ll))
+            {
+                project.Open(file, LlDomFileMode.Create, LlDomAccessMode.ReadWrite);
+                var text = new ObjectText(project.Objects);
+                new Paragraph(text.Paragraphs).Contents = "\"Scan-Liste\"";
+                var container = new ObjectReportContainer(project.Objects);
+                var grid = new SubItemTable(container.SubItems) { TableId = "Scans" };
+                new TableFieldText(new TableLineData(grid.Lines.Data).Fields) { Contents = "Scans.Barcode" };
+                project.Save();
+            }
+            using (var project = new ProjectList(ll))
+            {
+                project.Open(file, LlDomFileMode.Open, LlDomAccessMode.ReadOnly);
+                Assert.Equal("\"Scan-Liste\"", ((ObjectText)project.Objects[0]).Paragraphs[0].Contents);
+                var grid = (SubItemTable)((ObjectReportContainer)project.Objects[1]).SubItems[0];
+                Assert.Equal("Scans.Barcode", ((TableFieldText)grid.Lines.Data[0].Fields[0]).Contents);
+                Assert.Throws<LL_UnknownProperty_Exception>(() => project.Objects[0].GetProperty("NoSuchProperty"));
+            }
+            string txt = Path.Combine(_dir, "dom.txt");
+            ll.Export(new ExportConfiguration(LlExportTarget.Text, txt, file));
+            var lines = File.ReadAllLines(txt);
+            Assert.Equal("Scan-Liste", lines[0]);
+            Assert.Contains("4711-A", lines);
+            Assert.DoesNotContain("Menge", File.ReadAllText(txt));
+        }
+    }
+}

@@ -1,0 +1,56 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Threading;
+using Xunit;
+
+namespace ListLabel
+{
+    using evrilix.ListLabel23;
+    using evrilix.ListLabel23.Repository;
+
+    public class RepositoryTests
+    {
+        private sealed class MemoryRepository : IRepository
+        {
+            public readonly Dictionary<string, Tuple<RepositoryItem, byte[]>> Items = new Dictionary<string, Tuple<RepositoryItem, byte[]>>();
+            public bool ContainsItem(string id) => Items.ContainsKey(id);
+            public void LoadItem(string id, Stream destination, CancellationToken cancel) => destination.Write(Items[id].Item2, 0, Items[id].Item2.Length);
+            public IEnumerable<RepositoryItem> GetAllItems() => Items.Values.Select(i => i.Item1);
+            public RepositoryItem GetItem(string id) => Items[id].Item1;
+            public void DeleteItem(string id) => Items.Remove(id);
+            public bool LockItem(string id) => true;
+            public void UnlockItem(string id) { }
+
+            public void CreateOrUpdateItem(RepositoryItem item, string importUserData, Stream source)
+            {
+                var content = new MemoryStream();
+                source?.CopyTo(content);
+                Items[item.InternalID] = Tuple.Create(item, content.ToArray());
+            }
+        }
+
+        [Fact]
+        public void ImportedProjectIsListedAndPrintedFromRepository()
+        {
+            string dir = Path.Combine(Path.GetTempPath(), "llrepo_" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(dir);
+            string file = Path.Combine(dir, "bericht.lst"), txt = Path.Combine(dir, "out.txt");
+            File.WriteAllLines(file, new[] { "# ReportEngine layout", "Type=2", "Title=Aus dem Repository" });
+            var repository = new MemoryRepository();
+            using var ll = new evrilix.ListLabel23.ListLabel { FileRepository = repository };
+            using var import = new RepositoryImportUtil(repository);
+            string id = import.ImportProjectFile(ll, file);
+
+            var item = repository.GetAllItems().Single();
+            Assert.Equal(id, item.InternalID);
+            Assert.Equal("ll/project/lst", item.Type);
+            Assert.Equal("bericht.lst", RepositoryItemDescriptor.LoadFromDescriptorString(item.Descriptor).GetUIName(0));
+            ll.SetDataBinding(new System.Data.DataTable("Leer"), "Leer");
+            ll.Export(new ExportConfiguration(LlExportTarget.Text, txt, id));
+            Assert.Equal("Aus dem Repository", File.ReadLines(txt).First());
+            Directory.Delete(dir, true);
+        }
+    }
+}
