@@ -488,6 +488,18 @@ namespace WebBrowserIntern
             Application.UseWaitCursor = false;
         }
 
+        /// <summary>
+        /// Hands the address to the system browser. Mono's shell execute cannot open an address
+        /// (it throws "Cannot find the specified file"), so there the desktop's xdg-open takes it.
+        /// </summary>
+        private static void StartBrowser(string url)
+        {
+            if (Type.GetType("Mono.Runtime") is null)
+                System.Diagnostics.Process.Start(url);
+            else
+                System.Diagnostics.Process.Start("xdg-open", "\"" + url + "\"");
+        }
+
         public void Call_WebUrl()
         {
             string Url2;
@@ -509,9 +521,9 @@ namespace WebBrowserIntern
             if (_UseExternBrowser == true)
             {
                 if (!string.IsNullOrEmpty(UrlALl))
-                    System.Diagnostics.Process.Start(UrlALl);
+                    StartBrowser(UrlALl);
                 if (Url2.ToLower().Contains("http") == true)
-                    System.Diagnostics.Process.Start(Url2);
+                    StartBrowser(Url2);
                 // Once the system browser has the address, the embedded form has nothing to show
                 // and closes itself.
                 Close();
@@ -524,13 +536,15 @@ namespace WebBrowserIntern
                     webBrowser.Navigate(UrlALl);
                     // This loop pumps the message queue until the page reports Complete. It blocks
                     // this method but keeps the form responsive, and it never returns if the page
-                    // does not finish.
+                    // does not finish. A control that stays Uninitialized (Mono without a browser
+                    // engine loads nothing) ends the wait.
                     do
                         Application.DoEvents();
-                    while (webBrowser.ReadyState != WebBrowserReadyState.Complete);
+                    while (webBrowser.ReadyState != WebBrowserReadyState.Complete && webBrowser.ReadyState != WebBrowserReadyState.Uninitialized);
                     // The title is taken from the browser's current address after loading, so it
-                    // shows where any redirect ended rather than the address that was requested.
-                    Text = webBrowser.Url.AbsoluteUri;
+                    // shows where any redirect ended rather than the address that was requested
+                    // (the requested one while the control has no Url).
+                    Text = (webBrowser.Url ?? new Uri(UrlALl)).AbsoluteUri;
                 }
 
                 // With a joined address, Url2 equals UrlALl here, so the same page is requested a
@@ -541,7 +555,7 @@ namespace WebBrowserIntern
                         webBrowser.Navigate(Url2);
                     do
                         Application.DoEvents();
-                    while (webBrowser.ReadyState != WebBrowserReadyState.Complete);
+                    while (webBrowser.ReadyState != WebBrowserReadyState.Complete && webBrowser.ReadyState != WebBrowserReadyState.Uninitialized);
                 }
 
                 // The final address is navigated without waiting for it, so this method returns
@@ -560,7 +574,7 @@ namespace WebBrowserIntern
                 string sFrmOut = _Url;
                 foreach (DataRow R in _Datatable.Rows)
                     sFrmOut = Conversions.ToString(sFrmOut + R[0] + "=" + R[1] + "&");
-                System.Diagnostics.Process.Start(sFrmOut);
+                StartBrowser(sFrmOut);
                 // The form closes because the page is handed to the system browser.
                 Close();
             }
@@ -573,7 +587,7 @@ namespace WebBrowserIntern
                     webBrowser.Navigate(_Url);
                     do
                         Application.DoEvents();
-                    while (webBrowser.ReadyState != WebBrowserReadyState.Complete);
+                    while (webBrowser.ReadyState != WebBrowserReadyState.Complete && webBrowser.ReadyState != WebBrowserReadyState.Uninitialized);
                 }
 
                 // Without a loaded document, for example when _Url is empty and nothing has been
@@ -593,7 +607,7 @@ namespace WebBrowserIntern
                     // before the wait cursor is cleared.
                     do
                         Application.DoEvents();
-                    while (webBrowser.ReadyState != WebBrowserReadyState.Complete);
+                    while (webBrowser.ReadyState != WebBrowserReadyState.Complete && webBrowser.ReadyState != WebBrowserReadyState.Uninitialized);
                 }
 
                 webBrowser = null;

@@ -534,8 +534,8 @@ public class Android : TerminalAdapter
             process.StartInfo.CreateNoWindow = true;
             process.StartInfo.UseShellExecute = false;
             process.EnableRaisingEvents = false;
-            process.OutputDataReceived += (sender, eventArgs) => outputStringBuilder.AppendLine(eventArgs.Data);
-            process.ErrorDataReceived += (sender, eventArgs) => outputStringBuilder.AppendLine(eventArgs.Data);
+            process.OutputDataReceived += (sender, eventArgs) => { if (eventArgs.Data != null) outputStringBuilder.AppendLine(eventArgs.Data); };
+            process.ErrorDataReceived += (sender, eventArgs) => { if (eventArgs.Data != null) outputStringBuilder.AppendLine(eventArgs.Data); };
             // Output and error are read asynchronously into one builder so that a full pipe cannot
             // block the child while WaitForExit waits.
             process.Start();
@@ -551,6 +551,8 @@ public class Android : TerminalAdapter
                 process.Kill();
                 throw new Exception("ERROR: Process took too long to finish");
             }
+            // The timed wait returns before the asynchronous output has been read to its end.
+            process.WaitForExit();
 
             // A non-zero exit code becomes an exception carrying the collected output; callers in
             // this class catch it or let it propagate.

@@ -6,7 +6,6 @@ using System.IO;
 using Microsoft.VisualBasic.CompilerServices;
 using Newtonsoft.Json;
 using Newtonsoft.Json.Linq;
-using AddOnGalviZa.wsRef;
 using BRIVIREL;
 
 namespace AddOnGalviZa
@@ -38,6 +37,8 @@ namespace AddOnGalviZa
 		{
 			_webShopUrl = value;
 		}
+		string AddOnInterface.IAddOn.WebShopUrl { get => get_WebShopUrl(); set => set_WebShopUrl(value); }
+		int AddOnInterface.IAddOn.StartBrowser { get => get_StartBrowser(); set => set_StartBrowser(value); }
 		private int _startBrowser;
 		public int get_StartBrowser()
 		{

@@ -10,26 +10,22 @@ Imports Logging
 ''' </summary>
 Public Class ErrorProcessor
 
-    'Der Mailserver mit seinen Zugangsdaten. Es berechtigt zum Versand von Servicemails
+    'Der Mailserver mit seinen Zugangsdaten (Schlüssel Mail* in ExceptionManager/generalSettings des .config). Es berechtigt zum Versand von Servicemails
     Const mailDefaultDomain As String = "service.example"
-    Const mailServer As String = "smtp.1und1.de"
-    Const mailPort As Integer = 25
-    Const mailSSLEnabled As Boolean = True
+    Private Shared ReadOnly mailSettings As Specialized.NameValueCollection = If(Configuration.ConfigurationManager.GetSection("ExceptionManager/generalSettings"), New Specialized.NameValueCollection)
+    Private Shared ReadOnly mailServer As String = mailSettings("MailServer")
+    Private Shared ReadOnly mailPort As Integer = CInt(If(mailSettings("MailPort"), "25"))
+    Private Shared ReadOnly mailSSLEnabled As Boolean = CBool(If(mailSettings("MailSSLEnabled"), "True"))
     ''' <summary>
     ''' SmtpClient.Timeout is in milliseconds, so 100000 is 100 seconds.
     ''' </summary>
     Const mailResponseTimeMax As Integer = 100000
-    Const mailUserName As String = "mailer@service.example"
-    Const mailUserPassword As String = "<SMTP_PASSWORD>"
+    Private Shared ReadOnly mailUserName As String = mailSettings("MailUserName")
+    Private Shared ReadOnly mailUserPassword As String = mailSettings("MailUserPassword")
 
     'Logging
     Private logmanager As IWRLogManager
     Private logger, errorLogger As ILogAbstract
-
-    'dll-Einbindung, um ein Bild des Bildschirmes zu erzeugen
-    Private Declare Function BitBlt Lib "gdi32" (ByVal hDestDC As Integer, ByVal x As Integer, ByVal y As Integer, ByVal nWidth As Integer, ByVal nHeight As Integer, ByVal hSrcDC As Integer, ByVal xSrc As Integer, ByVal ySrc As Integer, ByVal dwRop As Integer) As Integer
-    Private Declare Function GetDC Lib "user32" (ByVal hwnd As Integer) As Integer
-    Private Declare Function ReleaseDC Lib "user32" (ByVal hwnd As Integer, ByVal hdc As Integer) As Integer
 
     'Objektvariablen
     Private serviceEmailAdress, ignoreStackFrames, customerEmailAdress, screenshotPath, localizedExceptionText, developerExceptionText As String
@@ -72,16 +68,9 @@ Public Class ErrorProcessor
             ' height.
             Dim image As New Bitmap(screen.Right, screen.Bottom)
             Dim grafik As System.Drawing.Graphics = Graphics.FromImage(image)
-            ' Handle 0 gives the device context of the whole screen. It is released after the
-            ' copy.
-            Dim dc1 As Integer = GetDC(0)
-            Dim dc2 As IntPtr = grafik.GetHdc()
-            ' &HCC0020 is the GDI SRCCOPY raster operation, which copies source pixels unchanged.
-            BitBlt(dc2.ToInt32, 0, 0, screen.Right, screen.Bottom, dc1, 0, 0, &HCC0020)
-            ' The GDI handle taken from the Graphics must be released before the bitmap is used
-            ' again.
-            grafik.ReleaseHdc(dc2)
-            ReleaseDC(0, dc1)
+            ' Copies the screen pixels unchanged into the bitmap.
+            grafik.CopyFromScreen(0, 0, 0, 0, screen.Size)
+            grafik.Dispose()
 
             'Screenshot speichern
             'Screenshot-Pfad = Arbeitsverzeichnis + Assemblyname + ".png"
@@ -484,7 +473,7 @@ Public Class ErrorProcessor
             ' SendAsync returns at once, and the outcome arrives through SendCompleted. Only
             ' failures from this point on go to mailFailure. Errors while building the message
             ' above reach the caller.
-            SmtpMail.SendAsync(mail, Nothing)
+            SmtpMail.SendAsync(mail, mail)
             ' Kept so mailSendCompleted can report back. A later call replaces it, so only the
             ' latest receiver is told.
             Me.delegates = delegates
@@ -511,6 +500,8 @@ Public Class ErrorProcessor
     ''' sendServiceEmail call.
     ''' </summary>
     Private Sub mailSendCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.AsyncCompletedEventArgs)
+        ' Closes the attached files, so the log files can be written again (Mono's MailMessage.Dispose leaves them open).
+        CType(e.UserState, MailMessage).Attachments.Dispose()
         If e.Error IsNot Nothing Then
             Me.delegates.mailFailure(e.Error.Message)
         Else

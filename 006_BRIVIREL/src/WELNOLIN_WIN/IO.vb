@@ -25,27 +25,81 @@ Public Class IO
 
 
     ' API-Deklarationen -------------------------------------------------------------------------------------------------------------
-    Private Declare Unicode Function GetPrivateProfileString Lib "Kernel32" Alias "GetPrivateProfileStringW" _
-                (ByVal sApplication As String, _
-                ByVal sKey As String, _
-                ByVal sDefault As String, _
-                ByVal sRetString As String, _
-                ByVal iSize As Integer, _
-                ByVal sIniName As String _
-                ) As Integer
+    ' Managed bodies of the profile API (kernel32 is not there under Mono), with its results: a key
+    ' list (or section list) separated by Chr(0) when the key (or section) is Nothing, the default
+    ' when the key is missing, and Nothing as key or value deleting the section or key.
+    Private Shared Function GetPrivateProfileString(ByVal sApplication As String, ByVal sKey As String, ByVal sDefault As String, _
+                ByRef sRetString As String, ByVal iSize As Integer, ByVal sIniName As String) As Integer
+        Dim sRet As String = Nothing, sSection As String = Nothing, sList As String = ""
+        If File.Exists(sIniName) Then
+            For Each sLine As String In File.ReadAllLines(sIniName, Encoding.Default)
+                sLine = sLine.Trim()
+                If sLine.StartsWith("[") AndAlso sLine.Contains("]") Then
+                    sSection = sLine.Substring(1, sLine.IndexOf("]") - 1).Trim()
+                    If sApplication Is Nothing Then sList &= sSection & vbNullChar
+                ElseIf sApplication IsNot Nothing AndAlso String.Equals(sSection, sApplication, StringComparison.OrdinalIgnoreCase) _
+                        AndAlso sLine.Contains("=") AndAlso Not sLine.StartsWith(";") Then
+                    Dim sName As String = sLine.Substring(0, sLine.IndexOf("=")).Trim()
+                    If sKey Is Nothing Then
+                        sList &= sName & vbNullChar
+                    ElseIf sRet Is Nothing AndAlso String.Equals(sName, sKey, StringComparison.OrdinalIgnoreCase) Then
+                        sRet = sLine.Substring(sLine.IndexOf("=") + 1).Trim()
+                        If sRet.Length > 1 AndAlso sRet.StartsWith("""") AndAlso sRet.EndsWith("""") Then sRet = sRet.Substring(1, sRet.Length - 2)
+                    End If
+                End If
+            Next
+        End If
+        If sApplication Is Nothing OrElse sKey Is Nothing Then sRet = sList
+        If sRet Is Nothing Then sRet = If(sDefault, "").TrimEnd()
+        If sRet.Length > iSize - 1 Then sRet = sRet.Substring(0, iSize - 1)
+        sRetString = sRet
+        Return sRet.Length
+    End Function
 
-    Private Declare Unicode Function WritePrivateProfileString Lib "Kernel32" Alias "WritePrivateProfileStringW" _
-                (ByVal sApplication As String, _
-                ByVal sKey As String, _
-                ByVal sValue As String, _
-                ByVal sIniName As String _
-                ) As Integer
+    Private Shared Function WritePrivateProfileString(ByVal sApplication As String, ByVal sKey As String, ByVal sValue As String, _
+                ByVal sIniName As String) As Integer
+        Try
+            Dim lines As New List(Of String)
+            If File.Exists(sIniName) Then lines.AddRange(File.ReadAllLines(sIniName, Encoding.Default))
+            Dim iSection As Integer = -1, iEnd As Integer = lines.Count, iKey As Integer = -1
+            For i As Integer = 0 To lines.Count - 1
+                Dim sLine As String = lines(i).Trim()
+                If sLine.StartsWith("[") AndAlso sLine.Contains("]") Then
+                    If iSection >= 0 Then iEnd = i : Exit For
+                    If String.Equals(sLine.Substring(1, sLine.IndexOf("]") - 1).Trim(), sApplication, StringComparison.OrdinalIgnoreCase) Then iSection = i
+                ElseIf iSection >= 0 AndAlso iKey < 0 AndAlso sKey IsNot Nothing AndAlso sLine.Contains("=") AndAlso _
+                        String.Equals(sLine.Substring(0, sLine.IndexOf("=")).Trim(), sKey, StringComparison.OrdinalIgnoreCase) Then
+                    iKey = i
+                End If
+            Next
+            If sKey Is Nothing Then
+                If iSection >= 0 Then lines.RemoveRange(iSection, iEnd - iSection)
+            ElseIf sValue Is Nothing Then
+                If iKey >= 0 Then lines.RemoveAt(iKey)
+            ElseIf iKey >= 0 Then
+                lines(iKey) = sKey & "=" & sValue
+            ElseIf iSection >= 0 Then
+                Do While iEnd > iSection + 1 AndAlso lines(iEnd - 1).Trim() = ""
+                    iEnd -= 1
+                Loop
+                lines.Insert(iEnd, sKey & "=" & sValue)
+            Else
+                lines.Add("[" & sApplication & "]")
+                lines.Add(sKey & "=" & sValue)
+            End If
+            File.WriteAllLines(sIniName, lines, Encoding.Default)
+            Return 1
+        Catch ex As Exception
+            Return 0
+        End Try
+    End Function
 
-    Private Declare Function WritePrivateProfileSection Lib "kernel32.dll" _
-                    Alias "WritePrivateProfileSectionA" _
-                    (ByVal lpAppName As String, _
+    Private Shared Function WritePrivateProfileSection(ByVal lpAppName As String, _
                     ByVal lpString As String, _
                     ByVal lpFileName As String) As Long
+        ' Only called with lpString = Nothing, which removes the section.
+        Return WritePrivateProfileString(lpAppName, Nothing, Nothing, lpFileName)
+    End Function
 
 
 
@@ -250,7 +304,7 @@ L0:
         ' Collect everything at this directory level, and copy it.
         Dim aryFiles() As String = System.IO.Directory.GetFiles(sPath, sFile)
         For Each sCurrent As String In aryFiles
-            sTmp = sCurrent.Substring(sCurrent.LastIndexOf("\") + 1)
+            sTmp = System.IO.Path.GetFileName(sCurrent)
 
             ' Without bOverWrite, existing target files are kept. Failed copies are skipped
             ' silently.
@@ -269,7 +323,7 @@ L0:
                 ' Plain string comparison that skips a destination lying inside the source, so the
                 ' copy does not recurse into itself.
                 If sCurrent <> sDestPath Then
-                    sTmp = sCurrent.Substring(sCurrent.LastIndexOf("\") + 1)
+                    sTmp = System.IO.Path.GetFileName(sCurrent)
 
                     Try
                         ' Subfolders are always copied recursively with the same file pattern.

@@ -1,0 +1,36 @@
+using System.Collections.Generic;
+using System.Net;
+using System.Net.Sockets;
+using Xunit;
+
+namespace AddOnGalviZa
+{
+    public class AddOnTests
+    {
+        static bool Send(string password, List<string> items, out string msg)
+        {
+            var l = new TcpListener(IPAddress.Loopback, 0);
+            l.Start(); int port = ((IPEndPoint)l.LocalEndpoint).Port; l.Stop();
+            using (var shop = new GalviZaShop.Shop(port, "kunde1", "geheim"))
+            {
+                AddOnInterface.IAddOn addOn = new AddOn();
+                msg = null;
+                return addOn.sendData("LoginUrl=" + shop.Url + "\r\nLoginUserId=kunde1\r\nLoginPassword=" + password, items, ref msg);
+            }
+        }
+
+        [Fact]
+        public void GoodOrder_SucceedsWithShopMessage()
+        {
+            Assert.True(Send("geheim", new List<string> { "Artikel=A-100\r\nMenge=3", "Artikel=\r\nMenge=9", "Artikel=B-200\r\nMenge=1" }, out string msg));
+            Assert.Equal("Order received: A-100 x 3, B-200 x 1", msg);
+        }
+
+        [Fact]
+        public void WrongPassword_Fails()
+        {
+            Assert.False(Send("falsch", new List<string> { "Artikel=A-100\r\nMenge=3" }, out string msg));
+            Assert.Equal("Login failed for kunde1", msg);
+        }
+    }
+}
