@@ -69,7 +69,7 @@ public abstract class ElementBaseCollection : IEnumerable
     {
         foreach (ITableColumn column in row.Columns)
         {
-            var e = new AutoDefineElementEventArgs(prefix + "." + column.ColumnName, ToContents(column.Content), column.FieldType, column.DataType?.Name);
+            var e = new AutoDefineElementEventArgs(prefix + (prefix.EndsWith(":") ? "" : ".") + column.ColumnName, ToContents(column.Content), column.FieldType, column.DataType?.Name);
             handler?.Invoke(m_LL, e);
             if (e.Suppress)
                 continue;

@@ -188,7 +188,7 @@ public static class ExportEnumHelper
             LlExportTarget.Tiff => "PICTURE_TIFF",
             LlExportTarget.MultiTiff => "PICTURE_MULTITIFF",
             LlExportTarget.Jpeg => "PICTURE_JPEG",
-            LlExportTarget.Png => "PICTURE_PNG",
+            LlExportTarget.Png or LlExportTarget.RasterHiRes => "PICTURE_PNG",
             LlExportTarget.Xls or LlExportTarget.Xlsx => "XLS",
             LlExportTarget.Docx => "DOCX",
             LlExportTarget.Xps => "XPS",
@@ -200,7 +200,7 @@ public static class ExportEnumHelper
             LlExportTarget.TextLayout => "TXT_LAYOUT",
             LlExportTarget.Tty => "TTY",
             LlExportTarget.Preview => "PRV",
-            LlExportTarget.Svg => "SVG",
+            LlExportTarget.Svg or LlExportTarget.SvgEmbeddedFonts => "SVG",
             LlExportTarget.Pptx => "PPTX",
             _ => string.Empty,
         };

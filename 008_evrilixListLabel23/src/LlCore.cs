@@ -286,7 +286,7 @@ namespace evrilix.ListLabel23
 			public void DefineRow(bool forDesign)
 			{
 				object parentPath = null;
-				var mode = DataDefinitionModes.BaseIdentifiers | DataDefinitionModes.RowModeField | (forDesign ? DataDefinitionModes.SyntaxParsingForDesign : DataDefinitionModes.RealDataForPrint);
+				var mode = DataDefinitionModes.BaseIdentifiers | DataDefinitionModes.ParentIdentifiers | DataDefinitionModes.RowModeField | (forDesign ? DataDefinitionModes.SyntaxParsingForDesign : DataDefinitionModes.RealDataForPrint);
 				_table.DefineRow((int)mode, ref parentPath);
 			}
 

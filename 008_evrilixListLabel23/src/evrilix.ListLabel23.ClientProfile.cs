@@ -907,7 +907,8 @@ namespace evrilix.ListLabel23
 		TraceCaching,
 		WebDesignerDataProvider,
 		Exception,
-		OperativeData
+		OperativeData,
+		Application
 	}
 
 	public enum LogLevels

@@ -1,13 +1,12 @@
 using System.Text;
-using System.Runtime.InteropServices;
 
 namespace evrilix.ListLabel23.Web
 {
 	enum LlWebResources : int
 	{
 		/// <summary>
-		/// Values are string resource ids for the native LoadString call, so they must match the
-		/// resource table of the loaded module.
+		/// Values are string resource ids for LoadString, so they must match the resource table of
+		/// the engine.
 		/// </summary>
 		IDS_WEBDESIGNER_WEB_DOWNLOAD_AND_INSTALL_DESCRIPTION	= 33452,
 		IDS_WEBDESIGNER_WEB_DESIGNER_START_FAILED				= 33451,
@@ -35,8 +34,17 @@ namespace evrilix.ListLabel23.Web
 
 	internal static class NativeMethods
 	{
-		[DllImport("user32.dll", CharSet = CharSet.Unicode, SetLastError = true)]
-		internal static extern int LoadString(System.IntPtr hInstance, uint uID, StringBuilder lpBuffer, int nBufferMax);
+		/// <summary>
+		/// Managed LoadString: copies the text of the id from the engine's string table into the buffer (at most
+		/// nBufferMax - 1 characters) and returns its length, 0 when the id is unknown.
+		/// </summary>
+		internal static int LoadString(System.IntPtr hInstance, uint uID, StringBuilder lpBuffer, int nBufferMax)
+		{
+			string text = ReportEngine.EngineStrings.Get(hInstance, uID);
+			if (text == null || nBufferMax < 1) return 0;
+			lpBuffer.Clear().Append(text, 0, System.Math.Min(text.Length, nBufferMax - 1));
+			return lpBuffer.Length;
+		}
 	}
 
 }

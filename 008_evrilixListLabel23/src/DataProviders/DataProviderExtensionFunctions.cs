@@ -18,5 +18,10 @@ namespace evrilix.ListLabel23.DataProviders
 		}
 	}
 
+	public static string[] ToArrayVersionIndependent( this System.Collections.Generic.IEnumerable<string> items )
+	{
+		return new System.Collections.Generic.List<string>(items).ToArray();
+	}
+
   }
 }

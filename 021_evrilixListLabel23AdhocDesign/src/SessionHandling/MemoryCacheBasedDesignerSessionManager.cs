@@ -35,7 +35,8 @@ namespace evrilix.ListLabel23.AdhocDesign.SessionHandling
             // only by expiry or explicit removal.
             return new CacheItemPolicy()
                        {   
-                           SlidingExpiration = slidingExpiration, 
+                           // MemoryCache reads a zero sliding expiration as none at all: the shortest one ends the entry at once.
+                           SlidingExpiration = slidingExpiration > TimeSpan.Zero ? slidingExpiration : TimeSpan.FromTicks(1), 
                            Priority = CacheItemPriority.NotRemovable,
                            RemovedCallback = delegate(CacheEntryRemovedArguments args)
                                                {

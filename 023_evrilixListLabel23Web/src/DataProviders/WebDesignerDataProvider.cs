@@ -13,7 +13,7 @@ namespace evrilix.ListLabel23.Web.DataProviders
     /// </summary>
     [EditorBrowsable(EditorBrowsableState.Never)]
     [Browsable(false)]
-    [DataProviderThreadSafeness(DataProviderThreadSafeness = DataProviderThreadSafeness.Unsafe)]
+    [DataProviderThreadSafeness(DataProviderThreadSafeness = DataProviderThreadSafeness.None)]
     public sealed class WebDesignerDataProvider : IDataProvider, ICanHandleUsedIdentifiers, IDisposable, ICrossRelationProvider
     {
         /// <summary>

@@ -607,12 +607,12 @@ namespace evrilix.ListLabel23.Web.WebDesigner.Client
             // When batching, the record limit and the distinct option are stored locally and
             // reported as applied. The cast throws if value is not a boxed int. Distinct is set to
             // true whatever value is passed.
-            if (option == TableOption.RecordLimit && this.CombineTableOperationsInOneRequest)
+            if (option == TableOption.MaximumRecordCount && this.CombineTableOperationsInOneRequest)
             {
                 _pendingMaximumRecordCountToApply = (int)value;
                 return true;
             }
-            if (option == TableOption.Distinct && this.CombineTableOperationsInOneRequest)
+            if (option == TableOption.QueryIsDistinct && this.CombineTableOperationsInOneRequest)
             {
                 _pendingDistinctToSet = true;
                 return true;

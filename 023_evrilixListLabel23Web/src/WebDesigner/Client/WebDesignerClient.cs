@@ -234,7 +234,7 @@ namespace evrilix.ListLabel23.Web.WebDesigner.Client
                 {
                     string key = translation.Key;
                     string translatedValue = translation.Value;
-                    dictionary.Add(key, translatedValue, keyType);
+                    ((ITranslationList)dictionary).Add(key, translatedValue, keyType);
                 }
             }
         }

@@ -357,7 +357,7 @@ namespace evrilix.ListLabel23.Web.WebDesigner.Server
 
 				if (options.DistinctQuery == true)
 				{
-					tableWrapper.SetOption(TableOption.DistinctQuery, true);
+					tableWrapper.SetOption(TableOption.QueryIsDistinct, true);
 				}
 			}
 

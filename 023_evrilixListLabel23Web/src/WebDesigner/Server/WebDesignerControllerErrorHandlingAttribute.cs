@@ -1,4 +1,3 @@
-using evrilix.ListLabel23.Web.Json;
 using evrilix.ListLabel23.Web.WebDesigner.Client;
 using Microsoft.Web.Infrastructure.DynamicModuleHelper;
 using Newtonsoft.Json;
@@ -12,9 +11,7 @@ using System.Web.Http;
 using System.Web.Http.Controllers;
 using System.Web.Http.Filters;
 using System.Web.WebPages;
-using evrilix.ListLabel23.Projecting;
 using evrilix.ListLabel23.Repository;
-using evrilix.ListLabel23.Text;
 using evrilix.ListLabel23.Web.WebDesigner.Server;
 
 namespace evrilix.ListLabel23.Web.WebDesigner.Server

@@ -6,10 +6,7 @@ using System.Runtime.Caching;
 using System.Web.Http;
 using evrilix.ListLabel23.Web.WebDesigner.Server;
 using evrilix.ListLabel23.Web.WebDesigner.Client;
-using evrilix.ListLabel23.Projecting;
-using evrilix.ListLabel23.Web.Json;
 using evrilix.ListLabel23;
-using evrilix.ListLabel23.Text;
 
 namespace evrilix.ListLabel23.Web.WebDesigner.Server
 {

@@ -1,0 +1,86 @@
+using System;
+using System.IO;
+using System.Linq;
+using evrilix.ListLabel23;
+using evrilix.ListLabel23.DataProviders;
+using Microsoft.Data.Sqlite;
+using Xunit;
+
+namespace ListLabel
+{
+    public class DbProviderTests : IDisposable
+    {
+        private readonly string _db = Path.Combine(Path.GetTempPath(), "lldb_" + Guid.NewGuid().ToString("N") + ".db");
+
+        public DbProviderTests()
+        {
+            using var connection = new SqliteConnection("Data Source=" + _db);
+            connection.Open();
+            using var command = connection.CreateCommand();
+            command.CommandText = "CREATE TABLE Kunden(Nr INTEGER, Name TEXT); CREATE TABLE Scans(Barcode TEXT, KundeNr INTEGER, Menge INTEGER);"
+                + "INSERT INTO Kunden VALUES (1,'Muster GmbH'),(2,'Beispiel AG');"
+                + "INSERT INTO Scans VALUES ('4711-A',1,3),('0815-B',2,5),('0816-C',1,1);";
+            command.ExecuteNonQuery();
+        }
+
+        public void Dispose()
+        {
+            SqliteConnection.ClearAllPools();
+            File.Delete(_db);
+        }
+
+        /// <summary>Both tables as commands on their own connections, related by Kunden.Nr = Scans.KundeNr.</summary>
+        private DbCommandSetDataProvider Provider()
+        {
+            var provider = new DbCommandSetDataProvider();
+            foreach (string table in new[] { "Kunden", "Scans" })
+            {
+                var command = new SqliteConnection("Data Source=" + _db).CreateCommand();
+                command.CommandText = "SELECT * FROM " + table;
+                provider.AddCommand(command, table);
+            }
+            provider.AddRelation("Kunden2Scans", "Kunden", "Scans", "Nr", "KundeNr");
+            return provider;
+        }
+
+        [Fact]
+        public void ExportPrintsScansWithTheirCustomerThroughTheRelation()
+        {
+            string txt = _db + ".txt";
+            File.WriteAllLines(txt + ".lst", new[] { "# ReportEngine layout", "Table=Scans", "Columns=Scans.Barcode;Scans.KundeNr@Kunden.Nr:Name" });
+            using (var ll = new evrilix.ListLabel23.ListLabel { DataSource = Provider(), DataMember = "Scans" })
+                ll.Export(new ExportConfiguration(LlExportTarget.Text, txt, txt + ".lst"));
+            var lines = File.ReadAllLines(txt).Select(l => string.Join(" ", l.Split(new[] { ' ' }, StringSplitOptions.RemoveEmptyEntries))).ToArray();
+            Assert.Contains("0815-B Beispiel AG", lines);
+            Assert.Contains("0816-C Muster GmbH", lines);
+            File.Delete(txt);
+            File.Delete(txt + ".lst");
+        }
+
+        [Fact]
+        public void ChildTableOfRowIsSortedAndDrilldownFilteredInSql()
+        {
+            var provider = Provider();
+            ITableRow muster = provider.GetTable("Kunden").Rows.First();
+            ITable scans = muster.GetChildTable(provider.GetRelation("Kunden2Scans"));
+            scans.ApplySort("Barcode DESC");
+            Assert.Equal(new object[] { "4711-A", "0816-C" }, scans.Rows.Select(r => r.Columns[0].Content).ToArray());
+            scans.ApplyFilter("Menge=1");
+            Assert.Equal(1, scans.Count);
+            Assert.Equal("0816-C", scans.Rows.Single().Columns[0].Content);
+        }
+
+        [Fact]
+        public void AdvancedFilterIsTranslatedToSqlWithParameters()
+        {
+            var scans = (IAdvancedFiltering)Provider().GetTable("Scans");
+            object name = string.Empty, index = 1;
+            object field = scans.TranslateFilterSyntax(LlExpressionPart.Field, ref name, 1, new object[] { "Scans.Barcode", null, null, null });
+            object value = scans.TranslateFilterSyntax(LlExpressionPart.Text, ref index, 1, new object[] { "0815-B", null, null, null });
+            object equal = scans.TranslateFilterSyntax(LlExpressionPart.RelationEqual, ref name, 2, new object[] { field, index, null, null });
+            Assert.Equal("(\"Barcode\" = @LLAdvancedFilterKeyVal1)", equal);
+            scans.ApplyAdvancedFilter((string)equal, new[] { value });
+            Assert.Equal(new object[] { 2L }, ((ITable)scans).Rows.Select(r => r.Columns[1].Content).ToArray());
+        }
+    }
+}
