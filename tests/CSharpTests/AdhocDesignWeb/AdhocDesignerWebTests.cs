@@ -18,7 +18,7 @@ namespace AdhocDesignWeb
 
 		public HostFixture()
 		{
-			var root = new DirectoryInfo(AppContext.BaseDirectory);
+			var root = new DirectoryInfo(Path.GetDirectoryName(GetType().Assembly.Location));
 			while (!Directory.Exists(Path.Combine(root.FullName, "022_evrilixListLabel23AdhocDesignWeb"))) root = root.Parent;
 			_host = Process.Start(new ProcessStartInfo("mono", $"\"{typeof(Xsp4.Program).Assembly.Location}\" --address 127.0.0.1 --port 8122 --root \"{Path.Combine(root.FullName, "022_evrilixListLabel23AdhocDesignWeb", "host")}\"") { UseShellExecute = false, EnvironmentVariables = { ["CUPS_SERVER"] = "/tmp/cups022/cups.sock" } });
 		}

@@ -19,7 +19,7 @@ namespace AndroidTests
             Directory.CreateDirectory(upload);
             File.WriteAllText(Path.Combine(device, "serial"), "R58M123ABC");
             Environment.SetEnvironmentVariable("ADB_DEVICE_ROOT", device);
-            var stub = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../stubs/adb"));
+            var stub = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType().Assembly.Location), "../../../../../stubs/adb"));
             if (!Environment.GetEnvironmentVariable("PATH").StartsWith(stub))
                 Environment.SetEnvironmentVariable("PATH", stub + ":" + Environment.GetEnvironmentVariable("PATH"));
             Thread.CurrentThread.CurrentCulture = new CultureInfo("de-DE");

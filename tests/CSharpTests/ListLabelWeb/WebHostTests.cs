@@ -23,7 +23,7 @@ namespace ListLabelWeb
 
 		public HostFixture()
 		{
-			var root = new DirectoryInfo(AppContext.BaseDirectory);
+			var root = new DirectoryInfo(Path.GetDirectoryName(GetType().Assembly.Location));
 			while (!Directory.Exists(Path.Combine(root.FullName, "023_evrilixListLabel23Web"))) root = root.Parent;
 			_host = Process.Start(new ProcessStartInfo("mono", $"\"{typeof(Xsp4.Program).Assembly.Location}\" --address 127.0.0.1 --port 8023 --root \"{Path.Combine(root.FullName, "023_evrilixListLabel23Web", "host")}\"") { UseShellExecute = false });
 			Http.DefaultRequestHeaders.TryAddWithoutValidation("User-Agent", "Mozilla/5.0 (X11; Linux x86_64; rv:120.0) Gecko/20100101 Firefox/120.0");

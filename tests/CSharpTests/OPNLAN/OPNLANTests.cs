@@ -11,7 +11,7 @@ namespace OPNLAN
         // The dock's broker: stubs/MqttBroker (MQTTnet.Server on 127.0.0.1:1883) holding the scans as a retained message.
         static Process StartBroker(string scans)
         {
-            var root = AppContext.BaseDirectory;
+            var root = Path.GetDirectoryName(typeof(OPNLANTests).Assembly.Location);
             while (!File.Exists(Path.Combine(root, "DeviceCommunicator.sln"))) root = Path.GetDirectoryName(root);
             var dll = Directory.GetFiles(Path.Combine(root, "stubs", "MqttBroker", "bin"), "MqttBroker.dll", SearchOption.AllDirectories)[0];
             var file = Path.GetTempFileName();
