@@ -147,6 +147,7 @@ namespace evrilix.ListLabel23
 		public void LlJobOpen(int language)
 		{
 			_job = ReportJob.Open(language);
+			foreach (var option in _globalOptions) _job.Options[option.Key] = option.Value;
 			_job.Functions = CallDesignerFunction;
 			OwnsJob = true;
 		}
@@ -248,7 +249,13 @@ namespace evrilix.ListLabel23
 			if (option == LlOption.LLXDataProvider && value == 0) Job.DataSource = null;
 			LlSetOption((int)option, value);
 		}
-		public void LlSetOption(int option, int value) => Job.Options[option] = value;
+		/// <summary>An option set while no job is open is a global one of the engine: the next job opened takes it.</summary>
+		public void LlSetOption(int option, int value)
+		{
+			if (_job == null) _globalOptions[option] = value;
+			else Job.Options[option] = value;
+		}
+		private readonly Dictionary<int, int> _globalOptions = new Dictionary<int, int>();
 		/// <summary>LLXDataProvider hands the engine the wrapper's data provider (an IUnknown); the engine then pulls the rows itself.</summary>
 		public void LlSetOption(LlOption option, IntPtr value)
 		{

@@ -57,6 +57,7 @@ namespace GenericDB
             get { return serverS; }
             set { if (server) serverS = value; else serverS = null; }
         }
+        public String ServerPort { get; set; }
         public String FilePath
         {
             get { return fileS; }

@@ -206,6 +206,10 @@ namespace GenericDB
                 // add string
                 connStringBuilder.Add(SERVER, cp.ServerAdress);
             }
+            if (!string.IsNullOrEmpty(cp.ServerPort))
+            {
+                connStringBuilder["Port"] = cp.ServerPort;
+            }
             // datasource
             if (!cp.UseServerAdress && cp.FilePath != null)
             {
@@ -341,6 +345,8 @@ namespace GenericDB
                     DbParameter dbParam;
                     switch (configConnectionString.ProviderName)
                     {
+                        case "Npgsql":
+                        case "MySqlConnector":
                         case "System.Data.SqlClient":
                             {
                                 for (int i = 0; i <= sDatensatz.Columns.Count - 1; i++)
@@ -483,6 +489,32 @@ namespace GenericDB
             catch (Exception ex)
             {
                 errorMessage = ex.Message + "\r\n" + lastQuery;
+                return false;
+            }
+            finally
+            {
+                connection.Close();
+            }
+        }
+
+        // runs one SQL call (e.g. "CALL proc('x')"); success leaves getErrorMessage as it was, so after a loop of calls it still tells of a failed one
+        public Boolean execStoredProcedure(string storedProcedure, ref ConParams connectionParams)
+        {
+            initConnection(ref connectionParams);
+            connection = providerFactory.CreateConnection();
+            try
+            {
+                connection.ConnectionString = connStringBuilder.ConnectionString;
+                connection.Open();
+                DbCommand comm = providerFactory.CreateCommand();
+                comm.CommandText = storedProcedure;
+                comm.Connection = connection;
+                comm.ExecuteNonQuery();
+                return true;
+            }
+            catch (Exception ex)
+            {
+                errorMessage = ex.Message + "\r\n" + storedProcedure;
                 return false;
             }
             finally

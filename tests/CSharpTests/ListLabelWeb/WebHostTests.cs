@@ -130,14 +130,11 @@ namespace ListLabelWeb
 		public void DesignerClientUsesTheRepositoryOfItsSession()
 		{
 			string instance = Designer(_host.Page());
-			var config = new ConfigFileParser();
-			config.ParseLLDescFile(_host.Text("WebDesignerHandler/WebDesignerHandler/GetConfigFile/" + instance));
-			Assert.True(config.IsValid && config.UseFileRepository);
-			var repository = new WebDesignerRemoteRepository(new SelratecHttpClient(), config.FileRepositoryOptions);
-			Assert.Contains(repository.GetAllItems(), i => i.InternalID == config.FileRepositoryInitialProject);
-			const string id = "repository://{00000000-0000-4000-8000-000000000023}";
-			repository.CreateOrUpdateItem(new WebdesignerRepositoryItem(new RepositoryItem(id, "Copy", "LST", DateTime.UtcNow)), null, new MemoryStream(new byte[] { 1, 2, 3 }));
-			Assert.Equal(new byte[] { 1, 2, 3 }, repository.LoadItem(id, CancellationToken.None));
+			// The designer client is a desktop program of its own: it runs in its own domain here, since its
+			// System.Web helpers switch a process's configuration system to the web one.
+			var domain = AppDomain.CreateDomain("designer client", null, AppDomain.CurrentDomain.SetupInformation);
+			var client = (DesignerClient)domain.CreateInstanceAndUnwrap(typeof(DesignerClient).Assembly.FullName, typeof(DesignerClient).FullName);
+			client.Run(_host.Text("WebDesignerHandler/WebDesignerHandler/GetConfigFile/" + instance));
 			Assert.Equal(HttpStatusCode.Gone, _host.Get("WebDesignerHandler/WebDesignerRepository/GetItems/" + Guid.NewGuid()).StatusCode);
 		}
 
@@ -156,6 +153,21 @@ namespace ListLabelWeb
 			string ie = _host.Get("Default.aspx", "Mozilla/5.0 (Windows NT 10.0; Trident/7.0; rv:11.0) like Gecko").Content.ReadAsStringAsync().Result;
 			Assert.Contains("classid=\"CLSID:28EBE213-E7C7-11D0-B183-0040E994B58E\"", ie);
 			Assert.Contains("<embed id=\"activex\" name=\"activex\" class=\"\" style=\"height:300px;width:400px\" src=\"/report.ll\" type=\"application/ll\">", _host.Page());
+		}
+	}
+
+	public class DesignerClient : MarshalByRefObject
+	{
+		public void Run(string configFile)
+		{
+			var config = new ConfigFileParser();
+			config.ParseLLDescFile(configFile);
+			Assert.True(config.IsValid && config.UseFileRepository);
+			var repository = new WebDesignerRemoteRepository(new SelratecHttpClient(), config.FileRepositoryOptions);
+			Assert.Contains(repository.GetAllItems(), i => i.InternalID == config.FileRepositoryInitialProject);
+			const string id = "repository://{00000000-0000-4000-8000-000000000023}";
+			repository.CreateOrUpdateItem(new WebdesignerRepositoryItem(new RepositoryItem(id, "Copy", "LST", DateTime.UtcNow)), null, new MemoryStream(new byte[] { 1, 2, 3 }));
+			Assert.Equal(new byte[] { 1, 2, 3 }, repository.LoadItem(id, CancellationToken.None));
 		}
 	}
 }
