@@ -36,10 +36,12 @@ namespace Logging
         public ILogAbstract getErrorLogger(Type type) => new FileLogger(type, "ERROR", () => LogFile("_Error"));
 
         /// <summary>Path of the default log file, or "" while it holds nothing.</summary>
-        public string getDefaultLogPath(string name) => File.Exists(LogFile(name + "")) ? LogFile(name + "") : "";
+        public string getDefaultLogPath(string name) => Existing(LogFile(name));
 
         /// <summary>Path of the error log file, or "" while it holds nothing.</summary>
-        public string getErrorLogPath(string name) => File.Exists(LogFile(name + "_Error")) ? LogFile(name + "_Error") : "";
+        public string getErrorLogPath(string name) => Existing(LogFile(name + "_Error"));
+
+        private static string Existing(string path) => File.Exists(path) ? path : "";
 
         private static string LogFile(string suffix)
         {

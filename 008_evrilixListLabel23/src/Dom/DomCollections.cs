@@ -20,6 +20,15 @@ namespace evrilix.ListLabel23.Dom
 
 		internal abstract void InitializeList();
 
+		/// <summary>Refills the list with one wrapper per native item, in native order.</summary>
+		internal void Fill(Func<DomItem, DomItem> wrap)
+		{
+			Clear();
+			int count = DomItem.ItemCount;
+			for (int index = 0; index < count; index++)
+				Insert(index, wrap(DomItem[index]));
+		}
+
 		internal void Insert(int index, DomItem item) => InnerList.Insert(Math.Min(index, InnerList.Count), item);
 
 		internal DomItem NewItem(int index, string objectName) => DomItem.CreateSubobject(index, objectName);
@@ -47,13 +56,7 @@ namespace evrilix.ListLabel23.Dom
 	{
 		internal CollectionBackgroundShapesItems(DomItem item) : base(item) { }
 
-		internal override void InitializeList()
-		{
-			Clear();
-			int count = DomItem.ItemCount;
-			for (int index = 0; index < count; index++)
-				Insert(index, new PropertyBackgroundShapesItem(DomItem[index]));
-		}
+		internal override void InitializeList() => Fill(item => new PropertyBackgroundShapesItem(item));
 
 		public new PropertyBackgroundShapesItem this[int index] => (PropertyBackgroundShapesItem)List[index];
 
@@ -64,13 +67,7 @@ namespace evrilix.ListLabel23.Dom
 	{
 		internal CollectionForegroundShapesItems(DomItem item) : base(item) { }
 
-		internal override void InitializeList()
-		{
-			Clear();
-			int count = DomItem.ItemCount;
-			for (int index = 0; index < count; index++)
-				Insert(index, new PropertyForegroundShapesItem(DomItem[index]));
-		}
+		internal override void InitializeList() => Fill(item => new PropertyForegroundShapesItem(item));
 
 		public new PropertyForegroundShapesItem this[int index] => (PropertyForegroundShapesItem)List[index];
 
@@ -81,13 +78,7 @@ namespace evrilix.ListLabel23.Dom
 	{
 		internal CollectionChartConditionalColors(DomItem item) : base(item) { }
 
-		internal override void InitializeList()
-		{
-			Clear();
-			int count = DomItem.ItemCount;
-			for (int index = 0; index < count; index++)
-				Insert(index, new PropertyChartConditionalColor(DomItem[index]));
-		}
+		internal override void InitializeList() => Fill(item => new PropertyChartConditionalColor(item));
 
 		public new PropertyChartConditionalColor this[int index] => (PropertyChartConditionalColor)List[index];
 
@@ -98,13 +89,7 @@ namespace evrilix.ListLabel23.Dom
 	{
 		internal CollectionChartRows(DomItem item) : base(item) { }
 
-		internal override void InitializeList()
-		{
-			Clear();
-			int count = DomItem.ItemCount;
-			for (int index = 0; index < count; index++)
-				Insert(index, new ChartRow(DomItem[index]));
-		}
+		internal override void InitializeList() => Fill(item => new ChartRow(item));
 
 		public new ChartRow this[int index] => (ChartRow)List[index];
 
@@ -115,13 +100,7 @@ namespace evrilix.ListLabel23.Dom
 	{
 		internal CollectionCrosstabCellGroupLabels(DomItem item) : base(item) { }
 
-		internal override void InitializeList()
-		{
-			Clear();
-			int count = DomItem.ItemCount;
-			for (int index = 0; index < count; index++)
-				Insert(index, new CrosstabCellGroupLabel(DomItem[index]));
-		}
+		internal override void InitializeList() => Fill(item => new CrosstabCellGroupLabel(item));
 
 		public new CrosstabCellGroupLabel this[int index] => (CrosstabCellGroupLabel)List[index];
 
@@ -132,13 +111,7 @@ namespace evrilix.ListLabel23.Dom
 	{
 		internal CollectionCrosstabCellSumLabels(DomItem item) : base(item) { }
 
-		internal override void InitializeList()
-		{
-			Clear();
-			int count = DomItem.ItemCount;
-			for (int index = 0; index < count; index++)
-				Insert(index, new CrosstabCellSumLabel(DomItem[index]));
-		}
+		internal override void InitializeList() => Fill(item => new CrosstabCellSumLabel(item));
 
 		public new CrosstabCellSumLabel this[int index] => (CrosstabCellSumLabel)List[index];
 
@@ -149,13 +122,7 @@ namespace evrilix.ListLabel23.Dom
 	{
 		internal CollectionParagraphs(DomItem item) : base(item) { }
 
-		internal override void InitializeList()
-		{
-			Clear();
-			int count = DomItem.ItemCount;
-			for (int index = 0; index < count; index++)
-				Insert(index, new Paragraph(DomItem[index]));
-		}
+		internal override void InitializeList() => Fill(item => new Paragraph(item));
 
 		public new Paragraph this[int index] => (Paragraph)List[index];
 
@@ -166,13 +133,7 @@ namespace evrilix.ListLabel23.Dom
 	{
 		internal CollectionPropertyShapeAxis(DomItem item) : base(item) { }
 
-		internal override void InitializeList()
-		{
-			Clear();
-			int count = DomItem.ItemCount;
-			for (int index = 0; index < count; index++)
-				Insert(index, new PropertyShapeYAxis(DomItem[index]));
-		}
+		internal override void InitializeList() => Fill(item => new PropertyShapeYAxis(item));
 
 		public new PropertyShapeYAxis this[int index] => (PropertyShapeYAxis)List[index];
 
@@ -183,13 +144,7 @@ namespace evrilix.ListLabel23.Dom
 	{
 		internal CollectionRegions(DomItem item) : base(item) { }
 
-		internal override void InitializeList()
-		{
-			Clear();
-			int count = DomItem.ItemCount;
-			for (int index = 0; index < count; index++)
-				Insert(index, new Region(DomItem[index]));
-		}
+		internal override void InitializeList() => Fill(item => new Region(item));
 
 		public new Region this[int index] => (Region)List[index];
 
@@ -200,13 +155,7 @@ namespace evrilix.ListLabel23.Dom
 	{
 		internal CollectionReportParameters(DomItem item) : base(item) { }
 
-		internal override void InitializeList()
-		{
-			Clear();
-			int count = DomItem.ItemCount;
-			for (int index = 0; index < count; index++)
-				Insert(index, new ReportParameter(DomItem[index]));
-		}
+		internal override void InitializeList() => Fill(item => new ReportParameter(item));
 
 		public new ReportParameter this[int index] => (ReportParameter)List[index];
 
@@ -217,13 +166,7 @@ namespace evrilix.ListLabel23.Dom
 	{
 		internal CollectionReportParametersFromTemplates(DomItem item) : base(item) { }
 
-		internal override void InitializeList()
-		{
-			Clear();
-			int count = DomItem.ItemCount;
-			for (int index = 0; index < count; index++)
-				Insert(index, new ReportParameter(DomItem[index]));
-		}
+		internal override void InitializeList() => Fill(item => new ReportParameter(item));
 
 		public new ReportParameter this[int index] => (ReportParameter)List[index];
 
@@ -234,13 +177,7 @@ namespace evrilix.ListLabel23.Dom
 	{
 		internal CollectionRulerGuides(DomItem item) : base(item) { }
 
-		internal override void InitializeList()
-		{
-			Clear();
-			int count = DomItem.ItemCount;
-			for (int index = 0; index < count; index++)
-				Insert(index, new RulerGuide(DomItem[index]));
-		}
+		internal override void InitializeList() => Fill(item => new RulerGuide(item));
 
 		public new RulerGuide this[int index] => (RulerGuide)List[index];
 
@@ -251,13 +188,7 @@ namespace evrilix.ListLabel23.Dom
 	{
 		internal CollectionSignalItems(DomItem item) : base(item) { }
 
-		internal override void InitializeList()
-		{
-			Clear();
-			int count = DomItem.ItemCount;
-			for (int index = 0; index < count; index++)
-				Insert(index, new SignalItem(DomItem[index]));
-		}
+		internal override void InitializeList() => Fill(item => new SignalItem(item));
 
 		public new SignalItem this[int index] => (SignalItem)List[index];
 
@@ -268,13 +199,7 @@ namespace evrilix.ListLabel23.Dom
 	{
 		internal CollectionSumVariables(DomItem item) : base(item) { }
 
-		internal override void InitializeList()
-		{
-			Clear();
-			int count = DomItem.ItemCount;
-			for (int index = 0; index < count; index++)
-				Insert(index, new SumVariable(DomItem[index]));
-		}
+		internal override void InitializeList() => Fill(item => new SumVariable(item));
 
 		public new SumVariable this[int index] => (SumVariable)List[index];
 
@@ -285,13 +210,7 @@ namespace evrilix.ListLabel23.Dom
 	{
 		internal CollectionTextItems(DomItem item) : base(item) { }
 
-		internal override void InitializeList()
-		{
-			Clear();
-			int count = DomItem.ItemCount;
-			for (int index = 0; index < count; index++)
-				Insert(index, new TextItem(DomItem[index]));
-		}
+		internal override void InitializeList() => Fill(item => new TextItem(item));
 
 		public new TextItem this[int index] => (TextItem)List[index];
 
@@ -302,13 +221,7 @@ namespace evrilix.ListLabel23.Dom
 	{
 		internal CollectionUserVariables(DomItem item) : base(item) { }
 
-		internal override void InitializeList()
-		{
-			Clear();
-			int count = DomItem.ItemCount;
-			for (int index = 0; index < count; index++)
-				Insert(index, new UserVariable(DomItem[index]));
-		}
+		internal override void InitializeList() => Fill(item => new UserVariable(item));
 
 		public new UserVariable this[int index] => (UserVariable)List[index];
 
@@ -319,13 +232,7 @@ namespace evrilix.ListLabel23.Dom
 	{
 		internal CollectionTableLinesHeader(DomItem item) : base(item) { }
 
-		internal override void InitializeList()
-		{
-			Clear();
-			int count = DomItem.ItemCount;
-			for (int index = 0; index < count; index++)
-				Insert(index, new TableLineHeader(DomItem[index]));
-		}
+		internal override void InitializeList() => Fill(item => new TableLineHeader(item));
 
 		public new TableLineHeader this[int index] => (TableLineHeader)List[index];
 
@@ -336,13 +243,7 @@ namespace evrilix.ListLabel23.Dom
 	{
 		internal CollectionTableLinesData(DomItem item) : base(item) { }
 
-		internal override void InitializeList()
-		{
-			Clear();
-			int count = DomItem.ItemCount;
-			for (int index = 0; index < count; index++)
-				Insert(index, new TableLineData(DomItem[index]));
-		}
+		internal override void InitializeList() => Fill(item => new TableLineData(item));
 
 		public new TableLineData this[int index] => (TableLineData)List[index];
 
@@ -353,13 +254,7 @@ namespace evrilix.ListLabel23.Dom
 	{
 		internal CollectionTableLinesFooter(DomItem item) : base(item) { }
 
-		internal override void InitializeList()
-		{
-			Clear();
-			int count = DomItem.ItemCount;
-			for (int index = 0; index < count; index++)
-				Insert(index, new TableLineFooter(DomItem[index]));
-		}
+		internal override void InitializeList() => Fill(item => new TableLineFooter(item));
 
 		public new TableLineFooter this[int index] => (TableLineFooter)List[index];
 
@@ -370,13 +265,7 @@ namespace evrilix.ListLabel23.Dom
 	{
 		internal CollectionTableLinesGroupHeader(DomItem item) : base(item) { }
 
-		internal override void InitializeList()
-		{
-			Clear();
-			int count = DomItem.ItemCount;
-			for (int index = 0; index < count; index++)
-				Insert(index, new TableLineGroupHeader(DomItem[index]));
-		}
+		internal override void InitializeList() => Fill(item => new TableLineGroupHeader(item));
 
 		public new TableLineGroupHeader this[int index] => (TableLineGroupHeader)List[index];
 
@@ -387,13 +276,7 @@ namespace evrilix.ListLabel23.Dom
 	{
 		internal CollectionTableLinesGroupFooter(DomItem item) : base(item) { }
 
-		internal override void InitializeList()
-		{
-			Clear();
-			int count = DomItem.ItemCount;
-			for (int index = 0; index < count; index++)
-				Insert(index, new TableLineGroupFooter(DomItem[index]));
-		}
+		internal override void InitializeList() => Fill(item => new TableLineGroupFooter(item));
 
 		public new TableLineGroupFooter this[int index] => (TableLineGroupFooter)List[index];
 
@@ -404,52 +287,28 @@ namespace evrilix.ListLabel23.Dom
 	{
 		internal CollectionDrillDownLinks(DomItem item) : base(item) { }
 
-		internal override void InitializeList()
-		{
-			Clear();
-			int count = DomItem.ItemCount;
-			for (int index = 0; index < count; index++)
-				Insert(index, DomItem[index]);
-		}
+		internal override void InitializeList() => Fill(item => item);
 	}
 
 	public class CollectionFormulas : DomCollectionBase
 	{
 		internal CollectionFormulas(DomItem item) : base(item) { }
 
-		internal override void InitializeList()
-		{
-			Clear();
-			int count = DomItem.ItemCount;
-			for (int index = 0; index < count; index++)
-				Insert(index, DomItem[index]);
-		}
+		internal override void InitializeList() => Fill(item => item);
 	}
 
 	public class CollectionLayers : DomCollectionBase
 	{
 		internal CollectionLayers(DomItem item) : base(item) { }
 
-		internal override void InitializeList()
-		{
-			Clear();
-			int count = DomItem.ItemCount;
-			for (int index = 0; index < count; index++)
-				Insert(index, DomItem[index]);
-		}
+		internal override void InitializeList() => Fill(item => item);
 	}
 
 	public class CollectionTemplates : DomCollectionBase
 	{
 		internal CollectionTemplates(DomItem item) : base(item) { }
 
-		internal override void InitializeList()
-		{
-			Clear();
-			int count = DomItem.ItemCount;
-			for (int index = 0; index < count; index++)
-				Insert(index, DomItem[index]);
-		}
+		internal override void InitializeList() => Fill(item => item);
 	}
 
 	public class CollectionObjectBases : DomCollectionBase
@@ -457,38 +316,34 @@ namespace evrilix.ListLabel23.Dom
 		internal CollectionObjectBases(DomItem item) : base(item) { }
 
 		/// <summary>Wraps each native object in the class of its engine type name ("_Type").</summary>
-		internal override void InitializeList()
+		internal override void InitializeList() => Fill(Wrap);
+
+		private static DomItem Wrap(DomItem item)
 		{
-			Clear();
-			int count = DomItem.ItemCount;
-			for (int index = 0; index < count; index++)
+			string type = item.GetProperty("_Type");
+			ObjectBase obj;
+			switch (type)
 			{
-				DomItem item = DomItem[index];
-				string type = item.GetProperty("_Type");
-				ObjectBase obj;
-				switch (type)
-				{
-					case "Text": obj = new ObjectText(item); break;
-					case "Barcode": obj = new ObjectBarcode(item); break;
-					case "Drawing": obj = new ObjectDrawing(item); break;
-					case "Ellipse": obj = new ObjectEllipse(item); break;
-					case "Line": obj = new ObjectLine(item); break;
-					case "Rectangle": obj = new ObjectRectangle(item); break;
-					case "RTFText": obj = new ObjectRtf(item); break;
-					case "Input": obj = new ObjectInputEdit(item); break;
-					case "ReportContainer": obj = new ObjectReportContainer(item); break;
-					case "Template": obj = new ObjectTemplate(item); break;
-					case "PDF": obj = new ObjectPdf(item); break;
-					case "Gauge": obj = new ObjectGauge(item); break;
-					case "DataGraphic": obj = new ObjectDataGraphic(item); break;
-					case "LLX:LLChart": obj = new ObjectChart(item); break;
-					case "LLX:LLCheckbox": obj = new ObjectCheckbox(item); break;
-					case "LLX:LLCrosstab": obj = new ObjectCrosstab(item); break;
-					case "LLX:LlHTMLObject": obj = new ObjectHtml(item); break;
-					default: obj = type.StartsWith("LLX:") ? new ExtensionObject(type.Substring(4), item) : new ObjectBase(type, item); break;
-				}
-				Insert(index, obj);
+				case "Text": obj = new ObjectText(item); break;
+				case "Barcode": obj = new ObjectBarcode(item); break;
+				case "Drawing": obj = new ObjectDrawing(item); break;
+				case "Ellipse": obj = new ObjectEllipse(item); break;
+				case "Line": obj = new ObjectLine(item); break;
+				case "Rectangle": obj = new ObjectRectangle(item); break;
+				case "RTFText": obj = new ObjectRtf(item); break;
+				case "Input": obj = new ObjectInputEdit(item); break;
+				case "ReportContainer": obj = new ObjectReportContainer(item); break;
+				case "Template": obj = new ObjectTemplate(item); break;
+				case "PDF": obj = new ObjectPdf(item); break;
+				case "Gauge": obj = new ObjectGauge(item); break;
+				case "DataGraphic": obj = new ObjectDataGraphic(item); break;
+				case "LLX:LLChart": obj = new ObjectChart(item); break;
+				case "LLX:LLCheckbox": obj = new ObjectCheckbox(item); break;
+				case "LLX:LLCrosstab": obj = new ObjectCrosstab(item); break;
+				case "LLX:LlHTMLObject": obj = new ObjectHtml(item); break;
+				default: obj = type.StartsWith("LLX:") ? new ExtensionObject(type.Substring(4), item) : new ObjectBase(type, item); break;
 			}
+			return obj;
 		}
 
 		public new ObjectBase this[int index] => (ObjectBase)List[index];
@@ -500,16 +355,7 @@ namespace evrilix.ListLabel23.Dom
 	{
 		internal CollectionSubItemBases(DomItem item) : base(item) { }
 
-		internal override void InitializeList()
-		{
-			Clear();
-			int count = DomItem.ItemCount;
-			for (int index = 0; index < count; index++)
-			{
-				DomItem item = DomItem[index];
-				Insert(index, item.GetProperty("_Type") == "Table" ? new SubItemTable(item) : new SubItemBase(item));
-			}
-		}
+		internal override void InitializeList() => Fill(item => item.GetProperty("_Type") == "Table" ? new SubItemTable(item) : new SubItemBase(item));
 
 		public new SubItemBase this[int index] => (SubItemBase)List[index];
 
@@ -521,17 +367,11 @@ namespace evrilix.ListLabel23.Dom
 	{
 		internal CollectionTableFields(DomItem item) : base(item) { }
 
-		internal override void InitializeList()
+		internal override void InitializeList() => Fill(item =>
 		{
-			Clear();
-			int count = DomItem.ItemCount;
-			for (int index = 0; index < count; index++)
-			{
-				DomItem item = DomItem[index];
-				string type = item.GetProperty("_Type");
-				Insert(index, type == "Text" ? new TableFieldText(item) : type == "LLX:LLCheckbox" ? new TableFieldCheckbox(item) : new TableFieldBase(item));
-			}
-		}
+			string type = item.GetProperty("_Type");
+			return type == "Text" ? new TableFieldText(item) : type == "LLX:LLCheckbox" ? new TableFieldCheckbox(item) : new TableFieldBase(item);
+		});
 
 		public new TableFieldBase this[int index] => (TableFieldBase)List[index];
 
@@ -542,13 +382,7 @@ namespace evrilix.ListLabel23.Dom
 	{
 		internal CollectionProjectParameters(DomItem item) : base(item) { }
 
-		internal override void InitializeList()
-		{
-			Clear();
-			int count = DomItem.ItemCount;
-			for (int index = 0; index < count; index++)
-				Insert(index, new ProjectParameter(DomItem[index]));
-		}
+		internal override void InitializeList() => Fill(item => new ProjectParameter(item));
 
 		public new ProjectParameter this[int index] => (ProjectParameter)List[index];
 
@@ -577,13 +411,7 @@ namespace evrilix.ListLabel23.Dom
 			_parent = parent;
 		}
 
-		internal override void InitializeList()
-		{
-			Clear();
-			int count = DomItem.ItemCount;
-			for (int index = 0; index < count; index++)
-				Insert(index, new CollectionVariableColumn(DomItem[index]));
-		}
+		internal override void InitializeList() => Fill(item => new CollectionVariableColumn(item));
 
 		public new CollectionVariableColumn this[int index] => (CollectionVariableColumn)List[index];
 
