@@ -25,7 +25,8 @@ a = DummyAuthorizer(); a.add_user('ftpuser', 'ftppass', '/tmp/ftproot', perm='el
 h = FTPHandler; h.authorizer = a; h.abstracted_fs = DosFS; h.passive_ports = range(30000, 30100)
 FTPServer(('127.0.0.1', 2121), h).serve_forever()
 PY
-  nohup /usr/bin/python3 /tmp/ftpserver006.py >/tmp/ftpserver006.log 2>&1 &
+  # started in its root: it resolves paths against its working folder, which must outlive the caller's
+  (cd /tmp/ftproot && nohup /usr/bin/python3 /tmp/ftpserver006.py >/tmp/ftpserver006.log 2>&1 &)
 fi
 if ! (exec 3<>/dev/tcp/127.0.0.1/2222) 2>/dev/null; then
   id sftpuser >/dev/null 2>&1 || useradd -d /tmp/sftproot -s /bin/sh sftpuser || true
