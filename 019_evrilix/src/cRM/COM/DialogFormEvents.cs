@@ -6,7 +6,7 @@ namespace evrilix.cRM.COM
     /// With no class interface generated, COM callers see only IDialogFormEvents.
     /// </summary>
     [ClassInterface(ClassInterfaceType.None)]
-    internal class DialogFormEvents : IDialogFormEvents
+    internal class DialogFormEvents : System.MarshalByRefObject, IDialogFormEvents
     {
         public delegate void ExecuteFctEventHandler(string name);
 
@@ -15,6 +15,14 @@ namespace evrilix.cRM.COM
         public delegate void TimerEventEventHandler(string name);
 
         public event TimerEventEventHandler TimerEventEvent;
+
+        /// <summary>
+        /// The form calls the sink back from the host's domain for as long as the dialog is open.
+        /// </summary>
+        public override object InitializeLifetimeService()
+        {
+            return null;
+        }
 
         public void ExecuteFct(string name)
         {
