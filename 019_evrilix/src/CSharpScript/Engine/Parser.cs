@@ -922,8 +922,8 @@ namespace evrilix.CSharpScript.Engine
 
         private void AddcRMUsings()
         {
-            // Either host object name triggers the extra namespace.
-            if (SOC.HostObjects.Find(h => (h.Name == Constants.PARSER.CRMFIELDNAME || h.Name == Constants.PARSER.HOSTAPPFIELDNAME)) != null)
+            // Any of the three host object names triggers the extra namespace.
+            if (SOC.HostObjects.Find(h => (h.Name == Constants.PARSER.CRMFIELDNAME || h.Name == Constants.PARSER.HOSTAPPFIELDNAME || h.Name == Constants.PARSER.SQLSHELLFIELDNAME)) != null)
             {
                 _predefinedUsings.Add("evrilix.cRM.COM");
             }
