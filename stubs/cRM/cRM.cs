@@ -1,7 +1,8 @@
 // Stand-in for the CRM program's automation server (ProgID "cRM.Application"), which can't be had here.
 // Written from the late-bound calls of 019_evrilix/src/cRM/COM, with their spellings and shapes (methods vs
 // properties, argument counts, case). It holds a demo project in memory (views over tables of records,
-// users, appointments, todos, categories) and computes results from that data. Indexes start at 0.
+// users, appointments, todos, categories) and computes results from that data. Indexes start at 0. It is a trial copy
+// without a serial number.
 // Values are typed object where the wrappers read them back through ToString. Not runnable here:
 // WebElement.IE (Internet Explorer), dialogs and printing (they report false or an empty choice).
 using System;
@@ -62,8 +63,8 @@ namespace cRM
 		public object ProductVersion { get; set; } = 23;
 		public object Version { get; set; } = 23;
 		public object MainWindowHandle { get; set; } = 0;
-		public object SerialNumber { get; set; } = "DEMO-0001";
-		public object TrialVersion { get; set; } = false;
+		public object SerialNumber { get; set; } = "";
+		public object TrialVersion { get; set; } = true;
 		public object UILanguageID { get; set; } = 1031;
 		public object timemanagerType { get; set; } = 1;
 		public object Visible { get; set; } = true;
