@@ -25,13 +25,14 @@ namespace cRM
 		public override object InitializeLifetimeService() { return null; }
 	}
 
-	/// <summary>An indexed list of objects, as the automation lists are.</summary>
+	/// <summary>An indexed list of objects, as the automation lists are. The members of the generic lists are virtual:
+	/// Mono aborts on a call of a non-virtual member of a generic class through a proxy from another domain.</summary>
 	public class Items<T> : Dispatch where T : class
 	{
 		public readonly List<T> List = new List<T>();
-		public object Count { get { return List.Count; } }
-		public T Item(long index) { return index >= 0 && index < List.Count ? List[(int)index] : null; }
-		public bool Remove(long index) { if (Item(index) == null) return false; List.RemoveAt((int)index); return true; }
+		public virtual object Count { get { return List.Count; } }
+		public virtual T Item(long index) { return index >= 0 && index < List.Count ? List[(int)index] : null; }
+		public virtual bool Remove(long index) { if (Item(index) == null) return false; List.RemoveAt((int)index); return true; }
 	}
 
 	/// <summary>A list whose items are also found by name.</summary>
@@ -39,7 +40,7 @@ namespace cRM
 	{
 		private readonly Func<T, string> name;
 		public Named(Func<T, string> name) { this.name = name; }
-		public T ItemByName(string itemName) { return List.Find(i => name(i) == itemName); }
+		public virtual T ItemByName(string itemName) { return List.Find(i => name(i) == itemName); }
 	}
 
 	[ProgId("cRM.Application")]
@@ -567,14 +568,14 @@ namespace cRM
 		private Func<T, bool> filter = e => true;
 		public Entries(Project project) { this.project = project; }
 		private List<T> Shown { get { return All.Where(filter).ToList(); } }
-		public object Count { get { return Shown.Count; } }
-		public T Add() { T e = new T(); e.Init(project, () => { if (!All.Contains(e)) All.Add(e); }, () => All.Remove(e)); return e; }
-		public T Item(long index) { return index >= 0 && index < Shown.Count ? Shown[(int)index] : null; }
-		public T ItemByUniqueID(string id) { return All.Find(e => e.UniqueID.Equals(id)); }
-		public bool Remove(long index) { T e = Item(index); return e != null && All.Remove(e); }
-		public bool RemoveAll() { All.Clear(); return true; }
+		public virtual object Count { get { return Shown.Count; } }
+		public virtual T Add() { T e = new T(); e.Init(project, () => { if (!All.Contains(e)) All.Add(e); }, () => All.Remove(e)); return e; }
+		public virtual T Item(long index) { return index >= 0 && index < Shown.Count ? Shown[(int)index] : null; }
+		public virtual T ItemByUniqueID(string id) { return All.Find(e => e.UniqueID.Equals(id)); }
+		public virtual bool Remove(long index) { T e = Item(index); return e != null && All.Remove(e); }
+		public virtual bool RemoveAll() { All.Clear(); return true; }
 		/// <summary>filterType 0: all, 1: of the user, 2: of the host record.</summary>
-		public bool SetFilter(long filterType, string hostDatabase, object hostRecordID, string userName)
+		public virtual bool SetFilter(long filterType, string hostDatabase, object hostRecordID, string userName)
 		{
 			filter = e => filterType == 0 || (filterType == 1 ? e.User.Equals(userName) : e.HostDatabase.Equals(hostDatabase) && e.HostRecordID.ToString() == hostRecordID.ToString());
 			return true;
