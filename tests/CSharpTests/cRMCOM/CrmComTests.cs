@@ -193,8 +193,9 @@ namespace cRMCOMTests
             Assert.Equal("Syntax error", shell.LastError.ErrorText);
         }
 
-        [Fact]
-        public void CSharpScript_UsesCrm()
+        // Runs a script in the engine's own domain with the named host objects (cRM, SQLShell) of the stand-in;
+        // Host.Call records its arguments, Host.Click presses a button of the stand-in's dialog.
+        List<string> RunScript(string script, params string[] hostObjects)
         {
             var calls = new List<string>();
             var errors = new List<string>();
@@ -203,14 +204,47 @@ namespace cRMCOMTests
             w.SetOption("evrilixCSharpScriptUseErrorCallback", "true");
             w.AddErrorCallback();
             w.InitializeDomain(2);
-            w.AddHostObject("cRM", app, (uint)Process.GetCurrentProcess().Id);
+            foreach (string name in hostObjects)
+                w.AddHostObject(name, name == "cRM" ? (object)app : new cRM.SQLShell(app.Projects[0]), (uint)Process.GetCurrentProcess().Id);
             w.AddMethod("Host", "Call");
+            w.AddMethod("Host", "Click");
+            w.GetCSharpScriptUnmanagedWrapper().FunctionHandlers.Add((o, n, p) => n == "Click" ? app.DialogForm.Click((string)p[0]) : (object)null);
             w.GetCSharpScriptUnmanagedWrapper().FunctionHandlers.Add((o, n, p) => { calls.Add(string.Join(",", p)); return null; });
             w.GetCSharpScriptUnmanagedWrapper().ErrorHandlers.Add((t, l, pos, m) => errors.Add(m));
-            w.LoadScript("<!--#include ref=\"" + typeof(cRM.Application).Assembly.Location + "\"-->\n"
-                + "Project p = cRM.Login(\"Demo\", \"ben\", \"b2\");\nHost.Call(cRM.AppTitle, p.Users.CurrentUser.FirstName, p.OpenNewViewByName(\"Address\").RecCount);");
+            w.LoadScript("<!--#include ref=\"" + typeof(cRM.Application).Assembly.Location + "\"-->\n" + script);
             Assert.Empty(errors);
-            Assert.Equal(new[] { "cRM,Ben,3" }, calls);
+            return calls;
+        }
+
+        [Fact]
+        public void CSharpScript_UsesCrm()
+        {
+            Assert.Equal(new[] { "cRM,Ben,3" }, RunScript("Project p = cRM.Login(\"Demo\", \"ben\", \"b2\");\n"
+                + "Host.Call(cRM.AppTitle, p.Users.CurrentUser.FirstName, p.OpenNewViewByName(\"Address\").RecCount);", "cRM"));
+        }
+
+        [Fact]
+        public void CSharpScript_ListsOfCrm()
+        {
+            Assert.Equal(new[] { "2,ben,1" }, RunScript("Project p = cRM.Login(\"Demo\", \"anna\", \"a1\");\n"
+                + "Appointment a = p.TimeManager.Appointments.Add();\na.Subject = \"Visit\";\na.Save();\n"
+                + "Host.Call(p.Users.Count, p.Users.Item(1).LoginName, p.TimeManager.Appointments.Count);", "cRM"));
+            Assert.Equal("Visit", app.Projects[0].timemanager.Appointments.Item(0).Subject);
+        }
+
+        [Fact]
+        public void CSharpScript_DialogHandlerIsCalled()
+        {
+            Assert.Equal(new[] { "OK pressed", "True" }, RunScript("DialogForm f = cRM.DialogForm;\nf.DefineFctStart();\n"
+                + "f.DefineFct(\"OK\", \"\", false, true, 0);\nf.BindFctHandler(\"OK\", () => Host.Call(\"OK pressed\"));\nf.Show();\n"
+                + "Host.Call(Host.Click(\"OK\"));", "cRM"));
+        }
+
+        [Fact]
+        public void CSharpScript_SQLShellAlone()
+        {
+            Assert.Equal(new[] { "1" }, RunScript("Host.Call(SQLShell.ExecuteCommandRaw(\"UPDATE Address SET City = 'Potsdam' WHERE ID = '3'\"));", "SQLShell"));
+            Assert.Equal("Potsdam", app.Projects[0].Config("Address").Rows[2]["City"]);
         }
     }
 }
