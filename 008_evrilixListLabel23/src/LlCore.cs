@@ -425,7 +425,9 @@ namespace evrilix.ListLabel23
 		public int LlSelectFileDlgTitleEx(IntPtr parentWindow, string title, LlProject projectType, ref string projectFile) => 0;
 
 		public void LlPreviewSetTempPath(string path) => TempPath = path;
-		public int LlPreviewDisplay(string previewFile, string tempPath, IntPtr parentWindow) => 0;
+		/// <summary>Shows the preview file (in tempPath when one is given) in the engine's preview window until the user closes it.</summary>
+		public int LlPreviewDisplay(string previewFile, string tempPath, IntPtr parentWindow) =>
+			LLException.CheckReturn(PreviewViewer.Show(string.IsNullOrEmpty(tempPath) ? previewFile : Path.Combine(tempPath, Path.GetFileName(previewFile)), parentWindow));
 
 		public void LlPreviewDeleteFiles(string previewFile, string tempPath)
 		{

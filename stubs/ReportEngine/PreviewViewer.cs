@@ -1,9 +1,10 @@
 // Stand-in for the native preview viewer control: answers the window messages the wrapper's preview control
 // sends (load file, page count, current page, file name, zoom) and paints the current page of a preview file
-// of this engine (PreviewStorage) into the control's window.
+// of this engine (PreviewStorage) into the control's window; and for the engine's preview window (Show).
 using System;
 using System.Collections.Generic;
 using System.Drawing;
+using System.IO;
 using System.Text;
 using System.Windows.Forms;
 
@@ -11,6 +12,7 @@ namespace ReportEngine
 {
 	public static class PreviewViewer
 	{
+		public const int ErrNoPreviewFiles = -17;
 		private const int GetCurPage = 1032, GetFileName = 1033, GetPageCount = 1036, GetZoom = 1038, LoadFile = 1039, SetCurPage = 1047, SetZoom = 1052;
 
 		private sealed class View { public IntPtr Storage; public string File = string.Empty; public int Page; public int Zoom = 100; public bool Painted; }
@@ -50,6 +52,43 @@ namespace ReportEngine
 				case GetZoom: return view.Zoom;
 				case SetZoom: view.Zoom = (int)wParam; return 0;
 				default: return 0;
+			}
+		}
+
+		/// <summary>Loads a preview file into a viewer window: the file is deleted when the window loads another or closes.</summary>
+		public static int Load(IntPtr window, string file, bool deleteOnClose) => Send(window, LoadFile, (IntPtr)(deleteOnClose ? 4 : 0), file);
+
+		/// <summary>Shows a preview file in a window with page buttons until the user closes it; -17 when it is no preview file.</summary>
+		public static int Show(string file, IntPtr owner)
+		{
+			using (var form = new Form { Name = "ReportEnginePreview", Text = Path.GetFileName(file), Width = 640, Height = 860, StartPosition = FormStartPosition.CenterScreen })
+			{
+				var view = new Panel { Dock = DockStyle.Fill, BackColor = Color.Gray };
+				var page = new ToolStripLabel();
+				var tools = new ToolStrip();
+				void Go(int delta)
+				{
+					Send(view.Handle, SetCurPage, (IntPtr)(Send(view.Handle, GetCurPage, IntPtr.Zero, null) + delta), null);
+					page.Text = (Send(view.Handle, GetCurPage, IntPtr.Zero, null) + 1) + " / " + Send(view.Handle, GetPageCount, IntPtr.Zero, null);
+				}
+				tools.Items.Add("<", null, (s, e) => Go(-1));
+				tools.Items.Add(">", null, (s, e) => Go(1));
+				tools.Items.Add(page);
+				view.Resize += (s, e) => view.Invalidate();
+				form.Controls.Add(view);
+				form.Controls.Add(tools);
+				try
+				{
+					if (Load(view.Handle, file, false) == 0) return ErrNoPreviewFiles;
+					Go(0);
+					form.ShowDialog(Control.FromHandle(owner));
+					return 0;
+				}
+				finally
+				{
+					Load(view.Handle, string.Empty, false);
+					lock (Views) Views.Remove(view.Handle);
+				}
 			}
 		}
 
