@@ -435,7 +435,13 @@ namespace evrilix.ListLabel23
 			if (File.Exists(file)) File.Delete(file);
 		}
 
-		public int LlAssociatePreviewControl(IntPtr control, int flags) => 0;
+		/// <summary>Associates the job with a preview control's window (none for IntPtr.Zero); flag 1: the control deletes the file when done.</summary>
+		public int LlAssociatePreviewControl(IntPtr control, int flags)
+		{
+			Job.PreviewWindow = control;
+			Job.PreviewDeleteOnClose = (flags & 1) != 0;
+			return 0;
+		}
 
 		public void LlTriggerExport(int sessionHandle, string reportId, string exportFormat, int flags) => LLException.CheckReturn(-57);
 

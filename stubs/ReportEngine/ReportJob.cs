@@ -74,6 +74,9 @@ namespace ReportEngine
 		public string CurrentTable => _tableIndex < _rootTables.Count ? _rootTables[_tableIndex] : string.Empty;
 		public int RootTableCount => _rootTables.Count;
 		public string LastOutputFile { get; private set; }
+		/// <summary>The viewer window (PreviewViewer) associated with the job: a preview print is loaded into it.</summary>
+		public IntPtr PreviewWindow { get; set; }
+		public bool PreviewDeleteOnClose { get; set; }
 
 		private List<string> _rootTables = new List<string>();
 		private int _tableIndex;
@@ -310,6 +313,7 @@ namespace ReportEngine
 					string file = string.IsNullOrEmpty(previewFile) ? Path.ChangeExtension(string.IsNullOrEmpty(ProjectFile) ? Path.GetTempFileName() : ProjectFile, ".ll") : previewFile;
 					writer.Write("PRV", file);
 					LastOutputFile = file;
+					if (PreviewWindow != IntPtr.Zero) PreviewViewer.Load(PreviewWindow, file, PreviewDeleteOnClose);
 				}
 				else
 					LastOutputFile = writer.PrintTo(PrinterOf(ProjectFile));
