@@ -60,7 +60,7 @@ namespace evrilix.ListLabel23
 		private ReportJob _job;
 		private LlCallbackHandler _callback;
 		private readonly Dictionary<IntPtr, string> _expressions = new Dictionary<IntPtr, string>();
-		private readonly Dictionary<IntPtr, string> _rtfTexts = new Dictionary<IntPtr, string>();
+		private readonly Dictionary<IntPtr, RtfEditor> _rtfObjects = new Dictionary<IntPtr, RtfEditor>();
 		private readonly Dictionary<int, object> _aggregateCache = new Dictionary<int, object>();
 		private string _exprError = string.Empty;
 		private int _nextHandle = 1;
@@ -624,21 +624,31 @@ namespace evrilix.ListLabel23
 		public IntPtr LlRTFCreateObject()
 		{
 			var handle = (IntPtr)_nextHandle++;
-			_rtfTexts[handle] = string.Empty;
+			_rtfObjects[handle] = new RtfEditor();
 			return handle;
 		}
 
-		public void LlRTFDeleteObject(IntPtr handle) => _rtfTexts.Remove(handle);
-		public string LlRTFGetText(IntPtr handle, int flags) => LlRTFGetText(handle, LlRTFTextMode.RTF, LlRTFContentMode.Raw);
-		public string LlRTFGetText(IntPtr handle, LlRTFTextMode textMode, LlRTFContentMode contentMode) => _rtfTexts.TryGetValue(handle, out string text) ? text : string.Empty;
-		public void LlRTFSetText(IntPtr handle, string text) => _rtfTexts[handle] = text;
-		public void LlRTFSetText(IntPtr handle, string text, int flags) => _rtfTexts[handle] = text;
+		public void LlRTFDeleteObject(IntPtr handle) => _rtfObjects.Remove(handle);
+		/// <summary>flags: 1 plain text (else RTF), 4 the selection only.</summary>
+		public string LlRTFGetText(IntPtr handle, int flags) => _rtfObjects.TryGetValue(handle, out RtfEditor editor) ? editor.GetText((flags & 1) != 0, (flags & 4) != 0) : string.Empty;
+		public string LlRTFGetText(IntPtr handle, LlRTFTextMode textMode, LlRTFContentMode contentMode) => LlRTFGetText(handle, textMode == LlRTFTextMode.Plain ? 1 : 0);
+		public void LlRTFSetText(IntPtr handle, string text) => LlRTFSetText(handle, text, 0);
+		/// <summary>flags: 4 replaces the selection.</summary>
+		public void LlRTFSetText(IntPtr handle, string text, int flags) => _rtfObjects[handle].SetText(text, (flags & 4) != 0);
 		public void LlRTFCopyToClipboard(IntPtr handle) => System.Windows.Forms.Clipboard.SetText(LlRTFGetText(handle, LlRTFTextMode.RTF, LlRTFContentMode.Raw));
-		public int LlRTFEditObject(IntPtr handle, IntPtr window, IntPtr printerDC, LlProject projectType, bool modal) => 0;
-		public int LlRTFEditorGetRTFControlHandle(IntPtr handle) => 0;
+		/// <summary>Hosts the engine's editor in the window; the project type and printer are not used by the stand-in's editor.</summary>
+		public int LlRTFEditObject(IntPtr handle, IntPtr window, IntPtr printerDC, LlProject projectType, bool modal) => _rtfObjects[handle].Edit(window) ? 0 : LLException.CheckReturn(ReportJob.ErrParameter);
+		public int LlRTFEditorGetRTFControlHandle(IntPtr handle) => (int)_rtfObjects[handle].Window;
 		public void LlRTFEditorInvokeAction(IntPtr handle, int action) { }
 		public void LlRTFEditorProhibitAction(IntPtr handle, int action) { }
-		public void LlRTFEditorSetEventSink(IntPtr handle, IntPtr sink) { }
+
+		/// <summary>The editor reports text and selection changes to the sink (an ILlRtfEventSink's IUnknown; none for IntPtr.Zero).</summary>
+		public void LlRTFEditorSetEventSink(IntPtr handle, IntPtr sink)
+		{
+			var events = sink == IntPtr.Zero ? null : (ILlRtfEventSink)System.Runtime.InteropServices.Marshal.GetObjectForIUnknown(sink);
+			_rtfObjects[handle].ContentsChanged = () => events?.OnContentsChanged();
+			_rtfObjects[handle].SelectionChanged = (start, end) => events?.OnSelectionChanged(0, start, end);
+		}
 
 		#endregion
 

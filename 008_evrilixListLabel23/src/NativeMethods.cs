@@ -1,5 +1,5 @@
 // Native entry points the wrapper calls directly: the engine's control and viewer functions go to the
-// stand-in report engine (stubs/ReportEngine), window messages to its viewer control (PreviewViewer); events are the operating system's.
+// stand-in report engine (stubs/ReportEngine), window messages to its RTF editor (RtfEditor) or viewer control (PreviewViewer); events are the operating system's.
 using System;
 using System.Runtime.InteropServices;
 using System.Text;
@@ -36,8 +36,9 @@ namespace evrilix.ListLabel23
 		internal static void LlPrintAbort32(int job) => ReportJob.Get(job)?.Abort();
 		internal static void LlPrintAbort64(int job) => ReportJob.Get(job)?.Abort();
 
-		/// <summary>Window messages go to the stand-in's viewer control (PreviewViewer); other windows get 0.</summary>
-		internal static IntPtr SendMessage(IntPtr hWnd, uint msg, IntPtr wParam, IntPtr lParam) => (IntPtr)PreviewViewer.Send(hWnd, msg, wParam, lParam);
+		/// <summary>Window messages go to the stand-in's RTF editor (RtfEditor) or viewer control (PreviewViewer); other windows get 0.</summary>
+		internal static IntPtr SendMessage(IntPtr hWnd, uint msg, IntPtr wParam, IntPtr lParam) =>
+			(IntPtr)(RtfEditor.IsEditorWindow(hWnd) ? RtfEditor.Send(hWnd, msg, wParam, lParam) : PreviewViewer.Send(hWnd, msg, wParam, lParam));
 		internal static IntPtr SendMessage(IntPtr hWnd, uint msg, IntPtr wParam, string lParam) => (IntPtr)PreviewViewer.Send(hWnd, msg, wParam, lParam);
 		internal static IntPtr SendMessage(IntPtr hWnd, uint msg, string wParam, string lParam) => (IntPtr)PreviewViewer.Send(hWnd, msg, IntPtr.Zero, lParam);
 		internal static IntPtr SendMessage(IntPtr hWnd, uint msg, IntPtr wParam, StringBuilder lParam) => (IntPtr)PreviewViewer.Send(hWnd, msg, wParam, lParam);
