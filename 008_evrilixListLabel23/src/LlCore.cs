@@ -236,9 +236,9 @@ namespace evrilix.ListLabel23
 				.Save(IntPtr.Zero, itemId, type, null, IntPtr.Zero, string.Join("\t", type, parentId, string.Empty)));
 		public static ILlRepositoryItemDescriptor LlRepositoryCreateItemFromBLOB(string descriptor) => new LlRepositoryItemDescriptorBlob(descriptor);
 
-		/// <summary>The engine keeps no string resources here: an empty text for every id.</summary>
-		public string LoadString(int id) => string.Empty;
-		public static string LoadString(int job, int id) => string.Empty;
+		/// <summary>The engine's resource string of the id (EngineStrings); empty for an id it has none for.</summary>
+		public string LoadString(int id) => LoadString(Handle, id);
+		public static string LoadString(int job, int id) => EngineStrings.Get(EngineStrings.Module, (uint)id) ?? string.Empty;
 
 		#endregion
 

@@ -146,6 +146,21 @@ namespace ListLabel
         }
 
         [Fact]
+        public void EngineStringsNameColourSchemesParameterTypesAndMissingData()
+        {
+            using var ll = new ListLabel();
+            var names = evrilix.ListLabel23.AdhocDesign.Designs.DesignHelper.GetLlColorSchemes(ll.Core).Item2;
+            Assert.Equal("Under Water", names[1]);
+            Assert.DoesNotContain(string.Empty, names);
+            var function = new DesignerFunction { FunctionName = "Text", ResultType = LlParamType.String };
+            ((evrilix.ListLabel23.DesignerExtensions.IDesignerFunction)function).GetDescr(out string description);
+            Assert.Contains("\t{String}\t", description);
+            ll.SetDataBinding(new DataSet(), string.Empty);
+            var error = Assert.Throws<LL_NoData_Exception>(() => ll.Export(new ExportConfiguration(LlExportTarget.Pdf, Path.Combine(_dir, "x.pdf"), Path.Combine(_dir, "x.lst"))));
+            Assert.Contains("no table", error.Message);
+        }
+
+        [Fact]
         public void MailJobSendsExportedFileOverSmtp()
         {
             string txt = Path.Combine(_dir, "scans.txt");
