@@ -1,5 +1,6 @@
 // Writes the stand-in engine's printed sections as real files: PDF (a minimal PDF written here), text, HTML, CSV,
-// XML, a picture or SVG of the first page; and prints them through System.Drawing.Printing, or into a folder when the machine has no printer.
+// an Excel workbook (ClosedXML), XML, a picture or SVG of the first page; and prints them through System.Drawing.Printing,
+// or into a folder when the machine has no printer.
 using System;
 using System.Collections.Generic;
 using System.Drawing;
@@ -9,6 +10,7 @@ using System.IO;
 using System.Linq;
 using System.Net;
 using System.Text;
+using ClosedXML.Excel;
 
 namespace ReportEngine
 {
@@ -45,7 +47,8 @@ namespace ReportEngine
 				case "PDF": File.WriteAllBytes(path, Pdf()); return true;
 				case "TXT": case "TXT_LAYOUT": File.WriteAllText(path, string.Join(Environment.NewLine, Pages().SelectMany(p => p)), Encoding.UTF8); return true;
 				case "HTML": case "XHTML": case "MHTML": case "JQM": File.WriteAllText(path, Html(), Encoding.UTF8); return true;
-				case "CSV": case "XLS": File.WriteAllText(path, Csv(), Encoding.UTF8); return true;
+				case "CSV": File.WriteAllText(path, Csv(), Encoding.UTF8); return true;
+				case "XLS": Workbook(path); return true;
 				case "XML": File.WriteAllText(path, Xml(), Encoding.UTF8); return true;
 				case "PRV": File.WriteAllText(path, PreviewHeader + "\n" + string.Join("\f\n", Pages().Select(p => string.Join("\n", p))), Encoding.UTF8); return true;
 				case "PICTURE_PNG": case "PICTURE_JPEG": case "SVG": return Picture(target.ToUpperInvariant(), path);
@@ -135,6 +138,24 @@ namespace ReportEngine
 				foreach (var r in s.Pages.SelectMany(p => p)) sb.AppendLine(string.Join(";", r.Select(CsvCell)));
 			}
 			return sb.ToString();
+		}
+
+		/// <summary>An xlsx workbook whatever the file's extension: one sheet, each section's column header and rows below the last.</summary>
+		private void Workbook(string path)
+		{
+			using (var workbook = new XLWorkbook())
+			using (var file = File.Create(path))
+			{
+				var sheet = workbook.AddWorksheet();
+				int row = 1;
+				foreach (var s in _sections)
+					foreach (var cells in new[] { s.Columns.Select(Short).ToArray() }.Concat(s.Pages.SelectMany(p => p)))
+					{
+						for (int c = 0; c < cells.Length; c++) sheet.Cell(row, c + 1).Value = cells[c];
+						row++;
+					}
+				workbook.SaveAs(file);
+			}
 		}
 
 		private string Xml()

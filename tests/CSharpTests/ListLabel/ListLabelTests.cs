@@ -146,6 +146,19 @@ namespace ListLabel
         }
 
         [Fact]
+        public void ExcelExportWritesWorkbookWithHeaderAndRows()
+        {
+            using var ll = new ListLabel();
+            ll.SetDataBinding(Scans(), "Scans");
+            string xlsx = Path.Combine(_dir, "scans.xlsx");
+            ll.Export(new ExportConfiguration(LlExportTarget.Xlsx, xlsx, Path.Combine(_dir, "report.lst")) { ShowResult = false });
+            using var workbook = new ClosedXML.Excel.XLWorkbook(xlsx);
+            var sheet = workbook.Worksheets.Single();
+            Assert.Equal(new[] { "Barcode", "Menge" }, sheet.Row(1).Cells(1, 2).Select(c => c.GetString()));
+            Assert.Equal(new[] { "0815-B", "5" }, sheet.Row(3).Cells(1, 2).Select(c => c.GetString()));
+        }
+
+        [Fact]
         public void EngineStringsNameColourSchemesParameterTypesAndMissingData()
         {
             using var ll = new ListLabel();
