@@ -146,6 +146,24 @@ namespace ListLabel
         }
 
         [Fact]
+        public void PreviewControlWithIncrementalPreviewGetsThePrintedPages()
+        {
+            using var form = new Form { Width = 400, Height = 500 };
+            using var control = new ListLabelPreviewControl { Dock = DockStyle.Fill };
+            form.Controls.Add(control);
+            form.Show();
+            using var ll = new ListLabel { PreviewControl = control };
+            ll.SetDataBinding(Scans(), "Scans");
+            ll.AutoProjectFile = Path.Combine(_dir, "report.lst");
+            ll.AutoProjectType = LlProject.List;
+            ll.AutoShowSelectFile = false;
+            ll.AutoShowPrintOptions = false;
+            ll.AutoDestination = LlPrintMode.PreviewControl;
+            ll.Print();
+            Assert.Equal(1, control.PageCount);
+        }
+
+        [Fact]
         public void ExcelExportWritesWorkbookWithHeaderAndRows()
         {
             using var ll = new ListLabel();
