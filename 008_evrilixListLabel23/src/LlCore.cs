@@ -394,7 +394,15 @@ namespace evrilix.ListLabel23
 		public void LlPrintSetBoxText(string text, int percentage) { }
 		public void LlPrintAbort() => Job.Abort();
 		public int LlPrintEnd() => LlPrintEnd(0);
-		public int LlPrintEnd(int pages) => _job == null ? 0 : LLException.CheckReturn(_job.PrintEnd(LlGetOptionString(LlOptionString.PreviewFileName)));
+		public int LlPrintEnd(int pages) => _job == null ? 0 : LLException.CheckReturn(_job.PrintEnd(PreviewFileName()));
+
+		/// <summary>The preview file to write: the option PreviewFileName (else the project's name with ".ll"), moved into the temp path when one is set.</summary>
+		private string PreviewFileName()
+		{
+			string file = LlGetOptionString(LlOptionString.PreviewFileName);
+			if (string.IsNullOrEmpty(TempPath)) return file;
+			return Path.Combine(TempPath, Path.GetFileName(string.IsNullOrEmpty(file) ? Path.ChangeExtension(_job.ProjectFile, ".ll") : file));
+		}
 
 		public int LlPrintGetOption(LlPrintOption option) => option switch
 		{
