@@ -60,7 +60,7 @@ namespace evrilix.ListLabel23
 		private ReportJob _job;
 		private LlCallbackHandler _callback;
 		private readonly Dictionary<IntPtr, string> _expressions = new Dictionary<IntPtr, string>();
-		private readonly Dictionary<IntPtr, string> _rtfTexts = new Dictionary<IntPtr, string>();
+		private readonly Dictionary<IntPtr, RtfEditor> _rtfObjects = new Dictionary<IntPtr, RtfEditor>();
 		private readonly Dictionary<int, object> _aggregateCache = new Dictionary<int, object>();
 		private string _exprError = string.Empty;
 		private int _nextHandle = 1;
@@ -236,9 +236,9 @@ namespace evrilix.ListLabel23
 				.Save(IntPtr.Zero, itemId, type, null, IntPtr.Zero, string.Join("\t", type, parentId, string.Empty)));
 		public static ILlRepositoryItemDescriptor LlRepositoryCreateItemFromBLOB(string descriptor) => new LlRepositoryItemDescriptorBlob(descriptor);
 
-		/// <summary>The engine keeps no string resources here: an empty text for every id.</summary>
-		public string LoadString(int id) => string.Empty;
-		public static string LoadString(int job, int id) => string.Empty;
+		/// <summary>The engine's resource string of the id (EngineStrings); empty for an id it has none for.</summary>
+		public string LoadString(int id) => LoadString(Handle, id);
+		public static string LoadString(int job, int id) => EngineStrings.Get(EngineStrings.Module, (uint)id) ?? string.Empty;
 
 		#endregion
 
@@ -394,7 +394,15 @@ namespace evrilix.ListLabel23
 		public void LlPrintSetBoxText(string text, int percentage) { }
 		public void LlPrintAbort() => Job.Abort();
 		public int LlPrintEnd() => LlPrintEnd(0);
-		public int LlPrintEnd(int pages) => _job == null ? 0 : LLException.CheckReturn(_job.PrintEnd(LlGetOptionString(LlOptionString.PreviewFileName)));
+		public int LlPrintEnd(int pages) => _job == null ? 0 : LLException.CheckReturn(_job.PrintEnd(PreviewFileName()));
+
+		/// <summary>The preview file to write: the option PreviewFileName (else the project's name with ".ll"), moved into the temp path when one is set.</summary>
+		private string PreviewFileName()
+		{
+			string file = LlGetOptionString(LlOptionString.PreviewFileName);
+			if (string.IsNullOrEmpty(TempPath)) return file;
+			return Path.Combine(TempPath, Path.GetFileName(string.IsNullOrEmpty(file) ? Path.ChangeExtension(_job.ProjectFile, ".ll") : file));
+		}
 
 		public int LlPrintGetOption(LlPrintOption option) => option switch
 		{
@@ -425,7 +433,9 @@ namespace evrilix.ListLabel23
 		public int LlSelectFileDlgTitleEx(IntPtr parentWindow, string title, LlProject projectType, ref string projectFile) => 0;
 
 		public void LlPreviewSetTempPath(string path) => TempPath = path;
-		public int LlPreviewDisplay(string previewFile, string tempPath, IntPtr parentWindow) => 0;
+		/// <summary>Shows the preview file (in tempPath when one is given) in the engine's preview window until the user closes it.</summary>
+		public int LlPreviewDisplay(string previewFile, string tempPath, IntPtr parentWindow) =>
+			LLException.CheckReturn(PreviewViewer.Show(string.IsNullOrEmpty(tempPath) ? previewFile : Path.Combine(tempPath, Path.GetFileName(previewFile)), parentWindow));
 
 		public void LlPreviewDeleteFiles(string previewFile, string tempPath)
 		{
@@ -433,7 +443,13 @@ namespace evrilix.ListLabel23
 			if (File.Exists(file)) File.Delete(file);
 		}
 
-		public int LlAssociatePreviewControl(IntPtr control, int flags) => 0;
+		/// <summary>Associates the job with a preview control's window (none for IntPtr.Zero); flag 1: the control deletes the file when done.</summary>
+		public int LlAssociatePreviewControl(IntPtr control, int flags)
+		{
+			Job.PreviewWindow = control;
+			Job.PreviewDeleteOnClose = (flags & 1) != 0;
+			return 0;
+		}
 
 		public void LlTriggerExport(int sessionHandle, string reportId, string exportFormat, int flags) => LLException.CheckReturn(-57);
 
@@ -616,21 +632,31 @@ namespace evrilix.ListLabel23
 		public IntPtr LlRTFCreateObject()
 		{
 			var handle = (IntPtr)_nextHandle++;
-			_rtfTexts[handle] = string.Empty;
+			_rtfObjects[handle] = new RtfEditor();
 			return handle;
 		}
 
-		public void LlRTFDeleteObject(IntPtr handle) => _rtfTexts.Remove(handle);
-		public string LlRTFGetText(IntPtr handle, int flags) => LlRTFGetText(handle, LlRTFTextMode.RTF, LlRTFContentMode.Raw);
-		public string LlRTFGetText(IntPtr handle, LlRTFTextMode textMode, LlRTFContentMode contentMode) => _rtfTexts.TryGetValue(handle, out string text) ? text : string.Empty;
-		public void LlRTFSetText(IntPtr handle, string text) => _rtfTexts[handle] = text;
-		public void LlRTFSetText(IntPtr handle, string text, int flags) => _rtfTexts[handle] = text;
+		public void LlRTFDeleteObject(IntPtr handle) => _rtfObjects.Remove(handle);
+		/// <summary>flags: 1 plain text (else RTF), 4 the selection only.</summary>
+		public string LlRTFGetText(IntPtr handle, int flags) => _rtfObjects.TryGetValue(handle, out RtfEditor editor) ? editor.GetText((flags & 1) != 0, (flags & 4) != 0) : string.Empty;
+		public string LlRTFGetText(IntPtr handle, LlRTFTextMode textMode, LlRTFContentMode contentMode) => LlRTFGetText(handle, textMode == LlRTFTextMode.Plain ? 1 : 0);
+		public void LlRTFSetText(IntPtr handle, string text) => LlRTFSetText(handle, text, 0);
+		/// <summary>flags: 4 replaces the selection.</summary>
+		public void LlRTFSetText(IntPtr handle, string text, int flags) => _rtfObjects[handle].SetText(text, (flags & 4) != 0);
 		public void LlRTFCopyToClipboard(IntPtr handle) => System.Windows.Forms.Clipboard.SetText(LlRTFGetText(handle, LlRTFTextMode.RTF, LlRTFContentMode.Raw));
-		public int LlRTFEditObject(IntPtr handle, IntPtr window, IntPtr printerDC, LlProject projectType, bool modal) => 0;
-		public int LlRTFEditorGetRTFControlHandle(IntPtr handle) => 0;
+		/// <summary>Hosts the engine's editor in the window; the project type and printer are not used by the stand-in's editor.</summary>
+		public int LlRTFEditObject(IntPtr handle, IntPtr window, IntPtr printerDC, LlProject projectType, bool modal) => _rtfObjects[handle].Edit(window) ? 0 : LLException.CheckReturn(ReportJob.ErrParameter);
+		public int LlRTFEditorGetRTFControlHandle(IntPtr handle) => (int)_rtfObjects[handle].Window;
 		public void LlRTFEditorInvokeAction(IntPtr handle, int action) { }
 		public void LlRTFEditorProhibitAction(IntPtr handle, int action) { }
-		public void LlRTFEditorSetEventSink(IntPtr handle, IntPtr sink) { }
+
+		/// <summary>The editor reports text and selection changes to the sink (an ILlRtfEventSink's IUnknown; none for IntPtr.Zero).</summary>
+		public void LlRTFEditorSetEventSink(IntPtr handle, IntPtr sink)
+		{
+			var events = sink == IntPtr.Zero ? null : (ILlRtfEventSink)System.Runtime.InteropServices.Marshal.GetObjectForIUnknown(sink);
+			_rtfObjects[handle].ContentsChanged = () => events?.OnContentsChanged();
+			_rtfObjects[handle].SelectionChanged = (start, end) => events?.OnSelectionChanged(0, start, end);
+		}
 
 		#endregion
 

@@ -146,6 +146,52 @@ namespace ListLabel
         }
 
         [Fact]
+        public void PreviewControlWithIncrementalPreviewGetsThePrintedPages()
+        {
+            using var form = new Form { Width = 400, Height = 500 };
+            using var control = new ListLabelPreviewControl { Dock = DockStyle.Fill };
+            form.Controls.Add(control);
+            form.Show();
+            using var ll = new ListLabel { PreviewControl = control };
+            ll.SetDataBinding(Scans(), "Scans");
+            ll.AutoProjectFile = Path.Combine(_dir, "report.lst");
+            ll.AutoProjectType = LlProject.List;
+            ll.AutoShowSelectFile = false;
+            ll.AutoShowPrintOptions = false;
+            ll.AutoDestination = LlPrintMode.PreviewControl;
+            ll.Print();
+            Assert.Equal(1, control.PageCount);
+        }
+
+        [Fact]
+        public void ExcelExportWritesWorkbookWithHeaderAndRows()
+        {
+            using var ll = new ListLabel();
+            ll.SetDataBinding(Scans(), "Scans");
+            string xlsx = Path.Combine(_dir, "scans.xlsx");
+            ll.Export(new ExportConfiguration(LlExportTarget.Xlsx, xlsx, Path.Combine(_dir, "report.lst")) { ShowResult = false });
+            using var workbook = new ClosedXML.Excel.XLWorkbook(xlsx);
+            var sheet = workbook.Worksheets.Single();
+            Assert.Equal(new[] { "Barcode", "Menge" }, sheet.Row(1).Cells(1, 2).Select(c => c.GetString()));
+            Assert.Equal(new[] { "0815-B", "5" }, sheet.Row(3).Cells(1, 2).Select(c => c.GetString()));
+        }
+
+        [Fact]
+        public void EngineStringsNameColourSchemesParameterTypesAndMissingData()
+        {
+            using var ll = new ListLabel();
+            var names = evrilix.ListLabel23.AdhocDesign.Designs.DesignHelper.GetLlColorSchemes(ll.Core).Item2;
+            Assert.Equal("Under Water", names[1]);
+            Assert.DoesNotContain(string.Empty, names);
+            var function = new DesignerFunction { FunctionName = "Text", ResultType = LlParamType.String };
+            ((evrilix.ListLabel23.DesignerExtensions.IDesignerFunction)function).GetDescr(out string description);
+            Assert.Contains("\t{String}\t", description);
+            ll.SetDataBinding(new DataSet(), string.Empty);
+            var error = Assert.Throws<LL_NoData_Exception>(() => ll.Export(new ExportConfiguration(LlExportTarget.Pdf, Path.Combine(_dir, "x.pdf"), Path.Combine(_dir, "x.lst"))));
+            Assert.Contains("no table", error.Message);
+        }
+
+        [Fact]
         public void MailJobSendsExportedFileOverSmtp()
         {
             string txt = Path.Combine(_dir, "scans.txt");
