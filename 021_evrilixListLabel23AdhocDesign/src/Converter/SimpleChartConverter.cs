@@ -84,7 +84,7 @@ namespace evrilix.ListLabel23.AdhocDesign.Converter
                     _design.ApplyFontStyle(StyleTypes.Title, c.Definition.Title.Font);
 
                     var filterExpr = String.Empty;
-                    if (_context.OutputOptions.CreateReportParameters)
+                    if (_context.OutputOptions.CreateReportParameters && projectToRender.ChartDefinition.AutoFilterDefinitions != null)
                     {
                         foreach (var f in projectToRender.ChartDefinition.AutoFilterDefinitions)
                         {

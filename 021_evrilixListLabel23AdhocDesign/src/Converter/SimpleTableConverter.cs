@@ -82,7 +82,7 @@ namespace evrilix.ListLabel23.AdhocDesign.Converter
                     SubItemTable llTable = CreateTable(project.TableDefinition, reportContainer, tableWidth, project.Layout as TableProjectLayout);
 
                     string filterValues = string.Empty;
-                    if(_context.OutputOptions.CreateReportParameters)
+                    if(_context.OutputOptions.CreateReportParameters && project.TableDefinition.AutoFilterDefinitions != null)
                     {
                         foreach(AutoFilterDefinition afd in project.TableDefinition.AutoFilterDefinitions)
                         {

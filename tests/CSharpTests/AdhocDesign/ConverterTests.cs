@@ -29,10 +29,10 @@ namespace AdhocDesign
             Directory.Delete(_dir, true);
         }
 
-        private string Convert(AdhocProject project)
+        private string Convert(AdhocProject project, ProjectConverterOutputOptions options = null)
         {
             string file = Path.Combine(_dir, "out.lst");
-            var context = new ProjectConverterContext(_session.Options.GetDesignProvider(), _session.GetDataSchema(), new ProjectConverterOutputOptions());
+            var context = new ProjectConverterContext(_session.Options.GetDesignProvider(), _session.GetDataSchema(), options ?? new ProjectConverterOutputOptions());
             _session.GetJobProcessor().ConvertAdhocProject(project, file, context);
             return file;
         }
@@ -52,6 +52,10 @@ namespace AdhocDesign
             Assert.Contains("Orders list", text);
             Assert.Contains("Scanner", text);
         }
+
+        [Fact]
+        public void TableWithoutAutoFiltersIsConvertedWithReportParametersAsSaveProjectDoes() =>
+            Assert.Contains("Scanner", Export(Convert(Adhoc.Table(), new ProjectConverterOutputOptions { CreateReportParameters = true })));
 
         [Fact]
         public void ChartProjectIsConvertedAndExported()
