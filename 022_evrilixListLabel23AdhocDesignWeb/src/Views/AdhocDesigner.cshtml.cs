@@ -1,5 +1,7 @@
 namespace evrilix.ListLabel23.AdhocDesign.Web.Views
 {
+    using evrilix.ListLabel23.AdhocDesign.ObjectModel;
+    using evrilix.ListLabel23.AdhocDesign.Utils;
     using evrilix.ListLabel23.AdhocDesign.Web.Infrastructure;
     using evrilix.ListLabel23.AdhocDesign.Web.ViewModels;
     using System.Web.Mvc.Html;
@@ -16,6 +18,10 @@ namespace evrilix.ListLabel23.AdhocDesign.Web.Views
         {
             var session = Model.DesignerSession;
             string url = Model.ControllerBaseUrl, id = session.SessionId, project = session.GetProject();
+            // The forms post the project with a source table (the first table of the data when it has none): saving needs one.
+            var upload = AdhocObjectJsonSerializer.Instance.DecodeJson<AdhocProject>(project);
+            if (upload is SimpleTableProject table && table.TableDefinition.SourceTablePath == null)
+                table.TableDefinition.SourceTablePath = session.GetDataSchema().Tables[0].TableName + "()";
 
 WriteLiteral("<!DOCTYPE html>\r\n<html>\r\n<head>\r\n    <meta charset=\"utf-8\" />\r\n    <title>");
 Write(session.Options.DesignerTitle);
@@ -45,12 +51,13 @@ WriteLiteral("\">\r\n");
                 if (action == "CreatePreviewImage" || action == "SaveProject")
                 {
 WriteLiteral("        <textarea name=\"json\">");
-Write("{\"Project\":" + project + "}");
+Write("{\"Project\":" + AdhocObjectJsonSerializer.Instance.EncodeJson(upload) + "}");
 WriteLiteral("</textarea>\r\n");
                 }
                 if (action == "CreatePreviewImage")
                 {
 WriteLiteral("        <label><input type=\"checkbox\" name=\"allowSvg\" value=\"true\" /> SVG</label>\r\n");
+WriteLiteral("        <input type=\"hidden\" name=\"allowSvg\" value=\"false\" />\r\n");
                 }
                 if (action == "CloseSession")
                 {
