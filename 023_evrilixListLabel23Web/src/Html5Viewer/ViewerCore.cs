@@ -8,6 +8,7 @@ using System.IO;
 using System.Linq;
 using System.Text;
 using System.Web;
+using evrilix.ListLabel23.Dom;
 using evrilix.ListLabel23.Web.Html5Viewer;
 using Newtonsoft.Json;
 
@@ -108,7 +109,7 @@ namespace evrilix.ListLabel23.Web
 			InstanceId = _stateId = instanceId;
 			CustomData = customData ?? viewerOptions.CustomData;
 			ViewerOptions = viewerOptions;
-			ReportParameters = new List<ReportParameterWithData>();
+			ReportParameters = ProjectReportParameters();
 			ReportParameterRenderer = new DefaultReportParameterRenderer(viewerOptions, "en-US", "yyyy-MM-dd", "(all)", "(select)", "may not be empty", "may not be null", "format error", "(empty)");
 		}
 
@@ -164,6 +165,36 @@ namespace evrilix.ListLabel23.Web
 			PrintAborted = false;
 			Print();
 			return !PrintAborted && !GlobalAborted;
+		}
+
+		/// <summary>The report parameters the project defines (none when there is none): identifier as name, prompt as label.</summary>
+		private List<ReportParameterWithData> ProjectReportParameters()
+		{
+			var parameters = new List<ReportParameterWithData>();
+			var args = new ListLabelRequestEventArgs(ReportName, InstanceId, CustomData, ViewerOptions.Logger, true);
+			Html5ViewerController.GetNewListLabel(args, null, InstanceId);
+			using (var ll = args.NewInstance)
+			using (var project = new ProjectList(ll))
+			{
+				try
+				{
+					project.Open(ReportName, LlDomFileMode.OpenOrCreate, LlDomAccessMode.ReadOnly);
+				}
+				catch (LL_CfgBadFile_Exception)
+				{
+					// A layout in the engine's plain format (no project objects) defines no parameters.
+					return parameters;
+				}
+				foreach (ReportParameter p in project.ReportParameters)
+					parameters.Add(new ReportParameterWithData
+					{
+						Name = p.Identifier, Guid = p.Identifier,
+						Label = string.IsNullOrEmpty(p.Prompt) ? null : Convert.ToString(ll.EvaluateExpression(p.Prompt, false)),
+						MultipleChoice = bool.TryParse(p.AllowMultipleValues, out bool multiple) && multiple,
+						MayBeNull = bool.TryParse(p.AllowNull, out bool mayBeNull) && mayBeNull
+					});
+			}
+			return parameters;
 		}
 
 		private ListLabel NewListLabel(bool init)

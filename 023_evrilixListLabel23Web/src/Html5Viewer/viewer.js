@@ -27,7 +27,7 @@
 	}
 	function params() {
 		var p = {};
-		[].forEach.call(q('.ll-params').querySelectorAll('input[id],select[id]'), function (i) { p[i.getAttribute('data-name') || i.id] = i.value; });
+		[].forEach.call(q('.ll-params').querySelectorAll('.RpControl'), function (c) { var i = c.querySelector('select,input[type=text]'); if (i) p[c.getAttribute('data-rp-guid')] = i.value; });
 		call('POST', 'TriggerPrint', '&data=&pageNum=1&isDrillDown=false', JSON.stringify(p), function (x) { page = 1; showPage(x); });
 	}
 	q('.ll-toolbar').onclick = function (e) {
