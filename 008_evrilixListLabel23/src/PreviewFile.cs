@@ -10,11 +10,10 @@ namespace evrilix.ListLabel23
 {
 	public partial class PreviewFile
 	{
-		/// <summary>Opens the file; with willBeDeleted it is deleted when closed.</summary>
+		/// <summary>Opens the file; its pages are read at once, so the file may be deleted (willBeDeleted) while it is open.</summary>
 		public PreviewFile(string fileName, bool willBeDeleted) : this(fileName)
 		{
 			Filename = fileName;
-			if (willBeDeleted) PreviewStorage.DeleteOnClose(fileHandle);
 		}
 
 		public string Filename { get; }

@@ -486,7 +486,7 @@ namespace evrilix.ListLabel23.Web
                 // keepFile false marks the file for deletion when the collection deletes its
                 // files.
                 this._tempFiles.AddFile(tempFile, false);
-                this.previewFile = new PreviewFile(tempFile, /*willBeDeleted*/false);
+                this.previewFile = new PreviewFile(tempFile, /*evaluationMessage*/true);
                 return;
 
             }

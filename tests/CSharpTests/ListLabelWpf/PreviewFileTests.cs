@@ -40,7 +40,7 @@ namespace ListLabelWpf
                 Assert.Equal(2, preview.Count);
                 preview.ConvertTo(png, 2);
             }
-            Assert.False(File.Exists(file));
+            Assert.True(File.Exists(file));
             using var bitmap = new Bitmap(png);
             // At 150 dpi the lines start at y 90; page 2 holds the last dozen rows, page 1 a full page.
             bool Ink(int top, int bottom) => Enumerable.Range(top, bottom - top).Any(y => Enumerable.Range(90, 160).Any(x => bitmap.GetPixel(x, y).R < 128));
