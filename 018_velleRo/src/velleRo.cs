@@ -205,7 +205,9 @@ namespace velleRo
             InitSMTP();
             mm = CreateMailMessage();
             smtpC.Send(mm);
-            // If Send throws, this line is skipped and the message is not disposed.
+            // If Send throws, these lines are skipped and the message and its files stay open.
+            // Mono's MailMessage.Dispose leaves the attachments' files open, so they are closed first.
+            mm.Attachments.Dispose();
             mm.Dispose();
         }
 
@@ -228,6 +230,7 @@ namespace velleRo
         {
             // The message is disposed only after completion, because SendAsync still reads it and
             // its attachments while sending.
+            mm.Attachments.Dispose();
             mm.Dispose();
             // The callback runs for success, failure and cancellation alike. The event arguments
             // carrying any error are not passed on.

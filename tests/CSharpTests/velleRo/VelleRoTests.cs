@@ -40,6 +40,30 @@ namespace velleRoTests
         }
 
         [Fact]
+        public void SendSyncThenAsync_ReleasesTheAttachedFile()
+        {
+            string dir = Path.Combine(Path.GetTempPath(), "velleRo_" + Guid.NewGuid().ToString("N")) + Path.DirectorySeparatorChar;
+            Directory.CreateDirectory(dir);
+            File.WriteAllText(dir + "scans.csv", "1;2");
+            using (var server = new SmtpSink())
+            {
+                var mail = new velleRo.velleRo
+                {
+                    pSmtp = "127.0.0.1", pAbsender = "scanner@example.com", pEmpfaenger = "office@example.com",
+                    pMailText = "Scans", pBenutzername = "user", pPasswort = "secret", pPfad = dir, pDateiname = "scans.csv"
+                };
+                mail.sendEmailSync();
+                var done = new System.Threading.ManualResetEventSlim();
+                velleRo.velleRo.EmailSend callback = done.Set;
+                mail.sendEmailAsync(ref callback);
+                Assert.True(done.Wait(10000));
+                Assert.Equal(2, server.Messages.Count);
+                File.WriteAllText(dir + "scans.csv", "3;4");
+                Assert.Equal("3;4", File.ReadAllText(dir + "scans.csv"));
+            }
+        }
+
+        [Fact]
         public void Setters_RejectLocalhostAndMissingAddresses()
         {
             var mail = new velleRo.velleRo { pBenutzername = "user", pPasswort = "secret" };
