@@ -492,7 +492,7 @@ Public Class SendFunc
 				If Not String.IsNullOrEmpty(actProfile.FtpPort) Then sendFTP.pPort = CInt(actProfile.FtpPort)
 				sendFTP.pSSL = actProfile.FtpSSL
 				sendFTP.pModusAktiv = Not (actProfile.FtpPassiv)
-				sendFTP.pBinaer = actProfile.FtpAscii
+				sendFTP.pBinaer = Not actProfile.FtpAscii
 				If Not String.IsNullOrEmpty(actProfile.FtpUser) Then sendFTP.pBenutzername = actProfile.FtpUser
 				If Not String.IsNullOrEmpty(actProfile.FtpPassword) Then sendFTP.pPasswort = actProfile.FtpPassword
 				sendFTP.pZielPfad = actProfile.FtpPathServer
