@@ -333,16 +333,16 @@ Public Class AddOn
             logger.DebugFormat("{0}:{1}: {2}", Me.GetType(), MethodBase.GetCurrentMethod, "SendFtp")
             Try
                 oFtp = New cDS_FTP.cDS_FTP
-                oFtp.pServer = INIRead(iniFile, section, "server", "")
+                oFtp.pServer = DeCryptValue(INIRead(iniFile, section, "server", ""))
                 value = INIRead(iniFile, section, "port", "")
                 If Not String.IsNullOrEmpty(value) Then oFtp.pPort = CInt(value)
                 oFtp.pSSL = INIRead(iniFile, section, "ssl", "") = "true"
                 oFtp.pSFTP = INIRead(iniFile, section, "sftp", "") = "true"
                 oFtp.pModusAktiv = INIRead(iniFile, section, "passiv", "false") = "false"
                 oFtp.pBinaer = INIRead(iniFile, section, "ascii", "false") = "false"
-                value = INIRead(iniFile, section, "user", "")
+                value = DeCryptValue(INIRead(iniFile, section, "user", ""))
                 If Not String.IsNullOrEmpty(value) Then oFtp.pBenutzername = value
-                value = INIRead(iniFile, section, "password", "")
+                value = DeCryptValue(INIRead(iniFile, section, "password", ""))
                 If Not String.IsNullOrEmpty(value) Then oFtp.pPasswort = value
                 oFtp.pZielPfad = INIRead(iniFile, section, "path", "")
                 If Not oFtp.pZielPfad.EndsWith("\") Then oFtp.pZielPfad &= "\"
@@ -551,6 +551,12 @@ Public Class AddOn
         CryptValue(iniFile, "historieCopy_ftp", "user")
 
     End Sub
+
+    ' A value written by CryptValue as "crypt[...]" has its inner text decrypted; any other value is used as read.
+    Private Function DeCryptValue(value As String) As String
+        If Not value.StartsWith("crypt[") Then Return value
+        Return IWR_WIN.Allg.deCryptStringWith3Des(get_WertAusString(value, "crypt[", "]", False, ""), "IDC")
+    End Function
 
     Private Sub CryptValue(iniFile As String, section As String, Param As String)
         Dim value As String = INIRead(iniFile, section, Param, "")

@@ -45,6 +45,20 @@ Namespace AddOnSchein
         End Sub
 
         <Fact>
+        Public Sub TwoOrdersOnOneIni_BothUpload()
+            ' A failed order shows a modal message box: closed after 5 s, so the test fails instead of hanging.
+            Dim tm As New System.Windows.Forms.Timer With {.Interval = 5000}
+            AddHandler tm.Tick, Sub() System.Windows.Forms.Application.OpenForms.OfType(Of BRIVIREL.frmMessageBox).FirstOrDefault()?.Close()
+            tm.Start()
+            Dim msg As String = ""
+            For Each n In {"1", "2"}
+                Assert.True(Send(New List(Of String) From {"Hersteller=Schein" & vbCrLf & "Artikel=S-" & n & vbCrLf & "Menge=1"}, msg), msg)
+                Assert.Equal("1;S-" & n & ";1", File.ReadAllText(Path.Combine("/tmp/ftproot", "IS_" & order & ".txt")).Trim())
+            Next
+            tm.Dispose()
+        End Sub
+
+        <Fact>
         Public Sub OrderWithoutHerstellerColumn_FailsWithMessage()
             Dim ex = Assert.ThrowsAny(Of Exception)(Function() Send(New List(Of String) From {"Artikel=S-1" & vbCrLf & "Menge=2"}, ""))
             Assert.Matches("FUNCTION:\w+\s+ERROR:.*Hersteller", ex.Message)
