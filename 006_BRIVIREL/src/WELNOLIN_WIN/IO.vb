@@ -27,12 +27,13 @@ Public Class IO
     ' API-Deklarationen -------------------------------------------------------------------------------------------------------------
     ' Managed bodies of the profile API (kernel32 is not there under Mono), with its results: a key
     ' list (or section list) separated by Chr(0) when the key (or section) is Nothing, the default
-    ' when the key is missing, and Nothing as key or value deleting the section or key.
+    ' when the key is missing, and Nothing as key or value deleting the section or key; the file in the
+    ' ANSI code page (Windows-1252) with CRLF lines and no BOM.
     Private Shared Function GetPrivateProfileString(ByVal sApplication As String, ByVal sKey As String, ByVal sDefault As String, _
                 ByRef sRetString As String, ByVal iSize As Integer, ByVal sIniName As String) As Integer
         Dim sRet As String = Nothing, sSection As String = Nothing, sList As String = ""
         If File.Exists(sIniName) Then
-            For Each sLine As String In File.ReadAllLines(sIniName, Encoding.Default)
+            For Each sLine As String In File.ReadAllLines(sIniName, Encoding.GetEncoding(1252))
                 sLine = sLine.Trim()
                 If sLine.StartsWith("[") AndAlso sLine.Contains("]") Then
                     sSection = sLine.Substring(1, sLine.IndexOf("]") - 1).Trim()
@@ -60,7 +61,7 @@ Public Class IO
                 ByVal sIniName As String) As Integer
         Try
             Dim lines As New List(Of String)
-            If File.Exists(sIniName) Then lines.AddRange(File.ReadAllLines(sIniName, Encoding.Default))
+            If File.Exists(sIniName) Then lines.AddRange(File.ReadAllLines(sIniName, Encoding.GetEncoding(1252)))
             Dim iSection As Integer = -1, iEnd As Integer = lines.Count, iKey As Integer = -1
             For i As Integer = 0 To lines.Count - 1
                 Dim sLine As String = lines(i).Trim()
@@ -87,7 +88,7 @@ Public Class IO
                 lines.Add("[" & sApplication & "]")
                 lines.Add(sKey & "=" & sValue)
             End If
-            File.WriteAllLines(sIniName, lines, Encoding.Default)
+            File.WriteAllText(sIniName, String.Concat(lines.ConvertAll(Function(l) l & vbCrLf)), Encoding.GetEncoding(1252))
             Return 1
         Catch ex As Exception
             Return 0

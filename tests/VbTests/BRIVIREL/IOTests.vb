@@ -28,6 +28,15 @@ Namespace BRIVIRELTests
         End Sub
 
         <Fact>
+        Public Sub Ini_ReadsAndWritesAnsiWithCrLf()
+            Dim ini = Path.Combine(TempDir(), "w.ini"), ansi = Text.Encoding.GetEncoding(1252)
+            File.WriteAllText(ini, "[Lager]" & vbCrLf & "Name=Süd" & vbCrLf, ansi)
+            Assert.Equal("Süd", IWR_WIN.IO.INIRead(ini, "Lager", "Name", ""))
+            IWR_WIN.IO.INIWrite(ini, "Lager", "Ort", "Köln")
+            Assert.Equal(ansi.GetBytes("[Lager]" & vbCrLf & "Name=Süd" & vbCrLf & "Ort=Köln" & vbCrLf), File.ReadAllBytes(ini))
+        End Sub
+
+        <Fact>
         Public Sub FileHelpers_WriteCopyCountDeleteOld()
             Dim src = TempDir(), dst = TempDir()
             Dim msg As String = Nothing
