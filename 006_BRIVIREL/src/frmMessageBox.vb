@@ -137,7 +137,12 @@ Public Class frmMessageBox
         Graphics.FromImage(screenShot).CopyFromScreen(My.Computer.Screen.Bounds.X, My.Computer.Screen.Bounds.Y, 0, 0, Screen.PrimaryScreen.Bounds.Size, CopyPixelOperation.SourceCopy)
 
         screenShot.Save("screenshot.jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
-        System.Diagnostics.Process.Start("screenshot.jpg", "")
+        ' Mono's shell execute can't open a file by its type, so there the desktop's xdg-open takes it.
+        If Type.GetType("Mono.Runtime") Is Nothing Then
+            System.Diagnostics.Process.Start("screenshot.jpg", "")
+        Else
+            System.Diagnostics.Process.Start("xdg-open", "screenshot.jpg")
+        End If
 
     End Sub
 
