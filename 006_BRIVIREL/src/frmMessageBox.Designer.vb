@@ -181,6 +181,7 @@ Partial Class frmMessageBox
         '
         'NOKLinkLabel
         '
+        Me.NOKLinkLabel.AutoSize = True
         Me.NOKLinkLabel.Dock = System.Windows.Forms.DockStyle.Right
         Me.NOKLinkLabel.Font = New System.Drawing.Font("Segoe UI", 9.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.NOKLinkLabel.LinkColor = System.Drawing.Color.DimGray
