@@ -16,8 +16,8 @@ Public Class AddOn
     Private SystemDir As String = System.Environment.GetEnvironmentVariable("SystemDrive")
     Private PosCounter As Integer = 1
 
-    ' The mail host is the setting SCHEIN_MAILHOST (environment), by default this machine.
-    Private ReadOnly MAILHOST As String = If(Environment.GetEnvironmentVariable("SCHEIN_MAILHOST"), "127.0.0.1")
+    ' The mail host is the setting SCHEIN_MAILHOST (environment), by default auth.smtp.kundenserver.de.
+    Private ReadOnly MAILHOST As String = If(Environment.GetEnvironmentVariable("SCHEIN_MAILHOST"), "auth.smtp.kundenserver.de")
     Private Const MAILUSER = "sender@company.example"
     Private Const MAILPW = "YOUR_MAIL_PASSWORD"
     Private Const MAILSSL = False

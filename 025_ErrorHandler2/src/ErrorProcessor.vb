@@ -10,18 +10,18 @@ Imports Logging
 ''' </summary>
 Public Class ErrorProcessor
 
-    'Der Mailserver mit seinen Zugangsdaten (Schlüssel Mail* in ExceptionManager/generalSettings des .config). Es berechtigt zum Versand von Servicemails
+    'Der Mailserver mit seinen Zugangsdaten (Schlüssel Mail* in ExceptionManager/generalSettings des .config, sonst die Werte hier). Es berechtigt zum Versand von Servicemails
     Const mailDefaultDomain As String = "service.example"
     Private Shared ReadOnly mailSettings As Specialized.NameValueCollection = If(Configuration.ConfigurationManager.GetSection("ExceptionManager/generalSettings"), New Specialized.NameValueCollection)
-    Private Shared ReadOnly mailServer As String = mailSettings("MailServer")
+    Private Shared ReadOnly mailServer As String = If(mailSettings("MailServer"), "smtp.1und1.de")
     Private Shared ReadOnly mailPort As Integer = CInt(If(mailSettings("MailPort"), "25"))
     Private Shared ReadOnly mailSSLEnabled As Boolean = CBool(If(mailSettings("MailSSLEnabled"), "True"))
     ''' <summary>
     ''' SmtpClient.Timeout is in milliseconds, so 100000 is 100 seconds.
     ''' </summary>
     Const mailResponseTimeMax As Integer = 100000
-    Private Shared ReadOnly mailUserName As String = mailSettings("MailUserName")
-    Private Shared ReadOnly mailUserPassword As String = mailSettings("MailUserPassword")
+    Private Shared ReadOnly mailUserName As String = If(mailSettings("MailUserName"), "mailer@service.example")
+    Private Shared ReadOnly mailUserPassword As String = If(mailSettings("MailUserPassword"), "<SMTP_PASSWORD>")
 
     'Logging
     Private logmanager As IWRLogManager

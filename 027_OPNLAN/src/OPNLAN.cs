@@ -107,8 +107,8 @@ public class OPNLAN : CollectorAdapter
             // must have run first, otherwise inhaltAll is null and the call returns false.
             inhaltAll.Clear();
             string mqttClientId = "DeviceCommunicatorOpnLanClientId";
-            // Setting OPNLAN_BROKER (environment): the broker's address, by default this machine.
-            string mqttBrokerIP = Environment.GetEnvironmentVariable("OPNLAN_BROKER") ?? "127.0.0.1";
+            // Setting OPNLAN_BROKER (environment): the broker's address, by default 192.168.91.49.
+            string mqttBrokerIP = Environment.GetEnvironmentVariable("OPNLAN_BROKER") ?? "192.168.91.49";
             string user = "";
             string password = "";
             bool withSSL = false;

@@ -8,6 +8,8 @@ namespace OPNLAN
 {
     public class OPNLANTests
     {
+        public OPNLANTests() => Environment.SetEnvironmentVariable("OPNLAN_BROKER", "127.0.0.1");
+
         // The dock's broker: stubs/MqttBroker (MQTTnet.Server on 127.0.0.1:1883) holding the scans as a retained message.
         static Process StartBroker(string scans)
         {

@@ -14,6 +14,7 @@ Namespace AddOnSchein
             ini = Path.Combine(root, "my Documents", "Device Communicator", "AddOn", "Schein_Config.ini")
             File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Schein_Config.ini"), ini)
             Environment.SetEnvironmentVariable("SystemDrive", root)
+            Environment.SetEnvironmentVariable("SCHEIN_MAILHOST", "127.0.0.1")
         End Sub
 
         Private Function Send(items As List(Of String), ByRef msg As String) As Boolean
