@@ -14,6 +14,7 @@ Namespace AddOnSchein
             ini = Path.Combine(root, "my Documents", "Device Communicator", "AddOn", "Schein_Config.ini")
             File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Schein_Config.ini"), ini)
             Environment.SetEnvironmentVariable("SystemDrive", root)
+            Environment.SetEnvironmentVariable("SCHEIN_MAILHOST", "127.0.0.1")
         End Sub
 
         Private Function Send(items As List(Of String), ByRef msg As String) As Boolean
@@ -42,6 +43,20 @@ Namespace AddOnSchein
                 Assert.Contains(sink.Messages, Function(m) m.Contains("atec@supplier.example") AndAlso m.Contains("AtecOrder_" & order & ".pdf"))
                 Assert.StartsWith("crypt[", BRIVIREL.IWR_WIN.IO.INIRead(ini, "schein_ftp", "password", ""))
             End Using
+        End Sub
+
+        <Fact>
+        Public Sub TwoOrdersOnOneIni_BothUpload()
+            ' A failed order shows a modal message box: closed after 5 s, so the test fails instead of hanging.
+            Dim tm As New System.Windows.Forms.Timer With {.Interval = 5000}
+            AddHandler tm.Tick, Sub() System.Windows.Forms.Application.OpenForms.OfType(Of BRIVIREL.frmMessageBox).FirstOrDefault()?.Close()
+            tm.Start()
+            Dim msg As String = ""
+            For Each n In {"1", "2"}
+                Assert.True(Send(New List(Of String) From {"Hersteller=Schein" & vbCrLf & "Artikel=S-" & n & vbCrLf & "Menge=1"}, msg), msg)
+                Assert.Equal("1;S-" & n & ";1", File.ReadAllText(Path.Combine("/tmp/ftproot", "IS_" & order & ".txt")).Trim())
+            Next
+            tm.Dispose()
         End Sub
 
         <Fact>
