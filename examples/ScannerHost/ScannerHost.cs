@@ -9,7 +9,7 @@ namespace ScannerHost
     /// <summary>
     /// The host's part for any scanner driver: picks the driver class by name, Init, OpenConn;
     /// Read runs ReadAll and returns pInhaltAll (with the scans a cable device pushed meanwhile);
-    /// Close runs ClearData and CloseConn.
+    /// Close runs ClearData (where the driver offers it) and CloseConn.
     /// </summary>
     public class ScannerHost : IDelegates
     {
@@ -35,7 +35,8 @@ namespace ScannerHost
 
         public void Close()
         {
-            Driver.ClearData();
+            try { Driver.ClearData(); }
+            catch (NotImplementedException) { } // the driver offers no clear (027)
             Driver.CloseConn();
         }
 
