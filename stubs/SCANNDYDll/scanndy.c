@@ -2,15 +2,22 @@
    "lib\SCANNDYDll.dll" (Mono's dllmap in ScannerSmartSCANNDY.dll.config points it here).
    It plays the device at COM<n> from the folder $SCANNDY_DATA/COM<n>: scans.txt holds one record
    a line as the device sends it ("yyyy.MM.dd HH:mm:ss;barcode"), config.txt one configuration
-   field a line ("page.index=value", the value's length is the field's width). No folder: no device. */
+   field a line ("page.index=value", 2.16 the device clock yyyymmddhhmmss). No folder: no device. */
 #include <stdio.h>
 #include <stdlib.h>
 #include <string.h>
-#include <time.h>
 
 enum { DR_Ok = 1, DR_NotPresent = 5, DR_IllegalCmd = 7, DR_NoPage = 12, DR_IllegalIndex = 16, DR_NoInit = 17, DR_NoInterface = 101 };
 static char dir[512], cfg[5][64][201];
 static int ready;
+/* Each field's fixed width in bytes, as the driver's buffers take it. */
+static const unsigned char width[5][64] = {
+    [1] = { [5 ... 41] = 1, [10] = 3, [11] = 3, [13] = 3, [14] = 3, [29] = 3, [36] = 3, [37] = 3 },
+    [2] = { [2] = 4, 3, 1, 3, [11] = 20, 8, 8, 1, 1, 15, 6, 12, 12, 3, 4 },
+    [3] = { [1] = 200, 3, 200, 1, 1, 1 },
+    [4] = { [1] = 4, 200 } };
+
+int cfgData(const char *name, int write);
 
 static FILE *file(const char *name, const char *mode)
 {
@@ -41,6 +48,7 @@ int initSCANNDYDll(int com, int baud, const char *para)
     if (!(f = file("scans.txt", "r"))) return DR_NoInterface;
     fclose(f);
     ready = 1;
+    cfgData(NULL, 0); /* the device's configuration, for setCfgData as for getCfgData */
     return DR_Ok;
 }
 
@@ -98,21 +106,15 @@ int cfgData(const char *name, int write)
 
 int getCfgData(const char *name, int page, int num, char *buf)
 {
-    if (page == 2 && num == 16) /* the device clock, yyyymmddhhmmss */
-    {
-        time_t t = time(NULL);
-        strftime(buf, 15, "%Y%m%d%H%M%S", localtime(&t));
-        return DR_Ok;
-    }
     if (page < 1 || page > 4 || num < 1 || num > 63 || !*cfg[page][num]) return DR_NotPresent;
-    memcpy(buf, cfg[page][num], strlen(cfg[page][num]));
+    strncpy(buf, cfg[page][num], width[page][num]);
     return DR_Ok;
 }
 
 int setCfgData(const char *name, int page, int num, const char *buf)
 {
-    size_t w;
-    if (page < 1 || page > 4 || num < 1 || num > 63 || !(w = strlen(cfg[page][num]))) return DR_NotPresent;
-    strncpy(cfg[page][num], buf, w);
+    if (page < 1 || page > 4 || num < 1 || num > 63 || !width[page][num]) return DR_NotPresent;
+    memset(cfg[page][num], 0, sizeof cfg[page][num]);
+    strncpy(cfg[page][num], buf, width[page][num]);
     return DR_Ok;
 }

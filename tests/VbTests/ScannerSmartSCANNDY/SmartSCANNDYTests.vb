@@ -14,7 +14,7 @@ Namespace ScannerSmartSCANNDY
         Public Sub New()
             Directory.CreateDirectory(device)
             File.WriteAllLines(Path.Combine(device, "scans.txt"), {"2026.12.15 10:11:12;4001234567890", "2026.12.15 10:12:00;ABC-123"})
-            File.WriteAllLines(Path.Combine(device, "config.txt"), {"1.12=1", "2.18=SCANNDY-GMBH"})
+            File.WriteAllLines(Path.Combine(device, "config.txt"), {"1.12=1", "2.16=20261215101500", "2.18=SCANNDY-GMBH"})
             Environment.SetEnvironmentVariable("SCANNDY_DATA", data)
         End Sub
 
@@ -40,7 +40,7 @@ Namespace ScannerSmartSCANNDY
             Assert.True(host.Driver.SetParam(ParameterIdentifier.AP_Led, "0"))
             Assert.Contains("1.12=0", File.ReadAllLines(Path.Combine(device, "config.txt")))
             Assert.Equal("0", host.Driver.GetParam(ParameterIdentifier.AP_Led))
-            Assert.InRange(host.Driver.GetTime(), Date.Now.AddSeconds(-5), Date.Now)
+            Assert.Equal(New Date(2026, 12, 15, 10, 15, 0), host.Driver.GetTime())
         End Sub
 
         <Fact>
