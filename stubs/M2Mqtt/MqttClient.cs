@@ -1,8 +1,7 @@
 // Stand-in for the M2Mqtt MQTT client (not served; MQTTnet is served for net8+ only, not net48): only what the
-// OPNLAN driver calls. Speaks MQTT 3.1.1 over TCP to a real broker (port 1883, 8883 with SSL).
+// OPNLAN driver calls. Speaks MQTT 3.1.1 over TCP to a real broker (port 1883).
 using System;
 using System.IO;
-using System.Net.Security;
 using System.Net.Sockets;
 using System.Text;
 using System.Threading;
@@ -14,40 +13,41 @@ namespace uPLibrary.Networking.M2Mqtt
 
     public class MqttClient
     {
+        const int Timeout = 30000; // ms to wait for the broker's answer
         readonly string host;
         TcpClient tcp;
         Stream stream;
         ushort packetId;
+        Timer ping;
 
         public event MqttMsgPublishEventHandler MqttMsgPublishReceived;
 
         public MqttClient(string brokerHostName) { host = brokerHostName; }
 
-        public byte Connect(string clientId, string username, string password, bool withSSL, ushort maxWaitInSec)
+        /// <summary>cleanSession false: the broker keeps the subscriptions and the messages that arrive meanwhile
+        /// for the next connection with this client id. keepAlivePeriod (s): a PINGREQ goes out at this interval.</summary>
+        public byte Connect(string clientId, string username, string password, bool cleanSession, ushort keepAlivePeriod)
         {
             tcp = new TcpClient();
-            if (!tcp.ConnectAsync(host, withSSL ? 8883 : 1883).Wait(maxWaitInSec * 1000))
+            if (!tcp.ConnectAsync(host, 1883).Wait(Timeout))
                 throw new TimeoutException("No answer from the broker " + host + ".");
             stream = tcp.GetStream();
-            if (withSSL)
-            {
-                var ssl = new SslStream(stream);
-                ssl.AuthenticateAsClient(host);
-                stream = ssl;
-            }
             bool user = !string.IsNullOrEmpty(username), pass = !string.IsNullOrEmpty(password);
             var body = new MemoryStream();
             WriteString(body, "MQTT");
-            body.Write(new byte[] { 4, (byte)(0x02 | (user ? 0x80 : 0) | (pass ? 0x40 : 0)), 0, 0 }, 0, 4);
+            body.Write(new byte[] { 4, (byte)((cleanSession ? 0x02 : 0) | (user ? 0x80 : 0) | (pass ? 0x40 : 0)),
+                (byte)(keepAlivePeriod >> 8), (byte)keepAlivePeriod }, 0, 4);
             WriteString(body, clientId);
             if (user) WriteString(body, username);
             if (pass) WriteString(body, password);
             Send(0x10, body);
-            tcp.ReceiveTimeout = maxWaitInSec * 1000;
+            tcp.ReceiveTimeout = Timeout;
             var ack = Read(out _);
             if (ack[1] != 0) throw new IOException("The broker refused the connection (code " + ack[1] + ").");
             tcp.ReceiveTimeout = 0;
             new Thread(Receive) { IsBackground = true }.Start();
+            if (keepAlivePeriod > 0)
+                ping = new Timer(_ => { try { Send(0xC0, new MemoryStream()); } catch (Exception) { } }, null, keepAlivePeriod * 1000, keepAlivePeriod * 1000);
             return ack[1];
         }
 
@@ -68,6 +68,7 @@ namespace uPLibrary.Networking.M2Mqtt
 
         public void Disconnect()
         {
+            ping?.Dispose();
             Send(0xE0, new MemoryStream());
             tcp.Close();
         }
