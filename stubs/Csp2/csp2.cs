@@ -1,7 +1,7 @@
 // Stand-in for the vendor's .NET wrapper "Opticon.csp2" of the serial data collector protocol
 // used by the OPN2001 (009) and CS1504 (010) drivers. It plays one device, attached at COM Port,
-// holding Scans ("dd.MM.yyyy HH:mm:ss;barcode;code type" lines, German dates), its id, clock and
-// parameters. Calls return 0 or a count on success, -1 (communications error) while no device is open.
+// holding Scans ("dd.MM.yyyy HH:mm:ss;barcode;code type" lines, German dates), its id, software version,
+// clock and parameters. Calls return 0 or a count on success, -1 (communications error) while no device is open.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -24,6 +24,7 @@ namespace Opticon
 
         public static int Port = 1;
         public static string DeviceId = "000000000001";
+        public static string SwVersion = "SW1.00";
         public static List<string> Scans = new List<string>();
         public static Dictionary<int, byte[]> Params = new Dictionary<int, byte[]>();
         public static TimeSpan ClockOffset;
@@ -68,7 +69,7 @@ namespace Opticon
 
         public static int GetDllVersion(StringBuilder version, int maxLength) { version.Append("stand-in 1.0"); return 0; }
 
-        public static int GetSwVersion(StringBuilder version, int maxLength) => Device(() => { version.Append("SW1.00"); return 0; });
+        public static int GetSwVersion(StringBuilder version, int maxLength) => Device(() => { version.Append(SwVersion); return 0; });
 
         public static int GetParam(int param, byte[] value, int maxLength) => Device(() =>
         {

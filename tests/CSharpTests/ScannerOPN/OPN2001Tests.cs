@@ -16,6 +16,7 @@ namespace ScannerOPN
         {
             csp2.Port = 5;
             csp2.DeviceId = "OPN0815";
+            csp2.SwVersion = "RBBV0245";
             csp2.Scans = new System.Collections.Generic.List<string> { "15.12.2026 10:11:12;4001234567890;EAN-13", "15.12.2026 10:12:00;ABC-123;Code39" };
         }
 
@@ -30,6 +31,7 @@ namespace ScannerOPN
             Assert.Equal(new object[] { new DateTime(2026, 12, 15, 10, 12, 0), "ABC-123", "Code39", "5" }, t.Rows[1].ItemArray);
             Assert.Equal(2, t.Rows.Count);
             Assert.Equal("OPN0815", host.Driver.GetParam(1002));
+            Assert.Equal("RBBV0245", host.Driver.GetParam(1013));
             host.Close();
             Assert.Empty(csp2.Scans);
         }
