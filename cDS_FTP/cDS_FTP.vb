@@ -1,5 +1,5 @@
 ' cDS_FTP: uploads one file (pPfad, pDateiname) to pZielPfad on an FTP/FTPS server (FtpWebRequest)
-' or, with pSFTP, on an SFTP server (SSH.NET); written from its callers in 013 and 007.
+' or, with pSFTP, on an SFTP server (SSH.NET).
 Imports System.IO
 Imports System.Net
 

@@ -1,4 +1,4 @@
-' Callers name the WELNOLIN_WIN helpers BRIVIREL.IWR_WIN.*: the same classes under that name
+' BRIVIREL.IWR_WIN.*: the WELNOLIN_WIN helpers under that name as well
 ' (a class, not a namespace, so that C#'s "using BRIVIREL;" reaches it too).
 Public Class IWR_WIN
     Public Class IO : Inherits WELNOLIN_WIN.IO : End Class

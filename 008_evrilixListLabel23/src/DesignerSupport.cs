@@ -1,4 +1,4 @@
-// Designer-side support types (windows, actions, properties, workspace) written from their callers in the wrapper.
+// Designer-side support types of the wrapper: windows, actions, properties, workspace.
 using System;
 using System.Collections;
 using System.Collections.Generic;

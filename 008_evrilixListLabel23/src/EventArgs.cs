@@ -1,4 +1,4 @@
-// Event arguments of the ListLabel events, written from the places that raise and read them.
+// Event arguments of the ListLabel events.
 using System;
 using System.Drawing;
 using System.Runtime.InteropServices;

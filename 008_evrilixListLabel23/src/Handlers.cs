@@ -1,4 +1,4 @@
-// Handler delegates of the ListLabel events, written from the events that use them.
+// Handler delegates of the ListLabel events.
 using System;
 
 namespace evrilix.ListLabel23

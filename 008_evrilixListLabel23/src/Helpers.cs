@@ -1,4 +1,4 @@
-// Small helpers of the wrapper that its files use and that were not among them, written from their callers.
+// Small helpers of the wrapper: constants, identifier and stream helpers, a Stream over the engine's IStream.
 using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;

@@ -1,4 +1,4 @@
-// The exceptions CheckReturn and the wrapper raise that LL_Exceptions.cs leaves out, in its one-line pattern.
+// The exceptions CheckReturn and the wrapper raise beside those of LL_Exceptions.cs, one line each.
 using System;
 using System.Runtime.Serialization;
 

@@ -1,4 +1,4 @@
-// Logger interfaces and the helper that supplies the wrapper's default loggers; written from their callers.
+// Logger interfaces and the helper that supplies the wrapper's default loggers.
 using System;
 using System.Collections.Generic;
 using System.Diagnostics;

@@ -1,5 +1,5 @@
-// The rest of PreviewFile (024_evrilixListLabel23Wpf/src/PreviewFile.cs, built here) for its callers in 008 and 023:
-// the (file, willBeDeleted) constructor, the file name and the pages, drawn by the stand-in engine's preview storage.
+// PreviewFile's (file, willBeDeleted) constructor, file name and pages, drawn by the stand-in engine's preview storage;
+// the class's other part is 024_evrilixListLabel23Wpf/src/PreviewFile.cs.
 using System;
 using System.Collections;
 using System.Drawing;

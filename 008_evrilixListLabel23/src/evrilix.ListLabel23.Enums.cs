@@ -1,4 +1,4 @@
-// Enums LlA... to LlN... that the ClientProfile file leaves out; written from their callers, values from LLConst where it defines them.
+// Enums LlA... to LlN... of the wrapper; where LLConst defines a value, the enum has the same.
 using System;
 
 namespace evrilix.ListLabel23

@@ -1,5 +1,5 @@
 // Stand-in for the string table of the engine's resource DLL: the UI texts that the web viewer and the web designer
-// load by their ids (LoadString), written from the names the callers give the ids.
+// load by their ids (LoadString).
 using System;
 using System.Collections.Generic;
 

@@ -1,6 +1,5 @@
-// The database providers, written from their callers (DbCommandWrapper, DataSource, InMemoryDataProvider,
-// CDataDataProvider, ListLabel.GetDataProvider): DbCommandSetDataProvider serves named commands as DbCommandWrapper
-// tables with relations between them; DbConnectionDataProvider and its kin build such a set from a connection.
+// The database providers: DbCommandSetDataProvider serves named commands as DbCommandWrapper tables with relations
+// between them; DbConnectionDataProvider and its kin build such a set from a connection.
 using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;

@@ -1,5 +1,5 @@
-// JsonDataProvider (base of the REST and CouchDB providers) and CouchDB's ViewInfo, written from their callers:
-// a JSON document read into related ADO.NET tables and served through the part's DataView providers.
+// JsonDataProvider (base of the REST and CouchDB providers) and CouchDB's ViewInfo: a JSON document read into
+// related ADO.NET tables and served through the part's DataView providers.
 using System;
 using System.Collections;
 using System.Data;

@@ -1,5 +1,4 @@
-// XmlDataProvider and XmlTable, written from their callers (XmlTableRow, XmlTableColumn, XmlColumnCache,
-// RestDataProvider, ListLabel.GetDataProvider): the elements of an XML document as related tables.
+// XmlDataProvider and XmlTable: the elements of an XML document as related tables.
 using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;

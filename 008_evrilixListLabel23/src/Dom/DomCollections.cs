@@ -1,4 +1,4 @@
-// Collections of the project DOM, written from their callers: each mirrors the items of its native DOM object
+// Collections of the project DOM: each mirrors the items of its native DOM object
 // (InitializeList), gives typed indexed access and enumeration, and creates new items through NewItem/Insert.
 using System;
 using System.CodeDom;

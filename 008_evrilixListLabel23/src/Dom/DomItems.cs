@@ -1,5 +1,5 @@
-// Items of the project DOM that its collections and callers use (regions, parameters, report container sub-items,
-// table lines and fields), the wrapper casts of Helper and the stream cache of ProjectBase, written from their callers.
+// Items of the project DOM (regions, parameters, report container sub-items, table lines and fields), the wrapper
+// casts of Helper and the stream cache of ProjectBase.
 using System;
 using System.IO;
 
