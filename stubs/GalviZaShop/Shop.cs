@@ -1,6 +1,7 @@
 // Stand-in for the web shop's order login URL that 016 AddOnGalviZa posts to: an HttpListener on
 // loopback that takes the JSON order {"user","pwd","articles":[[article,qty],...]}, checks user and
-// password against those it was started with and answers {"status","msg"} from the order.
+// password against those it was started with and answers {"status","msg"} from the order (an article
+// without a quantity refuses it).
 using System;
 using System.IO;
 using System.Linq;
@@ -27,9 +28,12 @@ namespace GalviZaShop
                     HttpListenerContext c;
                     try { c = listener.GetContext(); } catch { return; }
                     JObject order = JObject.Parse(new StreamReader(c.Request.InputStream).ReadToEnd());
-                    var articles = ((JArray)order["articles"]).Select(a => (string)a[0] + " x " + (string)a[1]).ToList();
+                    var lines = (JArray)order["articles"];
+                    var articles = lines.Where(a => a.Count() > 1).Select(a => (string)a[0] + " x " + (string)a[1]).ToList();
                     var reply = (string)order["user"] == user && (string)order["pwd"] == password
-                        ? new JObject { ["status"] = "success", ["msg"] = "Order received: " + string.Join(", ", articles) }
+                        ? articles.Count < lines.Count
+                            ? new JObject { ["status"] = "error", ["msg"] = "Order refused: an article has no quantity" }
+                            : new JObject { ["status"] = "success", ["msg"] = "Order received: " + string.Join(", ", articles) }
                         : new JObject { ["status"] = "error", ["msg"] = "Login failed for " + order["user"] };
                     using (var w = new StreamWriter(c.Response.OutputStream))
                     {
