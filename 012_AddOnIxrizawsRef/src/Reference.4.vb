@@ -188,14 +188,14 @@ Public Class B2bWsB2bWsPortClient
         MyBase.New(binding, remoteAddress)
     End Sub
     
-    Public Function OrderCreate(ByVal ws_id As String, ByVal token As String, ByVal header As AddOnIxriza.wsRef.WsOrderHeaderIn, ByVal items() As AddOnIxriza.wsRef.WsOrderItemIn) As AddOnIxriza.wsRef.WsOrder Implements AddOnIxriza.wsRef.B2bWsB2bWsPort.OrderCreate
+    Public Function OrderCreate(ByVal ws_id As String, ByVal token As String, ByVal header As AddOnGalviZa.wsRef.WsOrderHeaderIn, ByVal items() As AddOnIxriza.wsRef.WsOrderItemIn) As AddOnIxriza.wsRef.WsOrder Implements AddOnIxriza.wsRef.B2bWsB2bWsPort.OrderCreate
         ' After a communication failure the channel is Faulted, and later calls on this
         ' instance throw. Close or Dispose on a faulted client also throws, so call Abort and
         ' create a new client.
         Return MyBase.Channel.OrderCreate(ws_id, token, header, items)
     End Function
     
-    Public Function OrderCreateAsync(ByVal ws_id As String, ByVal token As String, ByVal header As AddOnIxriza.wsRef.WsOrderHeaderIn, ByVal items() As AddOnIxriza.wsRef.WsOrderItemIn) As System.Threading.Tasks.Task(Of AddOnIxriza.wsRef.WsOrder) Implements AddOnIxriza.wsRef.B2bWsB2bWsPort.OrderCreateAsync
+    Public Function OrderCreateAsync(ByVal ws_id As String, ByVal token As String, ByVal header As AddOnGalviZa.wsRef.WsOrderHeaderIn, ByVal items() As AddOnIxriza.wsRef.WsOrderItemIn) As System.Threading.Tasks.Task(Of AddOnIxriza.wsRef.WsOrder) Implements AddOnIxriza.wsRef.B2bWsB2bWsPort.OrderCreateAsync
         ' In the Async forms, service faults and transport errors surface through the returned
         ' Task, so they appear where it is awaited.
         Return MyBase.Channel.OrderCreateAsync(ws_id, token, header, items)
@@ -327,11 +327,11 @@ Public Class B2bWsB2bWsPortClient
     ''' action and maintain_user are free strings. Which values are accepted is decided by the
     ''' service, not checked here.
     ''' </summary>
-    Public Function MaintainCustomerAndUser(ByVal ws_id As String, ByVal token As String, ByVal user As AddOnIxriza.wsRef.WsUserIn, ByVal customer_address As AddOnIxriza.wsRef.WsAddress, ByVal customer_data As AddOnIxriza.wsRef.WsCustomerDataIn, ByVal action As String, ByVal customer_number As String, ByVal maintain_user As String) As AddOnIxriza.wsRef.WebServiceResult Implements AddOnIxriza.wsRef.B2bWsB2bWsPort.MaintainCustomerAndUser
+    Public Function MaintainCustomerAndUser(ByVal ws_id As String, ByVal token As String, ByVal user As AddOnIxriza.wsRef.WsUserIn, ByVal customer_address As AddOnGalviZa.wsRef.WsAddress, ByVal customer_data As AddOnGalviZa.wsRef.WsCustomerDataIn, ByVal action As String, ByVal customer_number As String, ByVal maintain_user As String) As AddOnIxriza.wsRef.WebServiceResult Implements AddOnIxriza.wsRef.B2bWsB2bWsPort.MaintainCustomerAndUser
         Return MyBase.Channel.MaintainCustomerAndUser(ws_id, token, user, customer_address, customer_data, action, customer_number, maintain_user)
     End Function
     
-    Public Function MaintainCustomerAndUserAsync(ByVal ws_id As String, ByVal token As String, ByVal user As AddOnIxriza.wsRef.WsUserIn, ByVal customer_address As AddOnIxriza.wsRef.WsAddress, ByVal customer_data As AddOnIxriza.wsRef.WsCustomerDataIn, ByVal action As String, ByVal customer_number As String, ByVal maintain_user As String) As System.Threading.Tasks.Task(Of AddOnIxriza.wsRef.WebServiceResult) Implements AddOnIxriza.wsRef.B2bWsB2bWsPort.MaintainCustomerAndUserAsync
+    Public Function MaintainCustomerAndUserAsync(ByVal ws_id As String, ByVal token As String, ByVal user As AddOnIxriza.wsRef.WsUserIn, ByVal customer_address As AddOnGalviZa.wsRef.WsAddress, ByVal customer_data As AddOnGalviZa.wsRef.WsCustomerDataIn, ByVal action As String, ByVal customer_number As String, ByVal maintain_user As String) As System.Threading.Tasks.Task(Of AddOnIxriza.wsRef.WebServiceResult) Implements AddOnIxriza.wsRef.B2bWsB2bWsPort.MaintainCustomerAndUserAsync
         Return MyBase.Channel.MaintainCustomerAndUserAsync(ws_id, token, user, customer_address, customer_data, action, customer_number, maintain_user)
     End Function
     

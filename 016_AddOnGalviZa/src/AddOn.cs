@@ -6,6 +6,7 @@ using System.IO;
 using Microsoft.VisualBasic.CompilerServices;
 using Newtonsoft.Json;
 using Newtonsoft.Json.Linq;
+using AddOnGalviZa.wsRef;
 using BRIVIREL;
 
 namespace AddOnGalviZa

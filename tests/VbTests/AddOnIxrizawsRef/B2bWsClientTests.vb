@@ -32,7 +32,7 @@ Namespace AddOnIxrizawsRef
 
         <Fact>
         Public Sub OrderCreate_ReturnsOrderWithItems()
-            Dim o = client.OrderCreate("WS1", "TOKEN1", New WsOrderHeaderIn With {.po_number = "PO-1"},
+            Dim o = client.OrderCreate("WS1", "TOKEN1", New AddOnGalviZa.wsRef.WsOrderHeaderIn With {.po_number = "PO-1"},
                                        {New WsOrderItemIn With {.material = "M-100", .quantity = "10"}, New WsOrderItemIn With {.material = "M-200", .quantity = "2"}})
             Assert.Equal("4500000001", o.header.doc_number)
             Assert.Equal({"M-100", "M-200"}, o.items.Select(Function(i) i.material))
