@@ -56,12 +56,6 @@ namespace ScannerInterface
         public override byte[] pRawData { get { return null; } }
     }
 
-    /// <summary>A device whose scans arrive as files.</summary>
-    public abstract class FileAdapter
-    {
-        public abstract string GetParam(int param);
-    }
-
     /// <summary>Callbacks of the host: a polling tick, and a scan pushed by a cable device.</summary>
     public interface IDelegates
     {

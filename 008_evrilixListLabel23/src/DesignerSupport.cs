@@ -64,7 +64,6 @@ namespace evrilix.ListLabel23
 		internal ListLabel Parent { get; }
 		public List<LlDesignerAction> ProhibitedActions { get; } = new List<LlDesignerAction>();
 		public List<string> ProhibitedFunctions { get; } = new List<string>();
-		public string Caption { get; set; }
 	}
 
 	/// <summary>Export options keyed by the engine's option string, also settable through LlExportOption.</summary>

@@ -14,7 +14,6 @@ public abstract class Element
 
     internal Element(ListLabel ll, string name, object value) { m_LL = ll; m_Name = name; Value = value; }
 
-    public string Name => m_Name;
     public object Value { get; }
     public abstract bool IsUsed();
 }
@@ -41,9 +40,6 @@ public abstract class ElementBaseCollection : IEnumerable
 
     protected ElementBaseCollection(ListLabel ll) { m_LL = ll; }
 
-    public int Count => m_Values.Count;
-    public bool Contains(string name) => m_Values.Contains(name);
-
     public abstract ElementBaseEnumerator GetEnumerator();
     IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
 
@@ -57,12 +53,6 @@ public abstract class ElementBaseCollection : IEnumerable
     {
         m_Values[name] = value;
         DefineElement(name, ToContents(value), FieldTypeOf(value));
-    }
-
-    public void Add(string name, string value, LlFieldType fieldType)
-    {
-        m_Values[name] = value;
-        DefineElement(name, value, fieldType);
     }
 
     public void AddFromInterface(ITableRow row, string prefix, AutoDefineElementHandler handler)

@@ -22,7 +22,6 @@ namespace evrilix.ListLabel23
 	public static class LlDeclareChartRow
 	{
 		public const int ForObjects = 1;
-		public const int ForTableFields = 2;
 	}
 
 	public enum LlDesignerPrintJob

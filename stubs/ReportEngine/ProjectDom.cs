@@ -11,7 +11,7 @@ namespace ReportEngine
 {
 	public sealed class DomNode
 	{
-		public const int ErrUnknownProperty = -56, ErrUnknownObject = -27, ErrBadHandle = -1;
+		public const int ErrUnknownProperty = -56;
 		private static readonly Dictionary<IntPtr, DomNode> Handles = new Dictionary<IntPtr, DomNode>();
 		private static long _next;
 

@@ -39,7 +39,7 @@ namespace ReportEngine
 		public const int Ok = 0, RepeatData = -998, TableChange = -996;
 		public const int ErrBadJob = -1, ErrAlreadyPrinting = -6, ErrNotYetPrinting = -7, ErrExporting = -13,
 			ErrParameter = -18, ErrCfgBadFile = -24, ErrNoDestination = -47;
-		public const int ModePrinter = 0x100, ModePreview = 0x200, ModeFile = 0x400, ModeExport = 0x800;
+		public const int ModePreview = 0x200, ModeExport = 0x800;
 		public const int RowsPerPage = 50;
 
 		private static readonly Dictionary<int, ReportJob> Jobs = new Dictionary<int, ReportJob>();
@@ -50,7 +50,6 @@ namespace ReportEngine
 		public Dictionary<int, int> Options { get; } = new Dictionary<int, int>();
 		public Dictionary<int, string> OptionStrings { get; } = new Dictionary<int, string>();
 		public Dictionary<int, int> PrintOptions { get; } = new Dictionary<int, int>();
-		public Dictionary<int, string> PrintOptionStrings { get; } = new Dictionary<int, string>();
 		public Dictionary<string, string> ExportParameters { get; } = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
 		public Dictionary<string, string> ProjectParameters { get; } = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
 		public List<ReportItem> Variables { get; } = new List<ReportItem>();

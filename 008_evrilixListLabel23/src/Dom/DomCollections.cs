@@ -1,5 +1,5 @@
 // Collections of the project DOM: each mirrors the items of its native DOM object
-// (InitializeList), gives typed indexed access and enumeration, and creates new items through NewItem/Insert.
+// (InitializeList) and creates new items through NewItem/Insert; some give typed indexed access and enumeration.
 using System;
 using System.CodeDom;
 using System.Collections;
@@ -57,10 +57,6 @@ namespace evrilix.ListLabel23.Dom
 		internal CollectionBackgroundShapesItems(DomItem item) : base(item) { }
 
 		internal override void InitializeList() => Fill(item => new PropertyBackgroundShapesItem(item));
-
-		public new PropertyBackgroundShapesItem this[int index] => (PropertyBackgroundShapesItem)List[index];
-
-		public new CollectionEnumerator<PropertyBackgroundShapesItem> GetEnumerator() => new CollectionEnumerator<PropertyBackgroundShapesItem>(this);
 	}
 
 	public class CollectionForegroundShapesItems : DomCollectionBase
@@ -68,10 +64,6 @@ namespace evrilix.ListLabel23.Dom
 		internal CollectionForegroundShapesItems(DomItem item) : base(item) { }
 
 		internal override void InitializeList() => Fill(item => new PropertyForegroundShapesItem(item));
-
-		public new PropertyForegroundShapesItem this[int index] => (PropertyForegroundShapesItem)List[index];
-
-		public new CollectionEnumerator<PropertyForegroundShapesItem> GetEnumerator() => new CollectionEnumerator<PropertyForegroundShapesItem>(this);
 	}
 
 	public class CollectionChartConditionalColors : DomCollectionBase
@@ -79,10 +71,6 @@ namespace evrilix.ListLabel23.Dom
 		internal CollectionChartConditionalColors(DomItem item) : base(item) { }
 
 		internal override void InitializeList() => Fill(item => new PropertyChartConditionalColor(item));
-
-		public new PropertyChartConditionalColor this[int index] => (PropertyChartConditionalColor)List[index];
-
-		public new CollectionEnumerator<PropertyChartConditionalColor> GetEnumerator() => new CollectionEnumerator<PropertyChartConditionalColor>(this);
 	}
 
 	public class CollectionChartRows : DomCollectionBase
@@ -90,8 +78,6 @@ namespace evrilix.ListLabel23.Dom
 		internal CollectionChartRows(DomItem item) : base(item) { }
 
 		internal override void InitializeList() => Fill(item => new ChartRow(item));
-
-		public new ChartRow this[int index] => (ChartRow)List[index];
 
 		public new CollectionEnumerator<ChartRow> GetEnumerator() => new CollectionEnumerator<ChartRow>(this);
 	}
@@ -101,10 +87,6 @@ namespace evrilix.ListLabel23.Dom
 		internal CollectionCrosstabCellGroupLabels(DomItem item) : base(item) { }
 
 		internal override void InitializeList() => Fill(item => new CrosstabCellGroupLabel(item));
-
-		public new CrosstabCellGroupLabel this[int index] => (CrosstabCellGroupLabel)List[index];
-
-		public new CollectionEnumerator<CrosstabCellGroupLabel> GetEnumerator() => new CollectionEnumerator<CrosstabCellGroupLabel>(this);
 	}
 
 	public class CollectionCrosstabCellSumLabels : DomCollectionBase
@@ -112,10 +94,6 @@ namespace evrilix.ListLabel23.Dom
 		internal CollectionCrosstabCellSumLabels(DomItem item) : base(item) { }
 
 		internal override void InitializeList() => Fill(item => new CrosstabCellSumLabel(item));
-
-		public new CrosstabCellSumLabel this[int index] => (CrosstabCellSumLabel)List[index];
-
-		public new CollectionEnumerator<CrosstabCellSumLabel> GetEnumerator() => new CollectionEnumerator<CrosstabCellSumLabel>(this);
 	}
 
 	public class CollectionParagraphs : DomCollectionBase
@@ -125,8 +103,6 @@ namespace evrilix.ListLabel23.Dom
 		internal override void InitializeList() => Fill(item => new Paragraph(item));
 
 		public new Paragraph this[int index] => (Paragraph)List[index];
-
-		public new CollectionEnumerator<Paragraph> GetEnumerator() => new CollectionEnumerator<Paragraph>(this);
 	}
 
 	public class CollectionPropertyShapeAxis : DomCollectionBase
@@ -136,8 +112,6 @@ namespace evrilix.ListLabel23.Dom
 		internal override void InitializeList() => Fill(item => new PropertyShapeYAxis(item));
 
 		public new PropertyShapeYAxis this[int index] => (PropertyShapeYAxis)List[index];
-
-		public new CollectionEnumerator<PropertyShapeYAxis> GetEnumerator() => new CollectionEnumerator<PropertyShapeYAxis>(this);
 	}
 
 	public class CollectionRegions : DomCollectionBase
@@ -147,8 +121,6 @@ namespace evrilix.ListLabel23.Dom
 		internal override void InitializeList() => Fill(item => new Region(item));
 
 		public new Region this[int index] => (Region)List[index];
-
-		public new CollectionEnumerator<Region> GetEnumerator() => new CollectionEnumerator<Region>(this);
 	}
 
 	public class CollectionReportParameters : DomCollectionBase
@@ -156,10 +128,6 @@ namespace evrilix.ListLabel23.Dom
 		internal CollectionReportParameters(DomItem item) : base(item) { }
 
 		internal override void InitializeList() => Fill(item => new ReportParameter(item));
-
-		public new ReportParameter this[int index] => (ReportParameter)List[index];
-
-		public new CollectionEnumerator<ReportParameter> GetEnumerator() => new CollectionEnumerator<ReportParameter>(this);
 	}
 
 	public class CollectionReportParametersFromTemplates : DomCollectionBase
@@ -167,10 +135,6 @@ namespace evrilix.ListLabel23.Dom
 		internal CollectionReportParametersFromTemplates(DomItem item) : base(item) { }
 
 		internal override void InitializeList() => Fill(item => new ReportParameter(item));
-
-		public new ReportParameter this[int index] => (ReportParameter)List[index];
-
-		public new CollectionEnumerator<ReportParameter> GetEnumerator() => new CollectionEnumerator<ReportParameter>(this);
 	}
 
 	public class CollectionRulerGuides : DomCollectionBase
@@ -178,10 +142,6 @@ namespace evrilix.ListLabel23.Dom
 		internal CollectionRulerGuides(DomItem item) : base(item) { }
 
 		internal override void InitializeList() => Fill(item => new RulerGuide(item));
-
-		public new RulerGuide this[int index] => (RulerGuide)List[index];
-
-		public new CollectionEnumerator<RulerGuide> GetEnumerator() => new CollectionEnumerator<RulerGuide>(this);
 	}
 
 	public class CollectionSignalItems : DomCollectionBase
@@ -189,10 +149,6 @@ namespace evrilix.ListLabel23.Dom
 		internal CollectionSignalItems(DomItem item) : base(item) { }
 
 		internal override void InitializeList() => Fill(item => new SignalItem(item));
-
-		public new SignalItem this[int index] => (SignalItem)List[index];
-
-		public new CollectionEnumerator<SignalItem> GetEnumerator() => new CollectionEnumerator<SignalItem>(this);
 	}
 
 	public class CollectionSumVariables : DomCollectionBase
@@ -200,10 +156,6 @@ namespace evrilix.ListLabel23.Dom
 		internal CollectionSumVariables(DomItem item) : base(item) { }
 
 		internal override void InitializeList() => Fill(item => new SumVariable(item));
-
-		public new SumVariable this[int index] => (SumVariable)List[index];
-
-		public new CollectionEnumerator<SumVariable> GetEnumerator() => new CollectionEnumerator<SumVariable>(this);
 	}
 
 	public class CollectionTextItems : DomCollectionBase
@@ -211,10 +163,6 @@ namespace evrilix.ListLabel23.Dom
 		internal CollectionTextItems(DomItem item) : base(item) { }
 
 		internal override void InitializeList() => Fill(item => new TextItem(item));
-
-		public new TextItem this[int index] => (TextItem)List[index];
-
-		public new CollectionEnumerator<TextItem> GetEnumerator() => new CollectionEnumerator<TextItem>(this);
 	}
 
 	public class CollectionUserVariables : DomCollectionBase
@@ -222,10 +170,6 @@ namespace evrilix.ListLabel23.Dom
 		internal CollectionUserVariables(DomItem item) : base(item) { }
 
 		internal override void InitializeList() => Fill(item => new UserVariable(item));
-
-		public new UserVariable this[int index] => (UserVariable)List[index];
-
-		public new CollectionEnumerator<UserVariable> GetEnumerator() => new CollectionEnumerator<UserVariable>(this);
 	}
 
 	public class CollectionTableLinesHeader : DomCollectionBase
@@ -233,10 +177,6 @@ namespace evrilix.ListLabel23.Dom
 		internal CollectionTableLinesHeader(DomItem item) : base(item) { }
 
 		internal override void InitializeList() => Fill(item => new TableLineHeader(item));
-
-		public new TableLineHeader this[int index] => (TableLineHeader)List[index];
-
-		public new CollectionEnumerator<TableLineHeader> GetEnumerator() => new CollectionEnumerator<TableLineHeader>(this);
 	}
 
 	public class CollectionTableLinesData : DomCollectionBase
@@ -244,10 +184,6 @@ namespace evrilix.ListLabel23.Dom
 		internal CollectionTableLinesData(DomItem item) : base(item) { }
 
 		internal override void InitializeList() => Fill(item => new TableLineData(item));
-
-		public new TableLineData this[int index] => (TableLineData)List[index];
-
-		public new CollectionEnumerator<TableLineData> GetEnumerator() => new CollectionEnumerator<TableLineData>(this);
 	}
 
 	public class CollectionTableLinesFooter : DomCollectionBase
@@ -255,10 +191,6 @@ namespace evrilix.ListLabel23.Dom
 		internal CollectionTableLinesFooter(DomItem item) : base(item) { }
 
 		internal override void InitializeList() => Fill(item => new TableLineFooter(item));
-
-		public new TableLineFooter this[int index] => (TableLineFooter)List[index];
-
-		public new CollectionEnumerator<TableLineFooter> GetEnumerator() => new CollectionEnumerator<TableLineFooter>(this);
 	}
 
 	public class CollectionTableLinesGroupHeader : DomCollectionBase
@@ -266,10 +198,6 @@ namespace evrilix.ListLabel23.Dom
 		internal CollectionTableLinesGroupHeader(DomItem item) : base(item) { }
 
 		internal override void InitializeList() => Fill(item => new TableLineGroupHeader(item));
-
-		public new TableLineGroupHeader this[int index] => (TableLineGroupHeader)List[index];
-
-		public new CollectionEnumerator<TableLineGroupHeader> GetEnumerator() => new CollectionEnumerator<TableLineGroupHeader>(this);
 	}
 
 	public class CollectionTableLinesGroupFooter : DomCollectionBase
@@ -277,10 +205,6 @@ namespace evrilix.ListLabel23.Dom
 		internal CollectionTableLinesGroupFooter(DomItem item) : base(item) { }
 
 		internal override void InitializeList() => Fill(item => new TableLineGroupFooter(item));
-
-		public new TableLineGroupFooter this[int index] => (TableLineGroupFooter)List[index];
-
-		public new CollectionEnumerator<TableLineGroupFooter> GetEnumerator() => new CollectionEnumerator<TableLineGroupFooter>(this);
 	}
 
 	public class CollectionDrillDownLinks : DomCollectionBase
@@ -346,8 +270,6 @@ namespace evrilix.ListLabel23.Dom
 			return obj;
 		}
 
-		public new ObjectBase this[int index] => (ObjectBase)List[index];
-
 		public new CollectionEnumerator<ObjectBase> GetEnumerator() => new CollectionEnumerator<ObjectBase>(this);
 	}
 
@@ -356,8 +278,6 @@ namespace evrilix.ListLabel23.Dom
 		internal CollectionSubItemBases(DomItem item) : base(item) { }
 
 		internal override void InitializeList() => Fill(item => item.GetProperty("_Type") == "Table" ? new SubItemTable(item) : new SubItemBase(item));
-
-		public new SubItemBase this[int index] => (SubItemBase)List[index];
 
 		public new CollectionEnumerator<SubItemBase> GetEnumerator() => new CollectionEnumerator<SubItemBase>(this);
 	}
@@ -372,10 +292,6 @@ namespace evrilix.ListLabel23.Dom
 			string type = item.GetProperty("_Type");
 			return type == "Text" ? new TableFieldText(item) : type == "LLX:LLCheckbox" ? new TableFieldCheckbox(item) : new TableFieldBase(item);
 		});
-
-		public new TableFieldBase this[int index] => (TableFieldBase)List[index];
-
-		public new CollectionEnumerator<TableFieldBase> GetEnumerator() => new CollectionEnumerator<TableFieldBase>(this);
 	}
 
 	public class CollectionProjectParameters : DomCollectionBase
@@ -383,8 +299,6 @@ namespace evrilix.ListLabel23.Dom
 		internal CollectionProjectParameters(DomItem item) : base(item) { }
 
 		internal override void InitializeList() => Fill(item => new ProjectParameter(item));
-
-		public new ProjectParameter this[int index] => (ProjectParameter)List[index];
 
 		public ProjectParameter this[LlProjectParameter parameter] => this["LL." + parameter];
 
@@ -412,8 +326,6 @@ namespace evrilix.ListLabel23.Dom
 		}
 
 		internal override void InitializeList() => Fill(item => new CollectionVariableColumn(item));
-
-		public new CollectionVariableColumn this[int index] => (CollectionVariableColumn)List[index];
 
 		/// <summary>Adds a column with the name postfix and no condition of its own.</summary>
 		public CollectionVariableColumn AddNewUnconditional(string namePostfix)

@@ -40,7 +40,7 @@ namespace ListLabel
                 project.Open(file, LlDomFileMode.Open, LlDomAccessMode.ReadOnly);
                 Assert.Equal("\"Scan-Liste\"", ((ObjectText)project.Objects[0]).Paragraphs[0].Contents);
                 var grid = (SubItemTable)((ObjectReportContainer)project.Objects[1]).SubItems[0];
-                Assert.Equal("Scans.Barcode", ((TableFieldText)grid.Lines.Data[0].Fields[0]).Contents);
+                Assert.Equal("Scans.Barcode", ((TableFieldText)((TableLineData)grid.Lines.Data[0]).Fields[0]).Contents);
                 Assert.Throws<LL_UnknownProperty_Exception>(() => project.Objects[0].GetProperty("NoSuchProperty"));
             }
             string txt = Path.Combine(_dir, "dom.txt");
