@@ -274,33 +274,36 @@ namespace evrilix.ListLabel23
 			return new DataProviderInterfaceProxyRoot(_parent);
 		}
 
-		/// <summary>The engine's view of a data provider: open a table, step through its rows, define a row's fields.</summary>
+		/// <summary>The engine's view of a data provider: open a table (or a child table of its current row), step through its rows, define a row's fields.</summary>
 		private sealed class ProviderData : IReportData
 		{
 			private readonly ILlDataProvider _root;
-			private ILlDataProvider _table;
+			private readonly Stack<ILlDataProvider> _tables = new Stack<ILlDataProvider>();
+			private ILlDataProvider Current => _tables.Peek();
 			internal ProviderData(ILlDataProvider root) { _root = root; }
 
-			public bool OpenTable(string table)
+			public bool OpenTable(string table) => Opened(_root.OpenTable(table, out object provider), provider);
+			public bool OpenChildTable(string relation) => Opened(Current.OpenChildTable(relation, out object provider), provider);
+
+			private bool Opened(int result, object provider)
 			{
-				if (_root.OpenTable(table, out object provider) != 0 || !(provider is ILlDataProvider opened)) return false;
-				_table = opened;
+				if (result != 0 || !(provider is ILlDataProvider opened)) return false;
+				_tables.Push(opened);
 				return true;
 			}
 
-			public bool MoveNext() => _table.MoveNext() == 0;
+			public bool MoveNext() => Current.MoveNext() == 0;
 
 			public void DefineRow(bool forDesign)
 			{
 				object parentPath = null;
 				var mode = DataDefinitionModes.BaseIdentifiers | DataDefinitionModes.ParentIdentifiers | DataDefinitionModes.RowModeField | (forDesign ? DataDefinitionModes.SyntaxParsingForDesign : DataDefinitionModes.RealDataForPrint);
-				_table.DefineRow((int)mode, ref parentPath);
+				Current.DefineRow((int)mode, ref parentPath);
 			}
 
 			public void CloseTable()
 			{
-				_table?.Dispose();
-				_table = null;
+				if (_tables.Count > 0) _tables.Pop().Dispose();
 			}
 		}
 		public void LlSetOption(int option, IntPtr value) => LlSetOption(option, (int)value);

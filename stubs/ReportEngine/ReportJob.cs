@@ -21,12 +21,23 @@ namespace ReportEngine
 		public List<ReportItem> Variables = new List<ReportItem>();
 		public List<string> Columns = new List<string>();
 		public List<List<string[]>> Pages = new List<List<string[]>> { new List<string[]>() };
+		/// <summary>The rows of child tables (printed below their parent row): their table and depth, and each such table's columns.</summary>
+		public Dictionary<string[], ChildRow> ChildRows = new Dictionary<string[], ChildRow>();
+		public Dictionary<string, List<string>> ChildColumns = new Dictionary<string, List<string>>(StringComparer.OrdinalIgnoreCase);
 	}
 
-	/// <summary>Rows the engine pulls itself (delay-load binding): one open table at a time.</summary>
+	public sealed class ChildRow
+	{
+		public string Table;
+		public int Level;
+	}
+
+	/// <summary>Rows the engine pulls itself (delay-load binding): the table opened last is the open one until it is closed.</summary>
 	public interface IReportData
 	{
 		bool OpenTable(string table);
+		/// <summary>Opens the child rows of the open table's current row through a relation; CloseTable returns to the parent table.</summary>
+		bool OpenChildTable(string relation);
 		bool MoveNext();
 		/// <summary>Defines the current row's fields (for design: the table's schema row).</summary>
 		void DefineRow(bool forDesign);
@@ -78,7 +89,17 @@ namespace ReportEngine
 		private List<string> _rootTables = new List<string>();
 		private int _tableIndex;
 		private bool _pageFull, _newSection = true;
-		private bool _dataOpen, _dataDone, _rowPending;
+		private bool _dataDone;
+
+		/// <summary>A table the print loop has open (the root table, and the child tables of its current row), with how far its current row got.</summary>
+		private sealed class PrintingTable
+		{
+			public string Name;
+			public List<string[]> Relations;
+			public bool HasRow, Printed;
+			public int NextRelation;
+		}
+		private readonly Stack<PrintingTable> _open = new Stack<PrintingTable>();
 
 		public static ReportJob Open(int language)
 		{
@@ -169,7 +190,8 @@ namespace ReportEngine
 			_pageFull = false;
 			_newSection = true;
 			_tableIndex = 0;
-			_dataOpen = _dataDone = _rowPending = false;
+			_dataDone = false;
+			_open.Clear();
 			_rootTables = new List<string>();
 			string root = Layout?.Table;
 			if (string.IsNullOrEmpty(root)) root = !string.IsNullOrEmpty(MasterTable) ? MasterTable : Tables.FirstOrDefault(t => t != StaticTable);
@@ -208,32 +230,76 @@ namespace ReportEngine
 			_newSection = false;
 		}
 
-		/// <summary>With a data source, a list's rows are pulled here, table by table; -998 when the page is full (LlPrint goes on with the next page).</summary>
+		/// <summary>
+		/// With a data source, a list's rows are pulled here, table by table, each row followed by its child rows of every
+		/// relation of its table; -998 when the page is full (LlPrint goes on with the next page).
+		/// </summary>
 		private int PrintData()
 		{
 			while (!_dataDone)
 			{
-				string table = CurrentTable;
-				if (!_dataOpen)
+				if (_open.Count == 0)
 				{
-					if (string.IsNullOrEmpty(table) || !DataSource.OpenTable(table)) { _dataDone = true; break; }
-					_dataOpen = true;
+					string root = CurrentTable;
+					if (string.IsNullOrEmpty(root) || !DataSource.OpenTable(root)) { _dataDone = true; break; }
+					_open.Push(Opened(root));
 				}
-				while (_rowPending || DataSource.MoveNext())
+				var table = _open.Peek();
+				if (!table.HasRow)
 				{
-					if (!_rowPending) DataSource.DefineRow(false);
-					_rowPending = PrintFields() == RepeatData;
-					if (_rowPending) return RepeatData;
+					if (!DataSource.MoveNext())
+					{
+						DataSource.CloseTable();
+						_open.Pop();
+						if (_open.Count == 0 && PrintFieldsEnd() != TableChange) _dataDone = true;
+						continue;
+					}
+					DataSource.DefineRow(false);
+					table.HasRow = true;
 				}
-				DataSource.CloseTable();
-				_dataOpen = false;
-				if (PrintFieldsEnd() != TableChange) _dataDone = true;
+				if (!table.Printed)
+				{
+					int result = _open.Count == 1 ? PrintFields() : PrintRow(table.Name, _open.Count - 1);
+					if (result == RepeatData) return result;
+					table.Printed = true;
+				}
+				if (table.NextRelation < table.Relations.Count)
+				{
+					var relation = table.Relations[table.NextRelation++];
+					if (IsFieldUsed(relation[0] + ".*") && DataSource.OpenChildTable(relation[2])) _open.Push(Opened(relation[0]));
+					continue;
+				}
+				table.HasRow = table.Printed = false;
+				table.NextRelation = 0;
 			}
 			return Ok;
 		}
 
+		/// <summary>An opened table with the relations whose parent it is (each once; none to a table already open above it).</summary>
+		private PrintingTable Opened(string name) => new PrintingTable
+		{
+			Name = name,
+			Relations = Relations.Where(r => string.Equals(r[1], name, StringComparison.OrdinalIgnoreCase)
+				&& !string.Equals(r[0], name, StringComparison.OrdinalIgnoreCase) && !_open.Any(t => string.Equals(t.Name, r[0], StringComparison.OrdinalIgnoreCase)))
+				.GroupBy(r => r[2]).Select(g => g.First()).ToList()
+		};
+
+		/// <summary>The tables printed as child rows below a table's rows: the children of its relations, and theirs.</summary>
+		private IEnumerable<string> ChildTables(string table, List<string> seen)
+		{
+			foreach (var r in Relations.Where(r => string.Equals(r[1], table, StringComparison.OrdinalIgnoreCase) && !seen.Contains(r[0], StringComparer.OrdinalIgnoreCase)))
+			{
+				seen.Add(r[0]);
+				yield return r[0];
+				foreach (string child in ChildTables(r[0], seen)) yield return child;
+			}
+		}
+
 		/// <summary>Prints one row of the current fields; -998 when the page is full (the row is kept for the next page).</summary>
-		public int PrintFields()
+		public int PrintFields() => PrintRow(null, 0);
+
+		/// <summary>Prints a row of the root table's columns, or of a child table's columns (below its parent row at the given depth).</summary>
+		private int PrintRow(string childTable, int level)
 		{
 			if (!IsPrinting) return _aborted ? ErrUserAborted : ErrNotYetPrinting;
 			if (Current == null || _newSection) StartSection(false);
@@ -242,7 +308,10 @@ namespace ReportEngine
 			{
 				IEnumerable<ReportItem> fields = Fields;
 				if (Layout?.Columns != null)
-					section.Columns.AddRange(Layout.Columns);
+				{
+					var children = DataSource == null ? new List<string>() : ChildTables(CurrentTable, new List<string> { CurrentTable }).ToList();
+					section.Columns.AddRange(Layout.Columns.Where(c => !children.Any(t => c.StartsWith(t + ".", StringComparison.OrdinalIgnoreCase))));
+				}
 				else
 				{
 					string table = CurrentTable;
@@ -258,7 +327,13 @@ namespace ReportEngine
 				_pageFull = true;
 				return RepeatData;
 			}
-			page.Add(section.Columns.Select(c => Fields.FirstOrDefault(f => string.Equals(f.Name, c, StringComparison.OrdinalIgnoreCase))?.Value ?? string.Empty).ToArray());
+			var columns = section.Columns;
+			if (childTable != null && !section.ChildColumns.TryGetValue(childTable, out columns))
+				section.ChildColumns[childTable] = columns = (Layout?.Columns ?? Fields.Select(f => f.Name))
+					.Where(c => c.StartsWith(childTable + ".", StringComparison.OrdinalIgnoreCase)).ToList();
+			var row = columns.Select(c => Fields.FirstOrDefault(f => string.Equals(f.Name, c, StringComparison.OrdinalIgnoreCase))?.Value ?? string.Empty).ToArray();
+			page.Add(row);
+			if (childTable != null) section.ChildRows[row] = new ChildRow { Table = childTable, Level = level };
 			return Ok;
 		}
 

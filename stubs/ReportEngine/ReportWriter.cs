@@ -79,8 +79,8 @@ namespace ReportEngine
 			var pages = new List<List<string>>();
 			foreach (var section in _sections)
 			{
-				int[] widths = section.Columns.Select((c, i) => Math.Min(30, Math.Max(Short(c).Length,
-					section.Pages.SelectMany(p => p).Select(r => r[i].Length).DefaultIfEmpty(0).Max()))).ToArray();
+				int[] widths = Widths(section, null);
+				var childWidths = section.ChildColumns.Keys.ToDictionary(t => t, t => Widths(section, t), StringComparer.OrdinalIgnoreCase);
 				for (int p = 0; p < section.Pages.Count; p++)
 				{
 					var lines = new List<string>();
@@ -91,9 +91,22 @@ namespace ReportEngine
 						lines.Add(string.Empty);
 					}
 					if (section.Columns.Count > 0)
-					{
 						lines.Add(Row(section.Columns.Select(Short).ToArray(), widths));
-						lines.AddRange(section.Pages[p].Select(r => Row(r, widths)));
+					ChildRow previous = null;
+					foreach (var r in section.Pages[p])
+					{
+						if (!section.ChildRows.TryGetValue(r, out ChildRow child))
+						{
+							if (section.Columns.Count > 0) lines.Add(Row(r, widths));
+						}
+						else
+						{
+							string indent = new string(' ', 4 * child.Level);
+							if (previous?.Table != child.Table)
+								lines.Add(indent + Row(section.ChildColumns[child.Table].Select(Short).ToArray(), childWidths[child.Table]));
+							lines.Add(indent + Row(r, childWidths[child.Table]));
+						}
+						previous = child;
 					}
 					pages.Add(lines);
 				}
@@ -103,6 +116,18 @@ namespace ReportEngine
 		}
 
 		private static string Short(string column) => column.Substring(column.LastIndexOf('.') + 1);
+
+		/// <summary>The column widths of a section's root rows, or of the rows of one of its child tables.</summary>
+		private static int[] Widths(ReportSection section, string childTable)
+		{
+			var columns = childTable == null ? section.Columns : section.ChildColumns[childTable];
+			var rows = section.Pages.SelectMany(p => p).Where(r => (section.ChildRows.TryGetValue(r, out ChildRow c) ? c.Table : null) == childTable).ToList();
+			return columns.Select((c, i) => Math.Min(30, Math.Max(Short(c).Length, rows.Select(r => r[i].Length).DefaultIfEmpty(0).Max()))).ToArray();
+		}
+
+		/// <summary>A row's columns: the section's, or its child table's (null for the section's).</summary>
+		private static List<string> ColumnsOf(ReportSection section, string[] row, out ChildRow child) =>
+			section.ChildRows.TryGetValue(row, out child) ? section.ChildColumns[child.Table] : section.Columns;
 
 		private static string Row(string[] cells, int[] widths) =>
 			string.Join("  ", cells.Select((c, i) => (c.Length > widths[i] ? c.Substring(0, widths[i]) : c).PadRight(widths[i]))).TrimEnd();
@@ -117,8 +142,16 @@ namespace ReportEngine
 				sb.Append("</dl>\n<table border=\"1\">\n<tr>");
 				foreach (var c in s.Columns) sb.Append("<th>").Append(WebUtility.HtmlEncode(Short(c))).Append("</th>");
 				sb.Append("</tr>\n");
+				List<string> previous = s.Columns;
 				foreach (var r in s.Pages.SelectMany(p => p))
-					sb.Append("<tr>").Append(string.Concat(r.Select(c => "<td>" + WebUtility.HtmlEncode(c) + "</td>"))).Append("</tr>\n");
+				{
+					var columns = ColumnsOf(s, r, out ChildRow child);
+					string indent = string.Concat(Enumerable.Repeat("<td></td>", child?.Level ?? 0));
+					if (child != null && columns != previous)
+						sb.Append("<tr>").Append(indent).Append(string.Concat(columns.Select(c => "<th>" + WebUtility.HtmlEncode(Short(c)) + "</th>"))).Append("</tr>\n");
+					sb.Append("<tr>").Append(indent).Append(string.Concat(r.Select(c => "<td>" + WebUtility.HtmlEncode(c) + "</td>"))).Append("</tr>\n");
+					previous = columns;
+				}
 				sb.Append("</table>\n");
 			}
 			return sb.Append("</body></html>\n").ToString();
@@ -132,7 +165,15 @@ namespace ReportEngine
 			foreach (var s in _sections)
 			{
 				sb.AppendLine(string.Join(";", s.Columns.Select(CsvCell)));
-				foreach (var r in s.Pages.SelectMany(p => p)) sb.AppendLine(string.Join(";", r.Select(CsvCell)));
+				List<string> previous = s.Columns;
+				foreach (var r in s.Pages.SelectMany(p => p))
+				{
+					var columns = ColumnsOf(s, r, out ChildRow child);
+					var indent = Enumerable.Repeat(string.Empty, child?.Level ?? 0);
+					if (child != null && columns != previous) sb.AppendLine(string.Join(";", indent.Concat(columns).Select(CsvCell)));
+					sb.AppendLine(string.Join(";", indent.Concat(r).Select(CsvCell)));
+					previous = columns;
+				}
 			}
 			return sb.ToString();
 		}
@@ -145,7 +186,10 @@ namespace ReportEngine
 				sb.Append("<section>\n");
 				foreach (var v in s.Variables) sb.Append("<variable name=\"").Append(WebUtility.HtmlEncode(v.Name)).Append("\">").Append(WebUtility.HtmlEncode(v.Value)).Append("</variable>\n");
 				foreach (var r in s.Pages.SelectMany(p => p))
-					sb.Append("<row>").Append(string.Concat(r.Select((c, i) => "<field name=\"" + WebUtility.HtmlEncode(s.Columns[i]) + "\">" + WebUtility.HtmlEncode(c) + "</field>"))).Append("</row>\n");
+				{
+					var columns = ColumnsOf(s, r, out ChildRow child);
+					sb.Append(child == null ? "<row>" : "<row level=\"" + child.Level + "\">").Append(string.Concat(r.Select((c, i) => "<field name=\"" + WebUtility.HtmlEncode(columns[i]) + "\">" + WebUtility.HtmlEncode(c) + "</field>"))).Append("</row>\n");
+				}
 				sb.Append("</section>\n");
 			}
 			return sb.Append("</report>\n").ToString();

@@ -117,6 +117,37 @@ namespace ListLabel
             Assert.Equal(new[] { "1", "2", "3" }, lines.SkipWhile(l => l != "Pos").Skip(1).ToArray());
         }
 
+        /// <summary>Exports a list of the root table's order number and the child table's article; the text lines below the title.</summary>
+        private string[] ExportOrders(object data, string table)
+        {
+            using var ll = new ListLabel();
+            ll.SetDataBinding(data, table);
+            string layout = Path.Combine(_dir, "orders.lst"), txt = Path.Combine(_dir, "orders.txt");
+            File.WriteAllLines(layout, new[] { "# ReportEngine layout", "Type=2", "Title=Orders", "Table=" + table, "Columns=" + table + ".OrderNo;Items.Article" });
+            ll.Export(new ExportConfiguration(LlExportTarget.Text, txt, layout));
+            return File.ReadAllLines(txt).Skip(2).ToArray();
+        }
+
+        private static readonly string[] OrdersWithItems = { "OrderNo", "1", "    Article", "    Scanner", "    Cable", "2", "    Article", "    Dock" };
+
+        [Fact]
+        public void RelatedRowsArePrintedBelowTheirParentRow()
+        {
+            var data = new DataSet();
+            var orders = data.Tables.Add("Orders");
+            orders.Columns.Add("OrderNo", typeof(int));
+            var items = data.Tables.Add("Items");
+            items.Columns.Add("OrderNo", typeof(int));
+            items.Columns.Add("Article");
+            orders.Rows.Add(1);
+            orders.Rows.Add(2);
+            items.Rows.Add(2, "Dock");
+            items.Rows.Add(1, "Scanner");
+            items.Rows.Add(1, "Cable");
+            data.Relations.Add("Orders2Items", orders.Columns["OrderNo"], items.Columns["OrderNo"]);
+            Assert.Equal(OrdersWithItems, ExportOrders(data, "Orders"));
+        }
+
         [Fact]
         public void EvaluateExpressionUsesVariables()
         {
