@@ -149,6 +149,7 @@ namespace evrilix.ListLabel23
 			_job = ReportJob.Open(language);
 			foreach (var option in _globalOptions) _job.Options[option.Key] = option.Value;
 			_job.Functions = CallDesignerFunction;
+			_job.Notify = (message, value) => _callback?.Invoke((short)message, (IntPtr)value, 0);
 			OwnsJob = true;
 		}
 
@@ -290,6 +291,12 @@ namespace evrilix.ListLabel23
 				if (result != 0 || !(provider is ILlDataProvider opened)) return false;
 				_tables.Push(opened);
 				return true;
+			}
+
+			public int RowCount()
+			{
+				int count = 0;
+				return Current.GetRowCount(ref count) == 0 ? count : -1;
 			}
 
 			public bool MoveNext() => Current.MoveNext() == 0;

@@ -38,6 +38,8 @@ namespace ReportEngine
 		bool OpenTable(string table);
 		/// <summary>Opens the child rows of the open table's current row through a relation; CloseTable returns to the parent table.</summary>
 		bool OpenChildTable(string relation);
+		/// <summary>The open table's row count; -1 when the table can't count.</summary>
+		int RowCount();
 		bool MoveNext();
 		/// <summary>Defines the current row's fields (for design: the table's schema row).</summary>
 		void DefineRow(bool forDesign);
@@ -51,6 +53,8 @@ namespace ReportEngine
 		public const int ErrBadJob = -1, ErrAlreadyPrinting = -6, ErrNotYetPrinting = -7, ErrExporting = -13,
 			ErrParameter = -18, ErrCfgBadFile = -24, ErrNoDestination = -47;
 		public const int ModePrinter = 0x100, ModePreview = 0x200, ModeFile = 0x400, ModeExport = 0x800;
+		/// <summary>The print-progress notification; its parameter is the percentage of the root table's rows printed.</summary>
+		public const int NotifyPrintProgress = 87;
 		public const int RowsPerPage = 50;
 
 		private static readonly Dictionary<int, ReportJob> Jobs = new Dictionary<int, ReportJob>();
@@ -74,6 +78,8 @@ namespace ReportEngine
 		public string FixedPrinterName { get; set; }
 		public string ExportTarget { get; set; }
 		public IReportData DataSource { get; set; }
+		/// <summary>The application's notification callback (message, parameter).</summary>
+		public Action<int, int> Notify { get; set; }
 
 		public bool IsPrinting { get; private set; }
 		public int ProjectType { get; private set; }
@@ -100,6 +106,7 @@ namespace ReportEngine
 			public int NextRelation;
 		}
 		private readonly Stack<PrintingTable> _open = new Stack<PrintingTable>();
+		private int _rowCount, _rowsPrinted;
 
 		public static ReportJob Open(int language)
 		{
@@ -178,7 +185,7 @@ namespace ReportEngine
 		public int PrintStart(int projectType, string projectFile, int mode)
 		{
 			if (IsPrinting) return ErrAlreadyPrinting;
-			if (_abortPending) { _abortPending = false; return ErrUserAborted; }
+			if (_abortPending) { _abortPending = _aborted = false; return ErrUserAborted; }
 			int result = LoadLayout(projectFile);
 			if (result != Ok) return result;
 			ProjectType = projectType;
@@ -206,7 +213,7 @@ namespace ReportEngine
 		/// <summary>Prints the page's variables: starts a page (or a new section after a reset). Labels print one record per call.</summary>
 		public int Print()
 		{
-			if (!IsPrinting) return _aborted ? ErrUserAborted : ErrNotYetPrinting;
+			if (!IsPrinting) return NotPrinting(ErrNotYetPrinting);
 			bool record = ProjectType != 2;
 			if (_newSection || record)
 				StartSection(record);
@@ -232,7 +239,7 @@ namespace ReportEngine
 
 		/// <summary>
 		/// With a data source, a list's rows are pulled here, table by table, each row followed by its child rows of every
-		/// relation of its table; -998 when the page is full (LlPrint goes on with the next page).
+		/// relation of its table; -998 when the page is full (LlPrint goes on with the next page), -99 after an abort.
 		/// </summary>
 		private int PrintData()
 		{
@@ -243,6 +250,8 @@ namespace ReportEngine
 					string root = CurrentTable;
 					if (string.IsNullOrEmpty(root) || !DataSource.OpenTable(root)) { _dataDone = true; break; }
 					_open.Push(Opened(root));
+					_rowCount = DataSource.RowCount();
+					_rowsPrinted = 0;
 				}
 				var table = _open.Peek();
 				if (!table.HasRow)
@@ -251,8 +260,10 @@ namespace ReportEngine
 					{
 						DataSource.CloseTable();
 						_open.Pop();
-						if (_open.Count == 0 && PrintFieldsEnd() != TableChange) _dataDone = true;
-						continue;
+						int end = _open.Count == 0 ? PrintFieldsEnd() : TableChange;
+						if (end == TableChange) continue;
+						_dataDone = true;
+						return end;
 					}
 					DataSource.DefineRow(false);
 					table.HasRow = true;
@@ -260,8 +271,11 @@ namespace ReportEngine
 				if (!table.Printed)
 				{
 					int result = _open.Count == 1 ? PrintFields() : PrintRow(table.Name, _open.Count - 1);
-					if (result == RepeatData) return result;
+					if (result == ErrUserAborted)
+						for (; _open.Count > 0; _open.Pop()) DataSource.CloseTable();
+					if (result != Ok) return result;
 					table.Printed = true;
+					if (_open.Count == 1) Notify?.Invoke(NotifyPrintProgress, _rowCount > 0 ? ++_rowsPrinted * 100 / _rowCount : 0);
 				}
 				if (table.NextRelation < table.Relations.Count)
 				{
@@ -301,7 +315,7 @@ namespace ReportEngine
 		/// <summary>Prints a row of the root table's columns, or of a child table's columns (below its parent row at the given depth).</summary>
 		private int PrintRow(string childTable, int level)
 		{
-			if (!IsPrinting) return _aborted ? ErrUserAborted : ErrNotYetPrinting;
+			if (!IsPrinting) return NotPrinting(ErrNotYetPrinting);
 			if (Current == null || _newSection) StartSection(false);
 			var section = Current;
 			if (section.Columns.Count == 0)
@@ -340,7 +354,7 @@ namespace ReportEngine
 		/// <summary>Ends the current table: -996 when another root table follows, else 0.</summary>
 		public int PrintFieldsEnd()
 		{
-			if (!IsPrinting) return _aborted ? ErrUserAborted : ErrNotYetPrinting;
+			if (!IsPrinting) return NotPrinting(ErrNotYetPrinting);
 			if (_tableIndex + 1 < _rootTables.Count)
 			{
 				_tableIndex++;
@@ -354,15 +368,23 @@ namespace ReportEngine
 
 		public int LastPage { get; set; } = int.MaxValue;
 
-		/// <summary>Stops the print job, or the next one when none runs: its print calls report the user's abort (-99).</summary>
+		/// <summary>Stops the print job, or the next one when none runs: its next print call (or PrintEnd) reports the user's abort (-99).</summary>
 		public void Abort() { _abortPending = !IsPrinting; _aborted = true; IsPrinting = false; }
 		private bool _aborted, _abortPending;
 		private const int ErrUserAborted = -99;
 
+		/// <summary>A print call's answer when no job prints: the user's abort (once, to the first call after Abort), else the given code.</summary>
+		private int NotPrinting(int code)
+		{
+			if (!_aborted) return code;
+			_aborted = false;
+			return ErrUserAborted;
+		}
+
 		/// <summary>Ends the job and writes its output: the export file, a printer job, or the preview file.</summary>
 		public int PrintEnd(string previewFile)
 		{
-			if (!IsPrinting) return Ok;
+			if (!IsPrinting) return NotPrinting(Ok);
 			IsPrinting = false;
 			try
 			{

@@ -83,6 +83,22 @@ namespace AdhocDesign
         }
 
         [Fact]
+        public void JobCanceledWhileRowsPrintIsCanceled()
+        {
+            string project = Convert(Adhoc.Table()), image = Path.Combine(_dir, "canceled.png");
+            AdhocDesignJobProcessor processor = null;
+            var options = new AdhocProcessorOptions { ConfigureListLabel = ll => ll.NotifyProgress += (s, e) =>
+            {
+                if (e.EventType == NotifyProgressEventType.PrintProgress && e.Percentage > 0 && e.Percentage < 100) processor.CancelCurrentJob();
+            } };
+            processor = new AdhocDesignJobProcessor(new AdoDataProvider(Adhoc.Data()), options);
+            var ex = Assert.Throws<WrappedException>(() => processor.CreatePreviewImage(project, LlProject.List, image, new CreatePreviewImageOptions { FileFormat = LlExportTarget.Png }));
+            processor.Dispose();
+            Assert.Equal(Resources.Error_CanceledByUser, Assert.IsType<AdhocJobCanceledException>(ex.InnerException).Message);
+            Assert.False(File.Exists(image));
+        }
+
+        [Fact]
         public void ColorSchemesAreListed()
         {
             var schemes = _session.GetJobProcessor().GetColorSchemes();
