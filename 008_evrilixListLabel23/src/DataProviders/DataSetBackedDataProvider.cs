@@ -1,11 +1,7 @@
-// DataSetBackedDataProvider (base of JsonDataProvider) and ObjectDataProvider, which GetDataProvider() creates for
-// object collections: each loads its source into ADO.NET tables and serves them through the part's DataView providers.
-using System;
-using System.Collections;
-using System.ComponentModel;
+// DataSetBackedDataProvider, the base of JsonDataProvider: loads its source into ADO.NET tables and serves them through
+// the part's DataView providers.
 using System.Collections.ObjectModel;
 using System.Data;
-using System.Linq;
 
 namespace evrilix.ListLabel23.DataProviders
 {
@@ -23,28 +19,5 @@ namespace evrilix.ListLabel23.DataProviders
 		public ReadOnlyCollection<ITableRelation> Relations => Inner.Relations;
 		public ITable GetTable(string tableName) => Inner.GetTable(tableName);
 		public ITableRelation GetRelation(string relationName) => Inner.GetRelation(relationName);
-	}
-
-	/// <summary>A collection of objects (IEnumerable, IListSource, BindingSource): one table of their public properties.</summary>
-	public sealed class ObjectDataProvider : DataSetBackedDataProvider
-	{
-		private readonly object _source;
-		public ObjectDataProvider(object source) { _source = source; }
-
-		protected override DataSet Load()
-		{
-			IEnumerable items = _source is IListSource listSource ? listSource.GetList() : (IEnumerable)_source;
-			var list = items.Cast<object>().ToList();
-			var first = list.FirstOrDefault(o => o != null);
-			var table = new DataTable(first == null ? "Data" : first.GetType().Name);
-			var properties = first == null ? new PropertyDescriptorCollection(null) : TypeDescriptor.GetProperties(first);
-			foreach (PropertyDescriptor property in properties)
-				table.Columns.Add(property.Name, Nullable.GetUnderlyingType(property.PropertyType) ?? property.PropertyType);
-			foreach (var item in list.Where(o => o != null))
-				table.Rows.Add(properties.Cast<PropertyDescriptor>().Select(p => p.GetValue(item) ?? DBNull.Value).ToArray());
-			var set = new DataSet();
-			set.Tables.Add(table);
-			return set;
-		}
 	}
 }

@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.Data;
 using System.IO;
 using System.Linq;
@@ -146,6 +147,20 @@ namespace ListLabel
             items.Rows.Add(1, "Cable");
             data.Relations.Add("Orders2Items", orders.Columns["OrderNo"], items.Columns["OrderNo"]);
             Assert.Equal(OrdersWithItems, ExportOrders(data, "Orders"));
+        }
+
+        private sealed class Item { public string Article { get; set; } }
+        private sealed class Order { public int OrderNo { get; set; } public List<Item> Items { get; set; } }
+
+        [Fact]
+        public void ObjectCollectionsArePrintedAsChildRows()
+        {
+            var orders = new List<Order>
+            {
+                new Order { OrderNo = 1, Items = new List<Item> { new Item { Article = "Scanner" }, new Item { Article = "Cable" } } },
+                new Order { OrderNo = 2, Items = new List<Item> { new Item { Article = "Dock" } } }
+            };
+            Assert.Equal(OrdersWithItems, ExportOrders(orders, "Order"));
         }
 
         [Fact]
