@@ -223,6 +223,16 @@ namespace evrilix.ListLabel23
 			return file;
 		}
 
+		/// <summary>Writes a file back as repository item through the repository: with the item's type and descriptor, or as new item of the project's type.</summary>
+		private void SaveToRepository(string id, string file, LlProject projectType)
+		{
+			var item = FileRepository.ContainsItem(id) ? FileRepository.GetItem(id) : null;
+			string type = item?.Type ?? RepositoryItemType.FromLlProject(projectType).Value;
+			using (var stream = File.OpenRead(file))
+			using (var repository = new LlCoreRepository(FileRepository))
+				LLException.CheckReturn(repository.Save(IntPtr.Zero, id, type, null, NativeStream.Pointer(stream), item?.Descriptor ?? string.Join("\t", type, string.Empty, string.Empty)));
+		}
+
 		/// <summary>Stores a file as repository item (descriptor "type\tparent id\tfile name") through the repository's COM wrapper.</summary>
 		public void LlRepositoryCreateItemFromFile(IntPtr repository, string type, string itemId, string parentId, string filePath, string userImportData)
 		{
@@ -451,8 +461,14 @@ namespace evrilix.ListLabel23
 
 		#region design and project files
 
-		public int LlDefineLayout(IntPtr parentWindow, string title, LlProject projectType, string projectFile) =>
-			LLException.CheckReturn(Job.DefineLayout(parentWindow, title, (int)projectType & 0x0F, projectFile));
+		/// <summary>Designs a project file, or a repository item's temporary copy that is then written back to the repository.</summary>
+		public int LlDefineLayout(IntPtr parentWindow, string title, LlProject projectType, string projectFile)
+		{
+			string file = RepositoryFile(projectFile);
+			int result = LLException.CheckReturn(Job.DefineLayout(parentWindow, title, (int)projectType & 0x0F, file));
+			if (file != projectFile) SaveToRepository(projectFile, file, projectType);
+			return result;
+		}
 
 		public LlProject LlUtilsGetProjectType(string projectFile) => (LlProject)ReportJob.ProjectTypeOf(projectFile);
 
@@ -479,8 +495,17 @@ namespace evrilix.ListLabel23
 
 		#region project DOM
 
-		public void LlProjectOpen(LlProject projectType, string projectFile, int mode) =>
-			LLException.CheckReturn(Job.ProjectOpen((int)projectType & 0x0F, RepositoryFile(projectFile), mode));
+		/// <summary>A repository item is opened as its temporary copy; saving the project writes it back under the item's id.</summary>
+		public void LlProjectOpen(LlProject projectType, string projectFile, int mode)
+		{
+			string file = RepositoryFile(projectFile);
+			LLException.CheckReturn(Job.ProjectOpen((int)projectType & 0x0F, file, mode));
+			_projectRepositoryId = file != projectFile ? projectFile : null;
+			_projectType = projectType;
+		}
+
+		private string _projectRepositoryId;
+		private LlProject _projectType;
 
 		/// <summary>From streams: the project is read from (and saved back to) a temporary file of the stand-in.</summary>
 		public void LlProjectOpen(LlProject projectType, Stream projectStream, Stream printerSettingsStream, int mode)
@@ -494,9 +519,13 @@ namespace evrilix.ListLabel23
 
 		private Stream _projectStream;
 
+		/// <summary>Saves to the project's file, or to a file given; a repository id (given, or the opened item's) is saved through the repository.</summary>
 		public void LlProjectSave(string projectFile)
 		{
-			LLException.CheckReturn(Job.ProjectSave(projectFile));
+			bool toRepository = IsRepositoryID(projectFile) && FileRepository != null;
+			if (!string.IsNullOrEmpty(projectFile)) _projectRepositoryId = toRepository ? projectFile : null;
+			LLException.CheckReturn(Job.ProjectSave(toRepository ? LlGetTempFileName("repo", "lst", 0) : projectFile));
+			if (_projectRepositoryId != null) SaveToRepository(_projectRepositoryId, Job.ProjectPath, _projectType);
 			if (_projectStream != null && _projectStream.CanWrite && string.IsNullOrEmpty(projectFile))
 			{
 				_projectStream.SetLength(0);

@@ -469,11 +469,11 @@ namespace ReportEngine
 		public DomNode Project { get; private set; }
 		public string ProjectPath { get; private set; }
 
-		/// <summary>Opens a project: mode's low bits 0 open, 1 create, 2 create new, 3 open or create.</summary>
+		/// <summary>Opens a project: mode's low bits 0 open, 1 create, 2 create new, 3 open or create (an empty file is no project yet).</summary>
 		public int ProjectOpen(int projectType, string path, int mode)
 		{
 			int fileMode = mode & 0x0F;
-			bool exists = !string.IsNullOrEmpty(path) && File.Exists(path);
+			bool exists = !string.IsNullOrEmpty(path) && File.Exists(path) && new FileInfo(path).Length > 0;
 			if (fileMode == 0 && !exists) return -22;
 			if (fileMode == 2 && exists) return -59;
 			var project = fileMode == 1 || !exists ? DomNode.NewProject(projectType) : DomNode.Load(path);

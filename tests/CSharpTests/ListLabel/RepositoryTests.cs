@@ -2,7 +2,8 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
-using System.Threading;
+using System.Text;
+using System.Windows.Forms;
 using Xunit;
 
 namespace ListLabel
@@ -32,6 +33,29 @@ namespace ListLabel
             ll.Export(new ExportConfiguration(LlExportTarget.Text, txt, id));
             Assert.Equal("Aus dem Repository", File.ReadLines(txt).First());
             Directory.Delete(dir, true);
+        }
+
+        [Fact]
+        public void DesignOfRepositoryItemIsWrittenBackToRepository()
+        {
+            var repository = new MemoryRepository();
+            using var ll = new evrilix.ListLabel23.ListLabel { FileRepository = repository, AutoShowSelectFile = false };
+            using var import = new RepositoryImportUtil(repository);
+            string id = import.CreateNewProject(LlProject.List, "Bericht");
+            ll.SetDataBinding(new System.Data.DataTable("Leer"), "Leer");
+            using var timer = new Timer { Interval = 200 };
+            timer.Tick += (s, e) =>
+            {
+                var form = Application.OpenForms["ReportEngineDesigner"];
+                if (form == null) return;
+                timer.Stop();
+                form.Controls.OfType<TextBox>().Single().Text = "Im Repository entworfen";
+                ((Button)form.AcceptButton).PerformClick();
+            };
+            timer.Start();
+            ll.Design(LlProject.List, id);
+            Assert.Contains("Title=Im Repository entworfen", Encoding.UTF8.GetString(repository.Items[id].Item2));
+            Assert.Equal("Bericht", RepositoryItemDescriptor.LoadFromDescriptorString(repository.GetItem(id).Descriptor).GetUIName(0));
         }
     }
 }
