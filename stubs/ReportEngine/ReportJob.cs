@@ -26,6 +26,7 @@ namespace ReportEngine
 		public Dictionary<string, List<string>> ChildColumns = new Dictionary<string, List<string>>(StringComparer.OrdinalIgnoreCase);
 	}
 
+	/// <summary>A printed row of a child table: the table, and its depth below the root table's row.</summary>
 	public sealed class ChildRow
 	{
 		public string Table;
@@ -260,7 +261,8 @@ namespace ReportEngine
 					{
 						DataSource.CloseTable();
 						_open.Pop();
-						int end = _open.Count == 0 ? PrintFieldsEnd() : TableChange;
+						if (_open.Count > 0) continue;
+						int end = PrintFieldsEnd();
 						if (end == TableChange) continue;
 						_dataDone = true;
 						return end;
