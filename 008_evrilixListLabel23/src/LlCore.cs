@@ -149,6 +149,7 @@ namespace evrilix.ListLabel23
 			_job = ReportJob.Open(language);
 			foreach (var option in _globalOptions) _job.Options[option.Key] = option.Value;
 			_job.Functions = CallDesignerFunction;
+			_job.Notify = (message, value) => _callback?.Invoke((short)message, (IntPtr)value, 0);
 			OwnsJob = true;
 		}
 
@@ -222,6 +223,16 @@ namespace evrilix.ListLabel23
 			return file;
 		}
 
+		/// <summary>Writes a file back as repository item through the repository: with the item's type and descriptor, or as new item of the project's type.</summary>
+		private void SaveToRepository(string id, string file, LlProject projectType)
+		{
+			var item = FileRepository.ContainsItem(id) ? FileRepository.GetItem(id) : null;
+			string type = item?.Type ?? RepositoryItemType.FromLlProject(projectType).Value;
+			using (var stream = File.OpenRead(file))
+			using (var repository = new LlCoreRepository(FileRepository))
+				LLException.CheckReturn(repository.Save(IntPtr.Zero, id, type, null, NativeStream.Pointer(stream), item?.Descriptor ?? string.Join("\t", type, string.Empty, string.Empty)));
+		}
+
 		/// <summary>Stores a file as repository item (descriptor "type\tparent id\tfile name") through the repository's COM wrapper.</summary>
 		public void LlRepositoryCreateItemFromFile(IntPtr repository, string type, string itemId, string parentId, string filePath, string userImportData)
 		{
@@ -274,33 +285,42 @@ namespace evrilix.ListLabel23
 			return new DataProviderInterfaceProxyRoot(_parent);
 		}
 
-		/// <summary>The engine's view of a data provider: open a table, step through its rows, define a row's fields.</summary>
+		/// <summary>The engine's view of a data provider: open a table (or a child table of its current row), step through its rows, define a row's fields.</summary>
 		private sealed class ProviderData : IReportData
 		{
 			private readonly ILlDataProvider _root;
-			private ILlDataProvider _table;
+			private readonly Stack<ILlDataProvider> _tables = new Stack<ILlDataProvider>();
+			private ILlDataProvider Current => _tables.Peek();
 			internal ProviderData(ILlDataProvider root) { _root = root; }
 
-			public bool OpenTable(string table)
+			public bool OpenTable(string table) => Opened(_root.OpenTable(table, out object provider), provider);
+			public bool OpenChildTable(string relation) => Opened(Current.OpenChildTable(relation, out object provider), provider);
+
+			private bool Opened(int result, object provider)
 			{
-				if (_root.OpenTable(table, out object provider) != 0 || !(provider is ILlDataProvider opened)) return false;
-				_table = opened;
+				if (result != 0 || !(provider is ILlDataProvider opened)) return false;
+				_tables.Push(opened);
 				return true;
 			}
 
-			public bool MoveNext() => _table.MoveNext() == 0;
+			public int RowCount()
+			{
+				int count = 0;
+				return Current.GetRowCount(ref count) == 0 ? count : -1;
+			}
+
+			public bool MoveNext() => Current.MoveNext() == 0;
 
 			public void DefineRow(bool forDesign)
 			{
 				object parentPath = null;
 				var mode = DataDefinitionModes.BaseIdentifiers | DataDefinitionModes.ParentIdentifiers | DataDefinitionModes.RowModeField | (forDesign ? DataDefinitionModes.SyntaxParsingForDesign : DataDefinitionModes.RealDataForPrint);
-				_table.DefineRow((int)mode, ref parentPath);
+				Current.DefineRow((int)mode, ref parentPath);
 			}
 
 			public void CloseTable()
 			{
-				_table?.Dispose();
-				_table = null;
+				if (_tables.Count > 0) _tables.Pop().Dispose();
 			}
 		}
 		public void LlSetOption(int option, IntPtr value) => LlSetOption(option, (int)value);
@@ -457,8 +477,14 @@ namespace evrilix.ListLabel23
 
 		#region design and project files
 
-		public int LlDefineLayout(IntPtr parentWindow, string title, LlProject projectType, string projectFile) =>
-			LLException.CheckReturn(Job.DefineLayout(parentWindow, title, (int)projectType & 0x0F, projectFile));
+		/// <summary>Designs a project file, or a repository item's temporary copy that is then written back to the repository.</summary>
+		public int LlDefineLayout(IntPtr parentWindow, string title, LlProject projectType, string projectFile)
+		{
+			string file = RepositoryFile(projectFile);
+			int result = LLException.CheckReturn(Job.DefineLayout(parentWindow, title, (int)projectType & 0x0F, file));
+			if (file != projectFile) SaveToRepository(projectFile, file, projectType);
+			return result;
+		}
 
 		public LlProject LlUtilsGetProjectType(string projectFile) => (LlProject)ReportJob.ProjectTypeOf(projectFile);
 
@@ -485,8 +511,17 @@ namespace evrilix.ListLabel23
 
 		#region project DOM
 
-		public void LlProjectOpen(LlProject projectType, string projectFile, int mode) =>
-			LLException.CheckReturn(Job.ProjectOpen((int)projectType & 0x0F, RepositoryFile(projectFile), mode));
+		/// <summary>A repository item is opened as its temporary copy; saving the project writes it back under the item's id.</summary>
+		public void LlProjectOpen(LlProject projectType, string projectFile, int mode)
+		{
+			string file = RepositoryFile(projectFile);
+			LLException.CheckReturn(Job.ProjectOpen((int)projectType & 0x0F, file, mode));
+			_projectRepositoryId = file != projectFile ? projectFile : null;
+			_projectType = projectType;
+		}
+
+		private string _projectRepositoryId;
+		private LlProject _projectType;
 
 		/// <summary>From streams: the project is read from (and saved back to) a temporary file of the stand-in.</summary>
 		public void LlProjectOpen(LlProject projectType, Stream projectStream, Stream printerSettingsStream, int mode)
@@ -500,9 +535,13 @@ namespace evrilix.ListLabel23
 
 		private Stream _projectStream;
 
+		/// <summary>Saves to the project's file, or to a file given; a repository id (given, or the opened item's) is saved through the repository.</summary>
 		public void LlProjectSave(string projectFile)
 		{
-			LLException.CheckReturn(Job.ProjectSave(projectFile));
+			bool toRepository = IsRepositoryID(projectFile) && FileRepository != null;
+			if (!string.IsNullOrEmpty(projectFile)) _projectRepositoryId = toRepository ? projectFile : null;
+			LLException.CheckReturn(Job.ProjectSave(toRepository ? LlGetTempFileName("repo", "lst", 0) : projectFile));
+			if (_projectRepositoryId != null) SaveToRepository(_projectRepositoryId, Job.ProjectPath, _projectType);
 			if (_projectStream != null && _projectStream.CanWrite && string.IsNullOrEmpty(projectFile))
 			{
 				_projectStream.SetLength(0);

@@ -21,12 +21,26 @@ namespace ReportEngine
 		public List<ReportItem> Variables = new List<ReportItem>();
 		public List<string> Columns = new List<string>();
 		public List<List<string[]>> Pages = new List<List<string[]>> { new List<string[]>() };
+		/// <summary>The rows of child tables (printed below their parent row): their table and depth, and each such table's columns.</summary>
+		public Dictionary<string[], ChildRow> ChildRows = new Dictionary<string[], ChildRow>();
+		public Dictionary<string, List<string>> ChildColumns = new Dictionary<string, List<string>>(StringComparer.OrdinalIgnoreCase);
 	}
 
-	/// <summary>Rows the engine pulls itself (delay-load binding): one open table at a time.</summary>
+	/// <summary>A printed row of a child table: the table, and its depth below the root table's row.</summary>
+	public sealed class ChildRow
+	{
+		public string Table;
+		public int Level;
+	}
+
+	/// <summary>Rows the engine pulls itself (delay-load binding): the table opened last is the open one until it is closed.</summary>
 	public interface IReportData
 	{
 		bool OpenTable(string table);
+		/// <summary>Opens the child rows of the open table's current row through a relation; CloseTable returns to the parent table.</summary>
+		bool OpenChildTable(string relation);
+		/// <summary>The open table's row count; -1 when the table can't count.</summary>
+		int RowCount();
 		bool MoveNext();
 		/// <summary>Defines the current row's fields (for design: the table's schema row).</summary>
 		void DefineRow(bool forDesign);
@@ -40,6 +54,8 @@ namespace ReportEngine
 		public const int ErrBadJob = -1, ErrAlreadyPrinting = -6, ErrNotYetPrinting = -7, ErrExporting = -13,
 			ErrParameter = -18, ErrCfgBadFile = -24, ErrNoDestination = -47;
 		public const int ModePreview = 0x200, ModeExport = 0x800;
+		/// <summary>The print-progress notification; its parameter is the percentage of the root table's rows printed.</summary>
+		public const int NotifyPrintProgress = 87;
 		public const int RowsPerPage = 50;
 
 		private static readonly Dictionary<int, ReportJob> Jobs = new Dictionary<int, ReportJob>();
@@ -62,6 +78,8 @@ namespace ReportEngine
 		public string FixedPrinterName { get; set; }
 		public string ExportTarget { get; set; }
 		public IReportData DataSource { get; set; }
+		/// <summary>The application's notification callback (message, parameter).</summary>
+		public Action<int, int> Notify { get; set; }
 
 		public bool IsPrinting { get; private set; }
 		public int ProjectType { get; private set; }
@@ -80,7 +98,18 @@ namespace ReportEngine
 		private List<string> _rootTables = new List<string>();
 		private int _tableIndex;
 		private bool _pageFull, _newSection = true;
-		private bool _dataOpen, _dataDone, _rowPending;
+		private bool _dataDone;
+
+		/// <summary>A table the print loop has open (the root table, and the child tables of its current row), with how far its current row got.</summary>
+		private sealed class PrintingTable
+		{
+			public string Name;
+			public List<string[]> Relations;
+			public bool HasRow, Printed;
+			public int NextRelation;
+		}
+		private readonly Stack<PrintingTable> _open = new Stack<PrintingTable>();
+		private int _rowCount, _rowsPrinted;
 
 		public static ReportJob Open(int language)
 		{
@@ -159,7 +188,7 @@ namespace ReportEngine
 		public int PrintStart(int projectType, string projectFile, int mode)
 		{
 			if (IsPrinting) return ErrAlreadyPrinting;
-			if (_abortPending) { _abortPending = false; return ErrUserAborted; }
+			if (_abortPending) { _abortPending = _aborted = false; return ErrUserAborted; }
 			int result = LoadLayout(projectFile);
 			if (result != Ok) return result;
 			ProjectType = projectType;
@@ -171,7 +200,8 @@ namespace ReportEngine
 			_pageFull = false;
 			_newSection = true;
 			_tableIndex = 0;
-			_dataOpen = _dataDone = _rowPending = false;
+			_dataDone = false;
+			_open.Clear();
 			_rootTables = new List<string>();
 			string root = Layout?.Table;
 			if (string.IsNullOrEmpty(root)) root = !string.IsNullOrEmpty(MasterTable) ? MasterTable : Tables.FirstOrDefault(t => t != StaticTable);
@@ -186,7 +216,7 @@ namespace ReportEngine
 		/// <summary>Prints the page's variables: starts a page (or a new section after a reset). Labels print one record per call.</summary>
 		public int Print()
 		{
-			if (!IsPrinting) return _aborted ? ErrUserAborted : ErrNotYetPrinting;
+			if (!IsPrinting) return NotPrinting(ErrNotYetPrinting);
 			bool record = ProjectType != 2;
 			if (_newSection || record)
 				StartSection(record);
@@ -210,41 +240,96 @@ namespace ReportEngine
 			_newSection = false;
 		}
 
-		/// <summary>With a data source, a list's rows are pulled here, table by table; -998 when the page is full (LlPrint goes on with the next page).</summary>
+		/// <summary>
+		/// With a data source, a list's rows are pulled here, table by table, each row followed by its child rows of every
+		/// relation of its table; -998 when the page is full (LlPrint goes on with the next page), -99 after an abort.
+		/// </summary>
 		private int PrintData()
 		{
 			while (!_dataDone)
 			{
-				string table = CurrentTable;
-				if (!_dataOpen)
+				if (_open.Count == 0)
 				{
-					if (string.IsNullOrEmpty(table) || !DataSource.OpenTable(table)) { _dataDone = true; break; }
-					_dataOpen = true;
+					string root = CurrentTable;
+					if (string.IsNullOrEmpty(root) || !DataSource.OpenTable(root)) { _dataDone = true; break; }
+					_open.Push(Opened(root));
+					_rowCount = DataSource.RowCount();
+					_rowsPrinted = 0;
 				}
-				while (_rowPending || DataSource.MoveNext())
+				var table = _open.Peek();
+				if (!table.HasRow)
 				{
-					if (!_rowPending) DataSource.DefineRow(false);
-					_rowPending = PrintFields() == RepeatData;
-					if (_rowPending) return RepeatData;
+					if (!DataSource.MoveNext())
+					{
+						DataSource.CloseTable();
+						_open.Pop();
+						if (_open.Count > 0) continue;
+						int end = PrintFieldsEnd();
+						if (end == TableChange) continue;
+						_dataDone = true;
+						return end;
+					}
+					DataSource.DefineRow(false);
+					table.HasRow = true;
 				}
-				DataSource.CloseTable();
-				_dataOpen = false;
-				if (PrintFieldsEnd() != TableChange) _dataDone = true;
+				if (!table.Printed)
+				{
+					int result = _open.Count == 1 ? PrintFields() : PrintRow(table.Name, _open.Count - 1);
+					if (result == ErrUserAborted)
+						for (; _open.Count > 0; _open.Pop()) DataSource.CloseTable();
+					if (result != Ok) return result;
+					table.Printed = true;
+					if (_open.Count == 1) Notify?.Invoke(NotifyPrintProgress, _rowCount > 0 ? ++_rowsPrinted * 100 / _rowCount : 0);
+				}
+				if (table.NextRelation < table.Relations.Count)
+				{
+					var relation = table.Relations[table.NextRelation++];
+					if (IsFieldUsed(relation[0] + ".*") && DataSource.OpenChildTable(relation[2])) _open.Push(Opened(relation[0]));
+					continue;
+				}
+				table.HasRow = table.Printed = false;
+				table.NextRelation = 0;
 			}
 			return Ok;
 		}
 
-		/// <summary>Prints one row of the current fields; -998 when the page is full (the row is kept for the next page).</summary>
-		public int PrintFields()
+		/// <summary>An opened table with the relations whose parent it is (each once; none to a table already open above it).</summary>
+		private PrintingTable Opened(string name) => new PrintingTable
 		{
-			if (!IsPrinting) return _aborted ? ErrUserAborted : ErrNotYetPrinting;
+			Name = name,
+			Relations = Relations.Where(r => string.Equals(r[1], name, StringComparison.OrdinalIgnoreCase)
+				&& !string.Equals(r[0], name, StringComparison.OrdinalIgnoreCase) && !_open.Any(t => string.Equals(t.Name, r[0], StringComparison.OrdinalIgnoreCase)))
+				.GroupBy(r => r[2]).Select(g => g.First()).ToList()
+		};
+
+		/// <summary>The tables printed as child rows below a table's rows: the children of its relations, and theirs.</summary>
+		private IEnumerable<string> ChildTables(string table, List<string> seen)
+		{
+			foreach (var r in Relations.Where(r => string.Equals(r[1], table, StringComparison.OrdinalIgnoreCase) && !seen.Contains(r[0], StringComparer.OrdinalIgnoreCase)))
+			{
+				seen.Add(r[0]);
+				yield return r[0];
+				foreach (string child in ChildTables(r[0], seen)) yield return child;
+			}
+		}
+
+		/// <summary>Prints one row of the current fields; -998 when the page is full (the row is kept for the next page).</summary>
+		public int PrintFields() => PrintRow(null, 0);
+
+		/// <summary>Prints a row of the root table's columns, or of a child table's columns (below its parent row at the given depth).</summary>
+		private int PrintRow(string childTable, int level)
+		{
+			if (!IsPrinting) return NotPrinting(ErrNotYetPrinting);
 			if (Current == null || _newSection) StartSection(false);
 			var section = Current;
 			if (section.Columns.Count == 0)
 			{
 				IEnumerable<ReportItem> fields = Fields;
 				if (Layout?.Columns != null)
-					section.Columns.AddRange(Layout.Columns);
+				{
+					var children = DataSource == null ? new List<string>() : ChildTables(CurrentTable, new List<string> { CurrentTable }).ToList();
+					section.Columns.AddRange(Layout.Columns.Where(c => !children.Any(t => c.StartsWith(t + ".", StringComparison.OrdinalIgnoreCase))));
+				}
 				else
 				{
 					string table = CurrentTable;
@@ -260,14 +345,20 @@ namespace ReportEngine
 				_pageFull = true;
 				return RepeatData;
 			}
-			page.Add(section.Columns.Select(c => Fields.FirstOrDefault(f => string.Equals(f.Name, c, StringComparison.OrdinalIgnoreCase))?.Value ?? string.Empty).ToArray());
+			var columns = section.Columns;
+			if (childTable != null && !section.ChildColumns.TryGetValue(childTable, out columns))
+				section.ChildColumns[childTable] = columns = (Layout?.Columns ?? Fields.Select(f => f.Name))
+					.Where(c => c.StartsWith(childTable + ".", StringComparison.OrdinalIgnoreCase)).ToList();
+			var row = columns.Select(c => Fields.FirstOrDefault(f => string.Equals(f.Name, c, StringComparison.OrdinalIgnoreCase))?.Value ?? string.Empty).ToArray();
+			page.Add(row);
+			if (childTable != null) section.ChildRows[row] = new ChildRow { Table = childTable, Level = level };
 			return Ok;
 		}
 
 		/// <summary>Ends the current table: -996 when another root table follows, else 0.</summary>
 		public int PrintFieldsEnd()
 		{
-			if (!IsPrinting) return _aborted ? ErrUserAborted : ErrNotYetPrinting;
+			if (!IsPrinting) return NotPrinting(ErrNotYetPrinting);
 			if (_tableIndex + 1 < _rootTables.Count)
 			{
 				_tableIndex++;
@@ -281,15 +372,23 @@ namespace ReportEngine
 
 		public int LastPage { get; set; } = int.MaxValue;
 
-		/// <summary>Stops the print job, or the next one when none runs: its print calls report the user's abort (-99).</summary>
+		/// <summary>Stops the print job, or the next one when none runs: its next print call (or PrintEnd) reports the user's abort (-99).</summary>
 		public void Abort() { _abortPending = !IsPrinting; _aborted = true; IsPrinting = false; }
 		private bool _aborted, _abortPending;
 		private const int ErrUserAborted = -99;
 
+		/// <summary>A print call's answer when no job prints: the user's abort (once, to the first call after Abort), else the given code.</summary>
+		private int NotPrinting(int code)
+		{
+			if (!_aborted) return code;
+			_aborted = false;
+			return ErrUserAborted;
+		}
+
 		/// <summary>Ends the job and writes its output: the export file, a printer job, or the preview file.</summary>
 		public int PrintEnd(string previewFile)
 		{
-			if (!IsPrinting) return Ok;
+			if (!IsPrinting) return NotPrinting(Ok);
 			IsPrinting = false;
 			try
 			{
@@ -375,11 +474,11 @@ namespace ReportEngine
 		public DomNode Project { get; private set; }
 		public string ProjectPath { get; private set; }
 
-		/// <summary>Opens a project: mode's low bits 0 open, 1 create, 2 create new, 3 open or create.</summary>
+		/// <summary>Opens a project: mode's low bits 0 open, 1 create, 2 create new, 3 open or create (an empty file is no project yet).</summary>
 		public int ProjectOpen(int projectType, string path, int mode)
 		{
 			int fileMode = mode & 0x0F;
-			bool exists = !string.IsNullOrEmpty(path) && File.Exists(path);
+			bool exists = !string.IsNullOrEmpty(path) && File.Exists(path) && new FileInfo(path).Length > 0;
 			if (fileMode == 0 && !exists) return -22;
 			if (fileMode == 2 && exists) return -59;
 			var project = fileMode == 1 || !exists ? DomNode.NewProject(projectType) : DomNode.Load(path);
