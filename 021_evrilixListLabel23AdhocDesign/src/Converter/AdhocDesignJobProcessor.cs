@@ -17,7 +17,7 @@ namespace evrilix.ListLabel23.AdhocDesign.Converter
     /// </remarks>
     [Browsable(false)]
     [EditorBrowsable(EditorBrowsableState.Never)]
-    public class AdhocDesignJobProcessor : IAdhocDesignJobProcessor
+    public class AdhocDesignJobProcessor : IAdhocDesignJobProcessor, IDisposable
     {
         /// <summary>
         /// Bounded to 10 items, so Add blocks callers once 10 jobs are queued.
