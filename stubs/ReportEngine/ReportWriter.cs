@@ -168,17 +168,23 @@ namespace ReportEngine
 			foreach (var s in _sections)
 			{
 				sb.AppendLine(string.Join(";", s.Columns.Select(CsvCell)));
-				List<string> previous = s.Columns;
-				foreach (var r in s.Pages.SelectMany(p => p))
-				{
-					var columns = ColumnsOf(s, r, out ChildRow child);
-					var indent = Enumerable.Repeat(string.Empty, child?.Level ?? 0);
-					if (child != null && columns != previous) sb.AppendLine(string.Join(";", indent.Concat(columns).Select(CsvCell)));
-					sb.AppendLine(string.Join(";", indent.Concat(r).Select(CsvCell)));
-					previous = columns;
-				}
+				foreach (var r in Rows(s, c => c)) sb.AppendLine(string.Join(";", r.Select(CsvCell)));
 			}
 			return sb.ToString();
+		}
+
+		/// <summary>A section's rows as table cells: child rows indented by empty cells, their table's column header (named by header) before them.</summary>
+		private static IEnumerable<string[]> Rows(ReportSection s, Func<string, string> header)
+		{
+			List<string> previous = s.Columns;
+			foreach (var r in s.Pages.SelectMany(p => p))
+			{
+				var columns = ColumnsOf(s, r, out ChildRow child);
+				var indent = Enumerable.Repeat(string.Empty, child?.Level ?? 0);
+				if (child != null && columns != previous) yield return indent.Concat(columns.Select(header)).ToArray();
+				yield return indent.Concat(r).ToArray();
+				previous = columns;
+			}
 		}
 
 		/// <summary>An xlsx workbook whatever the file's extension: one sheet, each section's column header and rows below the last.</summary>
@@ -190,7 +196,7 @@ namespace ReportEngine
 				var sheet = workbook.AddWorksheet();
 				int row = 1;
 				foreach (var s in _sections)
-					foreach (var cells in new[] { s.Columns.Select(Short).ToArray() }.Concat(s.Pages.SelectMany(p => p)))
+					foreach (var cells in new[] { s.Columns.Select(Short).ToArray() }.Concat(Rows(s, Short)))
 					{
 						for (int c = 0; c < cells.Length; c++) sheet.Cell(row, c + 1).Value = cells[c];
 						row++;
