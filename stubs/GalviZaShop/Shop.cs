@@ -1,12 +1,13 @@
 // Stand-in for the web shop's order login URL that 016 AddOnGalviZa posts to: an HttpListener on
 // loopback that takes the JSON order {"user","pwd","articles":[[article,qty],...]}, checks user and
 // password against those it was started with and answers {"status","msg"} from the order (an article
-// without a quantity refuses it).
+// without a quantity, or with one that is not a number, refuses it).
 using System;
 using System.IO;
 using System.Linq;
 using System.Net;
 using System.Threading;
+using Newtonsoft.Json;
 using Newtonsoft.Json.Linq;
 
 namespace GalviZaShop
@@ -27,11 +28,13 @@ namespace GalviZaShop
                 {
                     HttpListenerContext c;
                     try { c = listener.GetContext(); } catch { return; }
-                    JObject order = JObject.Parse(new StreamReader(c.Request.InputStream).ReadToEnd());
-                    var lines = (JArray)order["articles"];
-                    var articles = lines.Where(a => a.Count() > 1).Select(a => (string)a[0] + " x " + (string)a[1]).ToList();
-                    var reply = (string)order["user"] == user && (string)order["pwd"] == password
-                        ? articles.Count < lines.Count
+                    JObject order = null;
+                    // A quantity that is not a number leaves the order unreadable; it is refused as one without quantity.
+                    try { order = JObject.Parse(new StreamReader(c.Request.InputStream).ReadToEnd()); } catch (JsonReaderException) { }
+                    var lines = (JArray)order?["articles"];
+                    var articles = lines?.Where(a => a.Count() > 1).Select(a => (string)a[0] + " x " + (string)a[1]).ToList();
+                    var reply = order == null || (string)order["user"] == user && (string)order["pwd"] == password
+                        ? order == null || articles.Count < lines.Count
                             ? new JObject { ["status"] = "error", ["msg"] = "Order refused: an article has no quantity" }
                             : new JObject { ["status"] = "success", ["msg"] = "Order received: " + string.Join(", ", articles) }
                         : new JObject { ["status"] = "error", ["msg"] = "Login failed for " + order["user"] };

@@ -94,9 +94,10 @@ namespace ReportEngine
 			ToXml(RootTag).Save(path);
 		}
 
-		/// <summary>The project in a file, or null when the file is no project of the stand-in.</summary>
+		/// <summary>The project in a file (a layout the designer wrote too), or null when the file is no project of the stand-in.</summary>
 		public static DomNode Load(string path)
 		{
+			if (File.ReadLines(path).FirstOrDefault()?.Trim() == ReportLayout.Header) return ReportLayout.Load(path).ToProject();
 			try
 			{
 				var root = XDocument.Load(path).Root;

@@ -405,6 +405,9 @@ namespace ReportEngine
 					string fullPath = Path.Combine(path ?? string.Empty, file);
 					if (!writer.Write(target, fullPath)) return ErrExporting;
 					LastOutputFile = fullPath;
+					// Export.ShowResult "1": the written file is opened by the desktop's opener.
+					if (ExportParameters.TryGetValue("Export.ShowResult", out string show) && show == "1")
+						System.Diagnostics.Process.Start("xdg-open", "\"" + fullPath + "\"");
 				}
 				else if ((Mode & ModePreview) != 0)
 				{

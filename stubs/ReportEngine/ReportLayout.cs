@@ -1,4 +1,5 @@
-// The stand-in engine's own plain layout file (title, table, variables, columns), read and written as key=value lines.
+// The stand-in engine's own plain layout file (title, table, variables, columns), read and written as key=value lines,
+// and opened as a DOM project too.
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -59,6 +60,24 @@ namespace ReportEngine
 				}
 			}
 			return layout;
+		}
+
+		/// <summary>The layout as a DOM project: the title as a text object, the table with the columns as its data line's fields.</summary>
+		public DomNode ToProject()
+		{
+			var project = DomNode.NewProject(ProjectType);
+			var objects = project.Object("Objects");
+			if (!string.IsNullOrEmpty(Title))
+				objects.Insert(0, "Text").Object("Paragraphs").Insert(0, string.Empty).Properties["Contents"] = "\"" + Title + "\"";
+			if (!string.IsNullOrEmpty(Table))
+			{
+				var table = objects.Insert(objects.Items.Count, "ReportContainer").Object("SubItems").Insert(0, "Table");
+				table.Properties["TableId"] = Table;
+				var fields = table.Object("Lines").Object("Data").Insert(0, string.Empty).Object("Fields");
+				foreach (string column in Columns ?? new List<string>())
+					fields.Insert(fields.Items.Count, "Text").Properties["Contents"] = column;
+			}
+			return project;
 		}
 
 		private static List<string> Split(string value) => value.Split(new[] { ';' }, StringSplitOptions.RemoveEmptyEntries).Select(s => s.Trim()).ToList();

@@ -205,7 +205,7 @@ namespace evrilix.ListLabel23.DataProviders
 			if (string.IsNullOrEmpty(filter))
 			{
 				if (dataViewSettings != null) dataViewSettings.RowFilter = _originalRowFilter;
-				else _dataView.RowFilter = _originalRowFilter;
+				_dataView.RowFilter = _originalRowFilter;
 				return;
 			}
 			var rowFilter = filter;

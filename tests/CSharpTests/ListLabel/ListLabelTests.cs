@@ -11,6 +11,7 @@ namespace ListLabel
 {
     using evrilix.ListLabel23;
     using evrilix.ListLabel23.DataProviders;
+    using evrilix.ListLabel23.Dom;
 
     public class ListLabelTests : IDisposable
     {
@@ -89,6 +90,7 @@ namespace ListLabel
                 timer.Stop();
                 var columns = form.Controls.OfType<TableLayoutPanel>().Single().Controls[1].Controls.OfType<CheckedListBox>().Single();
                 columns.SetItemChecked(columns.Items.IndexOf("Scans.Menge"), false);
+                form.Controls.OfType<ComboBox>().Single().SelectedItem = "Scans";
                 ((Button)form.AcceptButton).PerformClick();
             };
             timer.Start();
@@ -98,6 +100,35 @@ namespace ListLabel
             string txt = Path.Combine(_dir, "out.txt");
             ll.Export(new ExportConfiguration(LlExportTarget.Text, txt, layout));
             Assert.DoesNotContain("Menge", File.ReadAllText(txt));
+
+            using var project = new ProjectList(ll);
+            project.Open(layout, LlDomFileMode.Open, LlDomAccessMode.ReadOnly);
+            Assert.Equal("\"design\"", ((ObjectText)project.Objects[0]).Paragraphs[0].Contents);
+            var grid = (SubItemTable)((ObjectReportContainer)project.Objects[1]).SubItems[0];
+            Assert.Equal("Scans", grid.TableId);
+            Assert.Equal("Scans.Barcode", ((TableFieldText)((TableLineData)grid.Lines.Data[0]).Fields[0]).Contents);
+            Assert.Equal(1, ((TableLineData)grid.Lines.Data[0]).Fields.Count);
+        }
+
+        [Fact]
+        public void ExportShowsItsResultOnlyWhenAsked()
+        {
+            // The desktop's opener stands in as a script that notes the file it is given.
+            string bin = Directory.CreateDirectory(Path.Combine(_dir, "bin")).FullName, opened = Path.Combine(_dir, "opened.txt"), path = Environment.GetEnvironmentVariable("PATH");
+            File.WriteAllText(bin + "/xdg-open", "#!/bin/sh\necho \"$1\" >> " + opened + "\n");
+            System.Diagnostics.Process.Start("chmod", "+x " + bin + "/xdg-open").WaitForExit();
+            Environment.SetEnvironmentVariable("PATH", bin + ":" + path);
+            try
+            {
+                using var ll = new ListLabel();
+                ll.SetDataBinding(Scans(), "Scans");
+                string hidden = Path.Combine(_dir, "hidden.txt"), shown = Path.Combine(_dir, "shown.txt");
+                ll.Export(new ExportConfiguration(LlExportTarget.Text, hidden, string.Empty) { ShowResult = false });
+                ll.Export(new ExportConfiguration(LlExportTarget.Text, shown, string.Empty) { ShowResult = true });
+                for (int i = 0; i < 100 && !File.Exists(opened); i++) System.Threading.Thread.Sleep(100);
+                Assert.Equal(new[] { shown }, File.ReadAllLines(opened));
+            }
+            finally { Environment.SetEnvironmentVariable("PATH", path); }
         }
 
         [Fact]

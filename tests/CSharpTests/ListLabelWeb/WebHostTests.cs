@@ -127,14 +127,16 @@ namespace ListLabelWeb
 		}
 
 		[Fact]
-		public void DesignerFilterIsClearedByAnEmptyOne()
+		public void DesignerFiltersAreClearedByEmptyOnes()
 		{
 			string designer = "WebDesigner/WebDesigner/{0}/" + Designer(_host.Page());
 			var scans = JArray.Parse(_host.Text(string.Format(designer, "GetTables"))).Single(t => (string)t["TN"] == "Scans");
-			int Rows(string filter) => JObject.Parse(_host.Post(string.Format(designer, "GetNextRowsForTable") + "/" + scans["TG"] + "/" + Guid.NewGuid() + "/True",
-				"{\"f\":\"" + filter + "\",\"MaximumRecordCount\":-1}", "application/json").Content.ReadAsStringAsync().Result)["Rows"].Count();
-			Assert.Equal(1, Rows("Barcode=4711-7"));
-			Assert.Equal(60, Rows(""));
+			int Rows(string option, string filter) => JObject.Parse(_host.Post(string.Format(designer, "GetNextRowsForTable") + "/" + scans["TG"] + "/" + Guid.NewGuid() + "/True",
+				"{\"" + option + "\":\"" + filter + "\",\"mrc\":-1}", "application/json").Content.ReadAsStringAsync().Result)["Rows"].Count();
+			Assert.Equal(1, Rows("f", "Barcode=4711-7"));
+			Assert.Equal(60, Rows("f", ""));
+			Assert.Equal(10, Rows("afe", "Quantity > 50"));
+			Assert.Equal(60, Rows("afe", ""));
 		}
 
 		[Fact]
