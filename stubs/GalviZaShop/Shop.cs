@@ -28,16 +28,23 @@ namespace GalviZaShop
                 {
                     HttpListenerContext c;
                     try { c = listener.GetContext(); } catch { return; }
-                    JObject order = null;
-                    // A quantity that is not a number leaves the order unreadable; it is refused as one without quantity.
-                    try { order = JObject.Parse(new StreamReader(c.Request.InputStream).ReadToEnd()); } catch (JsonReaderException) { }
-                    var lines = (JArray)order?["articles"];
-                    var articles = lines?.Where(a => a.Count() > 1).Select(a => (string)a[0] + " x " + (string)a[1]).ToList();
-                    var reply = order == null || (string)order["user"] == user && (string)order["pwd"] == password
-                        ? order == null || articles.Count < lines.Count
-                            ? new JObject { ["status"] = "error", ["msg"] = "Order refused: an article has no quantity" }
-                            : new JObject { ["status"] = "success", ["msg"] = "Order received: " + string.Join(", ", articles) }
-                        : new JObject { ["status"] = "error", ["msg"] = "Login failed for " + order["user"] };
+                    var refused = new JObject { ["status"] = "error", ["msg"] = "Order refused: an article has no quantity" };
+                    JObject order, reply;
+                    // A quantity that is not a number leaves the order unreadable: it is refused as one without quantity.
+                    try { order = JObject.Parse(new StreamReader(c.Request.InputStream).ReadToEnd()); }
+                    catch (JsonReaderException) { order = null; }
+                    if (order == null)
+                        reply = refused;
+                    else
+                    {
+                        var lines = (JArray)order["articles"];
+                        var articles = lines.Where(a => a.Count() > 1).Select(a => (string)a[0] + " x " + (string)a[1]).ToList();
+                        reply = (string)order["user"] == user && (string)order["pwd"] == password
+                            ? articles.Count < lines.Count
+                                ? refused
+                                : new JObject { ["status"] = "success", ["msg"] = "Order received: " + string.Join(", ", articles) }
+                            : new JObject { ["status"] = "error", ["msg"] = "Login failed for " + order["user"] };
+                    }
                     using (var w = new StreamWriter(c.Response.OutputStream))
                     {
                         c.Response.ContentType = "application/json";
