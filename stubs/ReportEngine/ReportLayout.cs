@@ -47,6 +47,7 @@ namespace ReportEngine
 			if (project == null) return null;
 			var layout = new ReportLayout { Texts = new List<string>() };
 			int.TryParse(project.Get("ProjectType"), out layout.ProjectType);
+			if (project.Get("Variables") != null) layout.Variables = Split(project.Get("Variables"));
 			foreach (var obj in project.Object("Objects").Items)
 			{
 				if (obj.Type == "Text")
@@ -62,17 +63,21 @@ namespace ReportEngine
 			return layout;
 		}
 
-		/// <summary>The layout as a DOM project: the title as a text object, the table with the columns as its data line's fields.</summary>
+		/// <summary>
+		/// The layout as a DOM project: the title as a text object, the table (blank: the current table) with the columns as
+		/// its data line's fields, the chosen variables as the project's Variables property.
+		/// </summary>
 		public DomNode ToProject()
 		{
 			var project = DomNode.NewProject(ProjectType);
+			if (Variables != null) project.Properties["Variables"] = string.Join(";", Variables);
 			var objects = project.Object("Objects");
 			if (!string.IsNullOrEmpty(Title))
 				objects.Insert(0, "Text").Object("Paragraphs").Insert(0, string.Empty).Properties["Contents"] = "\"" + Title + "\"";
-			if (!string.IsNullOrEmpty(Table))
+			if (!string.IsNullOrEmpty(Table) || Columns != null)
 			{
 				var table = objects.Insert(objects.Items.Count, "ReportContainer").Object("SubItems").Insert(0, "Table");
-				table.Properties["TableId"] = Table;
+				table.Properties["TableId"] = Table ?? string.Empty;
 				var fields = table.Object("Lines").Object("Data").Insert(0, string.Empty).Object("Fields");
 				foreach (string column in Columns ?? new List<string>())
 					fields.Insert(fields.Items.Count, "Text").Properties["Contents"] = column;

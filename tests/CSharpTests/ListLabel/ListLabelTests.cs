@@ -82,19 +82,11 @@ namespace ListLabel
             ll.SetDataBinding(Scans().DefaultView, "Scans");
             ll.AutoShowSelectFile = false;
             string layout = Path.Combine(_dir, "design.lst");
-            using var timer = new Timer { Interval = 200 };
-            timer.Tick += (s, e) =>
+            Design(ll, layout, form =>
             {
-                var form = Application.OpenForms["ReportEngineDesigner"];
-                if (form == null) return;
-                timer.Stop();
-                var columns = form.Controls.OfType<TableLayoutPanel>().Single().Controls[1].Controls.OfType<CheckedListBox>().Single();
-                columns.SetItemChecked(columns.Items.IndexOf("Scans.Menge"), false);
+                Untick(form, 1, "Scans.Menge");
                 form.Controls.OfType<ComboBox>().Single().SelectedItem = "Scans";
-                ((Button)form.AcceptButton).PerformClick();
-            };
-            timer.Start();
-            ll.Design(LlProject.List, layout);
+            });
             Assert.Contains("Columns=Scans.Barcode", File.ReadAllLines(layout));
 
             string txt = Path.Combine(_dir, "out.txt");
@@ -108,6 +100,57 @@ namespace ListLabel
             Assert.Equal("Scans", grid.TableId);
             Assert.Equal("Scans.Barcode", ((TableFieldText)((TableLineData)grid.Lines.Data[0]).Fields[0]).Contents);
             Assert.Equal(1, ((TableLineData)grid.Lines.Data[0]).Fields.Count);
+        }
+
+        [Fact]
+        public void DesignerLayoutSavedThroughTheDomPrintsTheSame()
+        {
+            using var ll = new ListLabel();
+            ll.SetDataBinding(Scans(), "Scans");
+            ll.AutoShowSelectFile = false;
+            ll.Variables.Add("Lieferant", "Hofmann KG");
+            ll.Variables.Add("Datum", "2026-12-15");
+            string layout = Path.Combine(_dir, "design.lst"), saved = Path.Combine(_dir, "saved.lst");
+            Design(ll, layout, form =>
+            {
+                form.Controls.OfType<TextBox>().Single().Text = "Wareneingang";
+                Untick(form, 0, "Datum");
+                Untick(form, 1, "Scans.Menge");
+            });
+            using (var project = new ProjectList(ll))
+            {
+                project.Open(layout, LlDomFileMode.Open, LlDomAccessMode.ReadWrite);
+                project.Save(saved);
+            }
+
+            string designed = Path.Combine(_dir, "designed.txt"), resaved = Path.Combine(_dir, "resaved.txt");
+            ll.Export(new ExportConfiguration(LlExportTarget.Text, designed, layout));
+            ll.Export(new ExportConfiguration(LlExportTarget.Text, resaved, saved));
+            Assert.Contains("Lieferant: Hofmann KG", File.ReadAllText(designed));
+            Assert.Equal(File.ReadAllLines(designed), File.ReadAllLines(resaved));
+        }
+
+        /// <summary>Runs the designer on the layout, making the choices on its form before OK.</summary>
+        private static void Design(ListLabel ll, string layout, Action<Form> choose)
+        {
+            using var timer = new Timer { Interval = 200 };
+            timer.Tick += (s, e) =>
+            {
+                var form = Application.OpenForms["ReportEngineDesigner"];
+                if (form == null) return;
+                timer.Stop();
+                choose(form);
+                ((Button)form.AcceptButton).PerformClick();
+            };
+            timer.Start();
+            ll.Design(LlProject.List, layout);
+        }
+
+        /// <summary>Unticks an item in the designer's variables (0) or columns (1) list.</summary>
+        private static void Untick(Form form, int list, string item)
+        {
+            var box = form.Controls.OfType<TableLayoutPanel>().Single().Controls[list].Controls.OfType<CheckedListBox>().Single();
+            box.SetItemChecked(box.Items.IndexOf(item), false);
         }
 
         [Fact]
