@@ -87,6 +87,7 @@ namespace evrilix.ListLabel23.DataProviders
 				
 				StreamReader reader = _provider.GetStreamReaderOnDataPosition();
 				
+				using (reader)
 				while (reader.ReadLine() != null)
 				{
 					_count ++;
@@ -104,7 +105,7 @@ namespace evrilix.ListLabel23.DataProviders
         public System.Collections.Generic.IEnumerable<ITableRow> Rows
         {
             get {
-				StreamReader reader = _provider.GetStreamReaderOnDataPosition();
+				using (StreamReader reader = _provider.GetStreamReaderOnDataPosition())
 				
 				while (true)
 				{
