@@ -137,6 +137,9 @@ namespace evrilix.ListLabel23 {
 
                     // Send signal to call print function in host thread
                     NativeMethods.SetEvent(_options.EventHandle);
+                    // Reset before the start signal, so a host waiting for the print to finish
+                    // cannot see the signal left over from an earlier run.
+                    _waitForPrintFinished.Reset();
                     // Signal that the worker thread has started
                     _threadStarted.Set();
 
@@ -196,8 +199,13 @@ namespace evrilix.ListLabel23 {
                         _parent.CompressStorage = storageCompressionBackup;
 
                         // The project file named in the event args is deleted after every run,
-                        // whether it succeeded, failed or was aborted.
-                        File.Delete(_options.ProjectFile);
+                        // whether it succeeded, failed or was aborted. A failed delete is logged
+                        // and the cleanup below still runs.
+                        try {
+                            File.Delete(_options.ProjectFile);
+                        } catch (Exception deleteEx) {
+                            LoggingHelper.LogExceptionDetails(deleteEx, _parent.Logger);
+                        }
 
                         // Marked stopped before the events below are set, so an Abort released by
                         // them sees Stopped and skips the native abort call.
