@@ -1,4 +1,4 @@
-# 006_BRIVIREL IO tests (also usable by other parts), loopback only:
+# BRIVIREL IO tests (also usable by other parts), loopback only:
 #  FTP : pyftpdlib on 127.0.0.1:2121, user ftpuser / ftppass, root /tmp/ftproot (LIST in the
 #        MS-DOS style of a Windows FTP server, which IO.DownloadFtpDirectory parses)
 #  SFTP: sshd on 127.0.0.1:2222, user sftpuser / sftppass (home /tmp/sftproot, writable by all)

@@ -1,4 +1,4 @@
-# 013_DeviceCommunicatorService / 026_GenericDB tests: PostgreSQL (127.0.0.1:5432) and MariaDB
+# DeviceCommunicatorService / GenericDB tests: PostgreSQL (127.0.0.1:5432) and MariaDB
 # (127.0.0.1:3306), each with database dc013, user dc013 / dc013pass, table scans and procedure scan_done.
 if ! command -v pg_ctlcluster >/dev/null || ! command -v mariadbd >/dev/null; then
   apt-get install -y -qq postgresql mariadb-server >/dev/null 2>&1 ||

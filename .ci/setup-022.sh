@@ -1,4 +1,4 @@
-# 022_evrilixListLabel23AdhocDesignWeb: the designer's GetServerParameters lists the paper sizes of the default printer
+# evrilix.ListLabel23.AdhocDesign.Web: the designer's GetServerParameters lists the paper sizes of the default printer
 # (Mono reads them through CUPS). A private CUPS server on the socket /tmp/cups022/cups.sock with one queue printing to
 # /dev/null serves; only the 022 host is pointed at it (CUPS_SERVER), so the other parts still see no printer.
 if ! command -v cupsd >/dev/null || ! command -v lpadmin >/dev/null; then

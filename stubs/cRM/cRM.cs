@@ -1,5 +1,5 @@
 // Stand-in for the CRM program's automation server (ProgID "cRM.Application"), which can't be had here.
-// It answers the late-bound calls of 019_evrilix/src/cRM/COM, with their spellings and shapes (methods vs
+// It answers the late-bound calls of evrilix/src/cRM/COM, with their spellings and shapes (methods vs
 // properties, argument counts, case). It holds a demo project in memory (views over tables of records,
 // users, appointments, todos, categories) and computes results from that data. Indexes start at 0. It is a trial copy
 // without a serial number.

@@ -10,7 +10,7 @@ using Xunit;
 
 namespace AdhocDesignWeb
 {
-	/// <summary>Runs the 022 host (022_evrilixListLabel23AdhocDesignWeb/host) on 127.0.0.1:8122 as its README starts it.</summary>
+	/// <summary>Runs the 022 host (evrilix.ListLabel23.AdhocDesign.Web/host) on 127.0.0.1:8122 as its README starts it.</summary>
 	public sealed class HostFixture : IDisposable
 	{
 		private readonly Process _host;
@@ -19,8 +19,8 @@ namespace AdhocDesignWeb
 		public HostFixture()
 		{
 			var root = new DirectoryInfo(Path.GetDirectoryName(GetType().Assembly.Location));
-			while (!Directory.Exists(Path.Combine(root.FullName, "022_evrilixListLabel23AdhocDesignWeb"))) root = root.Parent;
-			_host = Process.Start(new ProcessStartInfo("mono", $"\"{typeof(Xsp4.Program).Assembly.Location}\" --address 127.0.0.1 --port 8122 --root \"{Path.Combine(root.FullName, "022_evrilixListLabel23AdhocDesignWeb", "host")}\"") { UseShellExecute = false, EnvironmentVariables = { ["CUPS_SERVER"] = "/tmp/cups022/cups.sock" } });
+			while (!Directory.Exists(Path.Combine(root.FullName, "evrilix.ListLabel23.AdhocDesign.Web"))) root = root.Parent;
+			_host = Process.Start(new ProcessStartInfo("mono", $"\"{typeof(Xsp4.Program).Assembly.Location}\" --address 127.0.0.1 --port 8122 --root \"{Path.Combine(root.FullName, "evrilix.ListLabel23.AdhocDesign.Web", "host")}\"") { UseShellExecute = false, EnvironmentVariables = { ["CUPS_SERVER"] = "/tmp/cups022/cups.sock" } });
 		}
 
 		/// <summary>Sends a request, again while the host starts (or restarts its application): up to a minute.</summary>

@@ -14,7 +14,7 @@ using Xunit;
 
 namespace ListLabelWeb
 {
-	/// <summary>Runs the 023 host (023_evrilixListLabel23Web/host) on 127.0.0.1:8023 as its README starts it.</summary>
+	/// <summary>Runs the 023 host (evrilix.ListLabel23.Web/host) on 127.0.0.1:8023 as its README starts it.</summary>
 	public sealed class HostFixture : IDisposable
 	{
 		public const string Url = "http://127.0.0.1:8023/";
@@ -24,8 +24,8 @@ namespace ListLabelWeb
 		public HostFixture()
 		{
 			var root = new DirectoryInfo(Path.GetDirectoryName(GetType().Assembly.Location));
-			while (!Directory.Exists(Path.Combine(root.FullName, "023_evrilixListLabel23Web"))) root = root.Parent;
-			_host = Process.Start(new ProcessStartInfo("mono", $"\"{typeof(Xsp4.Program).Assembly.Location}\" --address 127.0.0.1 --port 8023 --root \"{Path.Combine(root.FullName, "023_evrilixListLabel23Web", "host")}\"") { UseShellExecute = false });
+			while (!Directory.Exists(Path.Combine(root.FullName, "evrilix.ListLabel23.Web"))) root = root.Parent;
+			_host = Process.Start(new ProcessStartInfo("mono", $"\"{typeof(Xsp4.Program).Assembly.Location}\" --address 127.0.0.1 --port 8023 --root \"{Path.Combine(root.FullName, "evrilix.ListLabel23.Web", "host")}\"") { UseShellExecute = false });
 			Http.DefaultRequestHeaders.TryAddWithoutValidation("User-Agent", "Mozilla/5.0 (X11; Linux x86_64; rv:120.0) Gecko/20100101 Firefox/120.0");
 			for (int i = 0; i < 60 && !Get("Default.aspx").IsSuccessStatusCode; i++) Thread.Sleep(1000);
 		}

@@ -4,7 +4,7 @@ Imports Xunit
 
 Namespace ErrorHandler2
 
-    ''' <summary>Jobs of 025_ErrorHandler2 under Xvfb; a timer clicks through the dialogs as a user would.</summary>
+    ''' <summary>Jobs of ErrorHandler2 under Xvfb; a timer clicks through the dialogs as a user would.</summary>
     Public Class ErrorHandlerTests
 
         Private Shared Function TopForm() As Form

@@ -1,5 +1,5 @@
 // PreviewFile's (file, willBeDeleted) constructor, file name and pages, drawn by the stand-in engine's preview storage;
-// the class's other part is 024_evrilixListLabel23Wpf/src/PreviewFile.cs.
+// the class's other part is evrilix.ListLabel23.Wpf/src/PreviewFile.cs.
 using System;
 using System.Collections;
 using System.Drawing;
