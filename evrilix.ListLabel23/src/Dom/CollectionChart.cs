@@ -279,8 +279,8 @@ namespace evrilix.ListLabel23.Dom
 					// get distinct names.
 					string varName = ListLabelCodeDomHelper.GetObjectName(item.GetType().ToString(),ref objectNames,true);
 
-					CodeVariableDeclarationStatement obj = new CodeVariableDeclarationStatement(new CodeTypeReference(item.GetType()), varName.ToString());
-					method.Statements.Add(obj);
+					CodeVariableDeclarationStatement declaration = new CodeVariableDeclarationStatement(new CodeTypeReference(item.GetType()), varName);
+					method.Statements.Add(declaration);
 
 					CodeExpression[] expr = { new CodeSnippetExpression(i.ToString()) };
 					CodeIndexerExpression indexer = new CodeIndexerExpression(new CodeVariableReferenceExpression(prefix), expr);
@@ -288,8 +288,8 @@ namespace evrilix.ListLabel23.Dom
 					// The cast uses the concrete type returned by SafeValueAxisCast. The generated
 					// variable therefore has the derived type and exposes its extra properties.
 					CodeCastExpression cast = new CodeCastExpression(item.GetType(), indexer);
-					CodeSnippetExpression r1 = new CodeSnippetExpression(obj.Name);
-					ListLabelCodeDomHelper.WriteValue(method, r1, cast);
+					CodeSnippetExpression variableReference = new CodeSnippetExpression(declaration.Name);
+					ListLabelCodeDomHelper.WriteValue(method, variableReference, cast);
 					
 					// The index is advanced before recursing. The recursive call only uses
 					// varName, so this order does not change what is emitted.
@@ -2162,11 +2162,11 @@ namespace evrilix.ListLabel23.Dom
 				propertyExpr.TargetObject = indexer;
 				// The color text is wrapped in literal quotes so the generated code assigns a
 				// string.
-				CodeSnippetExpression val1 = new CodeSnippetExpression("\"" + color.Color + "\"");
-				ListLabelCodeDomHelper.WriteValue(method, propertyExpr, val1);
+				CodeSnippetExpression colorValue = new CodeSnippetExpression("\"" + color.Color + "\"");
+				ListLabelCodeDomHelper.WriteValue(method, propertyExpr, colorValue);
 			}
 		}
-		#region ColorCount Property
+		#region EnhancedColorContrast Property
 		/// <summary>
 		/// Char: "Yes" | "No" Length: 1..255 If the value "Yes" has been chosen, the contrast between the color of the value axes and the values being printed in bars. neither to color the axis body nor the  values, the bar element is not only printed in the folder definition's format.
 		/// </summary>

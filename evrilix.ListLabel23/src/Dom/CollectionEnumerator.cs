@@ -7,16 +7,16 @@ namespace evrilix.ListLabel23.Dom
     /// </summary>
     public class CollectionEnumerator<T> : IEnumerator
     {
-        internal CollectionEnumerator(DomCollectionBase mappings)
+        internal CollectionEnumerator(DomCollectionBase collection)
 		{
 			// The collection is kept as well as its enumerator; Current, MoveNext and Reset all
 			// pass straight through to that base enumerator.
-			temp = mappings;
-			baseEnumerator = temp.GetEnumerator();
+			source = collection;
+			baseEnumerator = source.GetEnumerator();
 		}
 
 		private IEnumerator baseEnumerator;
-		private IEnumerable temp;
+		private IEnumerable source;
 
 		/// <summary>
         /// returns the current item reference

@@ -413,18 +413,18 @@ namespace evrilix.ListLabel23.Dom
                         //so copying the property from Rectangle to Ellipse would cause an exception if done so blindly.)
                         if (property.CanWrite && PropertyExists(property.Name))
                         {
-                            object valueTarget = property.GetValue(source, null);
+                            object valueSource = property.GetValue(source, null);
                             object valueCurrent = property.GetValue(this, null);
 
                             // Values are compared by their ToString form. A null on either side
                             // skips the property, and equal values skip a redundant native write.
-                            if (valueTarget != null && valueCurrent != null && valueCurrent.ToString() != valueTarget.ToString())
+                            if (valueSource != null && valueCurrent != null && valueCurrent.ToString() != valueSource.ToString())
                             {
                                 try
                                 {
                                     // The write goes through the wrapper setter, so any mapping
                                     // the setter does, such as an alias name, still applies.
-                                    property.SetValue(this, valueTarget, null);
+                                    property.SetValue(this, valueSource, null);
                                 }
                                 catch (TargetInvocationException exc)
                                 {
@@ -501,16 +501,16 @@ namespace evrilix.ListLabel23.Dom
                         //so copying the property from Rectangle to Ellipse would cause an exception if done so blindly.)
                         if (property.CanWrite && PropertyExists(property.Name))
                         {
-                            object valueTarget = property.GetValue(source, null);
+                            object valueSource = property.GetValue(source, null);
                             object valueCurrent = property.GetValue(this, null);
 
-                            if (valueTarget != null && valueCurrent != null && valueCurrent.ToString() != valueTarget.ToString())
+                            if (valueSource != null && valueCurrent != null && valueCurrent.ToString() != valueSource.ToString())
                             {
                                 // Any setter failure is logged against the source's logger and the
                                 // loop continues with the next property.
                                 try
                                 {
-                                    property.SetValue(this, valueTarget, null);
+                                    property.SetValue(this, valueSource, null);
                                 }
                                 catch (TargetInvocationException exc)
                                 {

@@ -105,7 +105,7 @@ namespace evrilix.ListLabel23.Dom
 				{
 					
 					var target = new System.CodeDom.CodePropertyReferenceExpression();
-					target.PropertyName = prop.Name.ToString();
+					target.PropertyName = prop.Name;
                     // Action is typed as the base action class, so the generated target casts
                     // prefix.Action to the concrete action type to reach its derived properties.
                     var cast = new System.CodeDom.CodeCastExpression();

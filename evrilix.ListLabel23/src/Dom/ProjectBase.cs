@@ -122,7 +122,7 @@ namespace evrilix.ListLabel23.Dom
 		public void Open(System.IO.Stream projectStream, System.IO.Stream printerSettingsStream)
 		{
             // 0 means no extra DOM settings flags.
-            Open(projectStream, printerSettingsStream, 0);
+            Open(projectStream, printerSettingsStream, LlDomSettings.None);
 		}
 
 		/// <summary>
@@ -231,7 +231,7 @@ namespace evrilix.ListLabel23.Dom
         public void Open(string projectFile, LlDomFileMode fileMode, LlDomAccessMode accessMode, bool ignoreErrors)
         {
             // true maps to the IgnoreErrors flag, false to no flags.
-            Open(projectFile, fileMode, accessMode, ignoreErrors ? LlDomSettings.IgnoreErrors : 0);
+            Open(projectFile, fileMode, accessMode, ignoreErrors ? LlDomSettings.IgnoreErrors : LlDomSettings.None);
         }
 
 		/// <summary>
@@ -687,7 +687,7 @@ namespace evrilix.ListLabel23.Dom
 		/// </summary>
 		public ProjectList(ListLabel parentComponent) : base(parentComponent, LlProject.List) { }
 
-		#region Conduit execution
+		#region Open and Close
 
 		/// <summary>
 		/// Opens a project (DOM side)

@@ -1482,14 +1482,14 @@ namespace evrilix.ListLabel23.Dom
 		/// </summary>
 		public LlBarcodeType BarcodeType
 		{
-			// The stored BarcodeType is offset from the enum by 1073741824 in both directions: a
+			// The stored BarcodeType is offset from the enum by LL_BARCODE (1073741824) in both directions: a
 			// stored "5" reads as the enum member with value 1073741829, and writing that member
 			// stores "5" again. The getter throws if the stored text is not an integer. Enum.Parse
 			// accepts a numeric string even when no named member has that value.
-			get { return (LlBarcodeType)(Enum.Parse(typeof(LlBarcodeType), String.Format("{0}", int.Parse(GetProperty("BarcodeType")) + 1073741824))); }
+			get { return (LlBarcodeType)(Enum.Parse(typeof(LlBarcodeType), String.Format("{0}", int.Parse(GetProperty("BarcodeType")) + LlConst.LL_BARCODE))); }
 			// This reverses the getter's offset, so a value read and written back is stored
 			// unchanged.
-			set { SetProperty("BarcodeType", String.Format("{0}", ((int)value - 1073741824))); }
+			set { SetProperty("BarcodeType", String.Format("{0}", ((int)value - LlConst.LL_BARCODE))); }
 		}
 
 		/// <summary>

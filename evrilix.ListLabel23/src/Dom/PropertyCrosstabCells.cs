@@ -22,34 +22,33 @@ namespace evrilix.ListLabel23.Dom
             Hashtable internalObjectNames, bool internalSubCells = false)
 		{
 			int rows = 0;
-			int columns = 0;
+			int lastRow = 0;
 			int maxColumns = 0;
-			int maxRows = 0;
+			int lastColumn = 0;
 			int subCells = 1;
 			int maxSubCells = 0;
 
 			try
 			{
 				// This walks along row 0 until an access fails; the last valid index becomes
-				// maxRows. For example, if indices 0 to 2 work and 3 throws, maxRows is 2. Despite
-				// the names, this bound is later used for the col loop.
+				// lastColumn. For example, if indices 0 to 2 work and 3 throws, lastColumn is 2.
 				for (; this[rows, maxColumns] != null; maxColumns++) ;
 			}
 			catch (LL_Parameter_Exception)
 			{
-				maxRows = maxColumns-1;
+				lastColumn = maxColumns-1;
 				maxColumns = 0;	
 			}
 
 			try
 			{
 				// The walk continues from the reset maxColumns of 0; the last valid row index
-				// becomes the variable named columns, which bounds the outer row loop.
+				// becomes lastRow, which bounds the outer row loop.
 				for (; this[rows, maxColumns] != null; rows++) ;
 			}
 			catch (LL_Parameter_Exception)
 			{
-				columns = rows-1;
+				lastRow = rows-1;
 				rows = 0;	
 			}
 
@@ -67,9 +66,9 @@ namespace evrilix.ListLabel23.Dom
 
 			if (!internalSubCells)
 			{
-				for (int row = 0; row <= columns; row++)
+				for (int row = 0; row <= lastRow; row++)
 				{
-					for (int col = 0; col <= maxRows; col++)
+					for (int col = 0; col <= lastColumn; col++)
 					{
 						// The indices are emitted as snippet text, so the generated code indexes
 						// the prefix variable directly, such as prefix[1,0].
@@ -110,9 +109,9 @@ namespace evrilix.ListLabel23.Dom
 			}
 			else
 			{
-				for (int row = 0; row <= columns; row++)
+				for (int row = 0; row <= lastRow; row++)
 				{
-					for (int col = 0; col <= maxRows; col++)
+					for (int col = 0; col <= lastColumn; col++)
 					{
 						// This pass starts at sub cell 0, while the probe above and CopyFrom both
 						// start at 1.
@@ -157,9 +156,9 @@ namespace evrilix.ListLabel23.Dom
 			PropertyCrosstabCells sourceCells = source as PropertyCrosstabCells;
 
 			int rows = 0;
-			int columns = 0;
+			int lastRow = 0;
 			int maxColumns = 0;
-			int maxRows = 0;
+			int lastColumn = 0;
 			// This probe starts at sub index 0, while code generation starts its probe at 1, so
 			// the two methods can count sub cells differently.
 			int subCells = 0;
@@ -171,7 +170,7 @@ namespace evrilix.ListLabel23.Dom
 			}
 			catch (LL_Parameter_Exception)
 			{
-				maxRows = maxColumns-1;
+				lastColumn = maxColumns-1;
 				maxColumns = 0;	
 			}
 
@@ -181,7 +180,7 @@ namespace evrilix.ListLabel23.Dom
 			}
 			catch (LL_Parameter_Exception)
 			{
-				columns = rows-1;
+				lastRow = rows-1;
 				rows = 0;	
 			}
 
@@ -199,8 +198,8 @@ namespace evrilix.ListLabel23.Dom
 			{
 				// Each cell copies from the cell at the same index in the source. The bounds come
 				// only from probing the source, so the target must have at least as many cells.
-				for (int row = 0; row <= columns; row++)
-					for (int col = 0; col <= maxRows; col++)
+				for (int row = 0; row <= lastRow; row++)
+					for (int col = 0; col <= lastColumn; col++)
 						this[row, col].CopyFrom(sourceCells[row, col]);
 				if (maxSubCells > 0)
 				{
@@ -212,8 +211,8 @@ namespace evrilix.ListLabel23.Dom
 			}
 			else
 			{
-				for (int row = 0; row <= columns; row++)
-					for (int col = 0; col <= maxRows; col++)
+				for (int row = 0; row <= lastRow; row++)
+					for (int col = 0; col <= lastColumn; col++)
 						for (int subCell = 1; subCell <= maxSubCells; subCell++)
 							this[row, col, subCell].CopyFrom(sourceCells[row, col, subCell]);
 			}

@@ -107,8 +107,7 @@ namespace evrilix.ListLabel23.Dom
             // The items are copied into an array because string.Join needs a sequence.
             var s = new string[Count];
             CopyTo(s, 0);
-            string ss = string.Join(_separator, s);
-            _parent.SetProperty(_propertyName, ss);
+            _parent.SetProperty(_propertyName, string.Join(_separator, s));
         }
     }
 }
