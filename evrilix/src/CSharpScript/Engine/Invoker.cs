@@ -132,11 +132,11 @@ namespace evrilix.CSharpScript.Engine
                 {
                     Logger.WriteLine(string.Format("AppDomainUnloadedException:{0}{1}{2}", Environment.NewLine, Constants.LOGGER.WHITESPACEINDENT, ex.ToString()));
                 }
-                catch (Exception amm)
+                catch (Exception ex)
                 {
                     // Remote calls wrap the script's exception, so the inner one is shown when
                     // present.
-                    Exception exception = amm.InnerException != null ? amm.InnerException : amm;
+                    Exception exception = ex.InnerException != null ? ex.InnerException : ex;
                     string innerExceptionMessage = exception.ToString();
 
                     // Line numbers in the message refer to generated code. For example, "line 25"

@@ -153,25 +153,25 @@ namespace evrilix.CSharpScript.Engine
                 var cRMReg = new Regex("(?:var|cRMApplication).*=.*new cRMApplication");
                 Logger.WriteLine(string.Format("Regular expression to find cRM object in script code: \"{0}\"", cRMReg.ToString()));
 
-                string temp;
+                string line;
 
                 bool prevLineReferenceStatement = false;
                 bool isInsideVSRegion = false;
 
-                while ((temp = textReader.ReadLine()) != null)
+                while ((line = textReader.ReadLine()) != null)
                 {
                     // ignore lines that contain nothing or only whitespaces
-                    if (temp.Trim().Length > 0)
+                    if (line.Trim().Length > 0)
                     {
                         if (IncludeDebugInformation)
                         {
-                            Logger.WriteLine(string.Format("Currently processing line: {0}", temp));
+                            Logger.WriteLine(string.Format("Currently processing line: {0}", line));
                         }
 
                         // Only the first matching line matters. The flag can only become true, and
                         // it falls back to false if absent.
                         if (!hasSpecifiedReferenceCaching.HasValue
-                            && temp.IndexOf("<!--#pragma referencecaching-->", StringComparison.InvariantCultureIgnoreCase) > -1)
+                            && line.IndexOf("<!--#pragma referencecaching-->", StringComparison.InvariantCultureIgnoreCase) > -1)
                         {
                             hasSpecifiedReferenceCaching = true;
                         }
@@ -182,7 +182,7 @@ namespace evrilix.CSharpScript.Engine
                         if (!prevLineReferenceStatement)
                         {
                             // Check if user wants to add assembly
-                            var assemblyReferenceMatch = refReg.Match(temp);
+                            var assemblyReferenceMatch = refReg.Match(line);
                             if (assemblyReferenceMatch.Success)
                             {
                                 var userInclude = assemblyReferenceMatch.Groups["filename"].Value;
@@ -250,7 +250,7 @@ namespace evrilix.CSharpScript.Engine
                                 continue;
                             }
 
-                            var usingReferenceMatch = usingReg.Match(temp);
+                            var usingReferenceMatch = usingReg.Match(line);
                             if (usingReferenceMatch.Success)
                             {
                                 usings.Add(usingReferenceMatch.Groups["using"].Value);
@@ -259,18 +259,18 @@ namespace evrilix.CSharpScript.Engine
                                 ErrorLineOffset--;
                                 continue;
                             }
-                            else if (temp.StartsWith("<!--#include file="))
+                            else if (line.StartsWith("<!--#include file="))
                             {
                                 ErrorLineOffset--;
                                 continue;
                             }
                         }
 
-                        if (cRMReg.Match(temp).Success)
+                        if (cRMReg.Match(line).Success)
                         {
                             prevLineReferenceStatement = true;
 
-                            if (!isInsideVSRegion && !IsCommentedOut(temp, "new cRMApplication"))
+                            if (!isInsideVSRegion && !IsCommentedOut(line, "new cRMApplication"))
                             {
                                 Logger.WriteLine("cRM object found");
                                 cRMObjectHasToBeAdded = false;
@@ -279,11 +279,11 @@ namespace evrilix.CSharpScript.Engine
 
                         if (!mainMethodFound)
                         {
-                            if (mainReg.Match(temp).Success)
+                            if (mainReg.Match(line).Success)
                             {
                                 prevLineReferenceStatement = true;
 
-                                if (!isInsideVSRegion && !IsCommentedOut(temp, "Main"))
+                                if (!isInsideVSRegion && !IsCommentedOut(line, "Main"))
                                 {
                                     Logger.WriteLine("Main method found");
                                     mainMethodFound = true;
@@ -295,12 +295,12 @@ namespace evrilix.CSharpScript.Engine
                         {
                             // Without debug information, uncommented Debugger.Launch or
                             // Debugger.Break lines outside the region are dropped.
-                            if (temp.Contains("Debugger.Launch") || temp.Contains("Debugger.Break"))
+                            if (line.Contains("Debugger.Launch") || line.Contains("Debugger.Break"))
                             {
                                 prevLineReferenceStatement = true;
 
                                 // Don't add it
-                                if (!isInsideVSRegion && !(temp.Contains("Debugger.Launch") ? IsCommentedOut(temp, "Debugger.Launch") : IsCommentedOut(temp, "Debugger.Break")))
+                                if (!isInsideVSRegion && !(line.Contains("Debugger.Launch") ? IsCommentedOut(line, "Debugger.Launch") : IsCommentedOut(line, "Debugger.Break")))
                                 {
                                     continue;
                                 }
@@ -309,7 +309,7 @@ namespace evrilix.CSharpScript.Engine
 
                         // Lines calling Environment.Exit are dropped entirely, including the rest
                         // of that line.
-                        if (temp.Contains("Environment.Exit("))
+                        if (line.Contains("Environment.Exit("))
                         {
                             prevLineReferenceStatement = true;
 
@@ -318,7 +318,7 @@ namespace evrilix.CSharpScript.Engine
                         }
                         else
                         {
-                            if (isInsideVSRegion && temp.ToLower().Contains("#endregion visual studio only"))
+                            if (isInsideVSRegion && line.ToLower().Contains("#endregion visual studio only"))
                             {
                                 isInsideVSRegion = false;
 
@@ -333,9 +333,9 @@ namespace evrilix.CSharpScript.Engine
                             // flag is set, and the flag is cleared before the "#endregion" line is
                             // appended. Both marker lines stay active and only the lines between
                             // them are prefixed with "//".
-                            code += (isInsideVSRegion ? "//" : "") + temp;
+                            code += (isInsideVSRegion ? "//" : "") + line;
 
-                            if (!isInsideVSRegion && temp.ToLower().Contains("#region visual studio only"))
+                            if (!isInsideVSRegion && line.ToLower().Contains("#region visual studio only"))
                             {
                                 prevLineReferenceStatement = true;
 
@@ -364,15 +364,15 @@ namespace evrilix.CSharpScript.Engine
                 var startOffset = 0;
                 if (mainMethodFound)
                 {
-                    var regexMoo = new Regex("(?:void|int){1}\\s+" + Constants.PARSER.ENTRYPOINTMETHODNAME + "\\s*\\(.*\\)\\s*{");
-                    var mooMatch = regexMoo.Match(code);
+                    var mainMethodRegex = new Regex("(?:void|int){1}\\s+" + Constants.PARSER.ENTRYPOINTMETHODNAME + "\\s*\\(.*\\)\\s*{");
+                    var mainMethodMatch = mainMethodRegex.Match(code);
 
-                    if (mooMatch.Success)
+                    if (mainMethodMatch.Success)
                     {
                         // The offset points just past the opening brace of the script's own entry
                         // method. With no such method it stays 0, and the debugger lines go to the
                         // top of the code that becomes the body of the generated entry method.
-                        startOffset = mooMatch.Index + mooMatch.Length;
+                        startOffset = mainMethodMatch.Index + mainMethodMatch.Length;
                     }
                 }
 
@@ -821,8 +821,8 @@ namespace evrilix.CSharpScript.Engine
 
             // Only private static fields matching a given key are set. Keys with no matching field
             // are skipped silently, and the handler delegate fields are filled this way.
-            var codeNakedInvokeExpression = new CodeSnippetExpression("foreach (System.Collections.Generic.KeyValuePair<string, object> fieldValue in fieldValues) { System.Reflection.FieldInfo info = this.GetType().GetField(fieldValue.Key, System.Reflection.BindingFlags.Static | System.Reflection.BindingFlags.NonPublic); if (info != null) { info.SetValue(null /* field is static */, fieldValue.Value); } }");
-            initializeFieldsMethod.Statements.Add(codeNakedInvokeExpression);
+            var initializeFieldsCode = new CodeSnippetExpression("foreach (System.Collections.Generic.KeyValuePair<string, object> fieldValue in fieldValues) { System.Reflection.FieldInfo info = this.GetType().GetField(fieldValue.Key, System.Reflection.BindingFlags.Static | System.Reflection.BindingFlags.NonPublic); if (info != null) { info.SetValue(null /* field is static */, fieldValue.Value); } }");
+            initializeFieldsMethod.Statements.Add(initializeFieldsCode);
 
             // The name is recorded so the caller knows which generated types need InitializeFields
             // called.
@@ -902,13 +902,13 @@ namespace evrilix.CSharpScript.Engine
 
             using (StringReader textReader = new StringReader(finishedCode))
             {
-                string temp = string.Empty;
-                while ((temp = textReader.ReadLine()) != null)
+                string line = string.Empty;
+                while ((line = textReader.ReadLine()) != null)
                 {
-                    temp = temp.Trim();
+                    line = line.Trim();
                     // If the line is never found, every generated line has been counted by the
                     // time the loop ends.
-                    if (temp == firstLine)
+                    if (line == firstLine)
                     {
                         return;
                     }
