@@ -41,11 +41,11 @@ namespace evrilix.cRM.COM
 	    {
 	        get 
 		    {				
-				object _evrilix_cRM_COM_Record_object;
+				object record;
 				// Read with InvokeMethod; each access creates and registers a new Record wrapper.
-				_evrilix_cRM_COM_Record_object = container.GetType().InvokeMember("CurrentRecord",  BindingFlags.InvokeMethod , null, container , null);
-				if (_evrilix_cRM_COM_Record_object != null)
-			    return new Record(_evrilix_cRM_COM_Record_object);
+				record = container.GetType().InvokeMember("CurrentRecord",  BindingFlags.InvokeMethod , null, container , null);
+				if (record != null)
+			    return new Record(record);
 				return null;
 	        }
         }

@@ -40,12 +40,12 @@ namespace evrilix.cRM.COM
 		{
 			get 
 			{
-				object _evrilix_cRM_COM_ListContainers_object;
+				object containers;
 				// Containers and WebElements are read with InvokeMethod and produce a new wrapper
 				// on each access.
-				_evrilix_cRM_COM_ListContainers_object = inputForm.GetType().InvokeMember("Containers",  BindingFlags.InvokeMethod , null, inputForm , null);
-				if (_evrilix_cRM_COM_ListContainers_object != null)
-				return new ListContainers(_evrilix_cRM_COM_ListContainers_object);
+				containers = inputForm.GetType().InvokeMember("Containers",  BindingFlags.InvokeMethod , null, inputForm , null);
+				if (containers != null)
+				return new ListContainers(containers);
 				return null;
 			}
 		}
@@ -54,10 +54,10 @@ namespace evrilix.cRM.COM
 		{
 			get 
 			{
-				object _evrilix_cRM_COM_ListWebElements_object;
-				_evrilix_cRM_COM_ListWebElements_object = inputForm.GetType().InvokeMember("WebElements",  BindingFlags.InvokeMethod , null, inputForm , null);
-				if (_evrilix_cRM_COM_ListWebElements_object != null)
-				return new ListWebElements(_evrilix_cRM_COM_ListWebElements_object);
+				object webElements;
+				webElements = inputForm.GetType().InvokeMember("WebElements",  BindingFlags.InvokeMethod , null, inputForm , null);
+				if (webElements != null)
+				return new ListWebElements(webElements);
 				return null;
 			}
 		}

@@ -52,21 +52,21 @@ namespace evrilix.cRM.COM
 		public evrilix.cRM.COM.Relation Item( long index )
 		{
 			object[] args = {index};
-			object _evrilix_cRM_COM_Relation_object;
+			object relation;
 			// The index is boxed as long; a null result yields a null wrapper.
-			_evrilix_cRM_COM_Relation_object = listRelations.GetType().InvokeMember("Item",  BindingFlags.InvokeMethod , null, listRelations , args);
-			if (_evrilix_cRM_COM_Relation_object != null)
-			return new Relation(_evrilix_cRM_COM_Relation_object);
+			relation = listRelations.GetType().InvokeMember("Item",  BindingFlags.InvokeMethod , null, listRelations , args);
+			if (relation != null)
+			return new Relation(relation);
 			return null;
 		}
 
 		public evrilix.cRM.COM.Relation ItemByName( string relationName )
 		{
 			object[] args = {relationName};
-			object _evrilix_cRM_COM_Relation_object;
-			_evrilix_cRM_COM_Relation_object = listRelations.GetType().InvokeMember("ItemByName",  BindingFlags.InvokeMethod , null, listRelations , args);
-			if (_evrilix_cRM_COM_Relation_object != null)
-			return new Relation(_evrilix_cRM_COM_Relation_object);
+			object relation;
+			relation = listRelations.GetType().InvokeMember("ItemByName",  BindingFlags.InvokeMethod , null, listRelations , args);
+			if (relation != null)
+			return new Relation(relation);
 			return null;
 		}
 	}

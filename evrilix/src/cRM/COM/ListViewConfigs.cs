@@ -58,22 +58,22 @@ namespace evrilix.cRM.COM
 		public evrilix.cRM.COM.ViewConfig Item( int index )
 		{
 			object[] args = {index};
-			object _evrilix_cRM_COM_ViewConfig_object;
-			_evrilix_cRM_COM_ViewConfig_object = listViewConfigs.GetType().InvokeMember("Item",  BindingFlags.InvokeMethod , null, listViewConfigs , args);
+			object viewConfig;
+			viewConfig = listViewConfigs.GetType().InvokeMember("Item",  BindingFlags.InvokeMethod , null, listViewConfigs , args);
 			// A null from the automation object gives a null wrapper rather than a wrapper around
 			// null.
-			if (_evrilix_cRM_COM_ViewConfig_object != null)
-			return new ViewConfig(_evrilix_cRM_COM_ViewConfig_object);
+			if (viewConfig != null)
+			return new ViewConfig(viewConfig);
 			return null;
 		}
 
 		public evrilix.cRM.COM.ViewConfig ItemByName( string viewName )
 		{
 			object[] args = {viewName};
-			object _evrilix_cRM_COM_ViewConfig_object;
-			_evrilix_cRM_COM_ViewConfig_object = listViewConfigs.GetType().InvokeMember("ItemByName",  BindingFlags.InvokeMethod , null, listViewConfigs , args);
-			if (_evrilix_cRM_COM_ViewConfig_object != null)
-			return new ViewConfig(_evrilix_cRM_COM_ViewConfig_object);
+			object viewConfig;
+			viewConfig = listViewConfigs.GetType().InvokeMember("ItemByName",  BindingFlags.InvokeMethod , null, listViewConfigs , args);
+			if (viewConfig != null)
+			return new ViewConfig(viewConfig);
 			return null;
 		}
 	}

@@ -361,7 +361,7 @@ namespace evrilix.cRM.COM
             mod[15] = true;
             mod[16] = true;
             mod[17] = true;
-            System.Reflection.ParameterModifier[] par = { mod };
+            System.Reflection.ParameterModifier[] modifiers = { mod };
 
 
             // The modifier array makes the binder write the by-ref results back into oParams,
@@ -369,7 +369,7 @@ namespace evrilix.cRM.COM
             object retObj =
                       project.GetType().InvokeMember("CheckVATID",
                           System.Reflection.BindingFlags.InvokeMethod,
-                             null, project, oParams, par, null, null);
+                             null, project, oParams, modifiers, null, null);
 
             // Get passed params!!
             date = oParams[7].ToString();

@@ -61,11 +61,11 @@ namespace evrilix.cRM.COM
 		{
 			get 
 			{
-				object _evrilix_cRM_COM_User_object; 
+				object user; 
 				// Each access builds a new User wrapper registered in ObjectRefList.
-				_evrilix_cRM_COM_User_object = users.GetType().InvokeMember("CurrentUser",  BindingFlags.InvokeMethod , null, users , null); 
-				if (_evrilix_cRM_COM_User_object != null)
-				return new User(_evrilix_cRM_COM_User_object);
+				user = users.GetType().InvokeMember("CurrentUser",  BindingFlags.InvokeMethod , null, users , null); 
+				if (user != null)
+				return new User(user);
 				return null;
 			}
 		}
@@ -74,22 +74,22 @@ namespace evrilix.cRM.COM
 		public evrilix.cRM.COM.User Item( long index )
 		{
 			object[] args = {index};
-			object _evrilix_cRM_COM_User_object;
+			object comUser;
 			// Same null-to-null rule as the other lookups, written through a local variable.
-			_evrilix_cRM_COM_User_object = users.GetType().InvokeMember("Item",  BindingFlags.InvokeMethod , null, users , args);
-			evrilix.cRM.COM.User Item = null;
-			if (_evrilix_cRM_COM_User_object != null)
-			Item = new User(_evrilix_cRM_COM_User_object);
-			return Item;
+			comUser = users.GetType().InvokeMember("Item",  BindingFlags.InvokeMethod , null, users , args);
+			evrilix.cRM.COM.User user = null;
+			if (comUser != null)
+			user = new User(comUser);
+			return user;
 		}
 
 		public evrilix.cRM.COM.User ItemByName( string ViewName )
 		{
 			object[] args = {ViewName};
-			object _evrilix_cRM_COM_User_object;
-			_evrilix_cRM_COM_User_object =  users.GetType().InvokeMember("ItemByName",  BindingFlags.InvokeMethod , null, users , args );
-			if (_evrilix_cRM_COM_User_object != null)
-			return new User(_evrilix_cRM_COM_User_object);
+			object user;
+			user =  users.GetType().InvokeMember("ItemByName",  BindingFlags.InvokeMethod , null, users , args );
+			if (user != null)
+			return new User(user);
 			return null;
 		}
 

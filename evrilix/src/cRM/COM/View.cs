@@ -48,11 +48,11 @@ namespace evrilix.cRM.COM
 		{
 			get 
 			{
-				object _evrilix_cRM_COM_ViewConfig_object;
+				object viewConfig;
 				// Every call builds and registers a new ViewConfig wrapper.
-				_evrilix_cRM_COM_ViewConfig_object = view.GetType().InvokeMember("Config",  BindingFlags.GetProperty , null, view , null);
-					if (_evrilix_cRM_COM_ViewConfig_object != null)
-				return new ViewConfig(_evrilix_cRM_COM_ViewConfig_object);
+				viewConfig = view.GetType().InvokeMember("Config",  BindingFlags.GetProperty , null, view , null);
+					if (viewConfig != null)
+				return new ViewConfig(viewConfig);
 				return null;
 			}
 		}
@@ -61,12 +61,12 @@ namespace evrilix.cRM.COM
 		{
 			get 
 			{
-				object _evrilix_cRM_COM_RecordSet_object;
+				object recordSet;
 				// Read with InvokeMethod rather than GetProperty; the automation member is called
 				// like a method.
-				_evrilix_cRM_COM_RecordSet_object = view.GetType().InvokeMember("CurrentRecordSet",  BindingFlags.InvokeMethod , null, view , null);
-					if (_evrilix_cRM_COM_RecordSet_object != null)
-				return new RecordSet(_evrilix_cRM_COM_RecordSet_object);
+				recordSet = view.GetType().InvokeMember("CurrentRecordSet",  BindingFlags.InvokeMethod , null, view , null);
+					if (recordSet != null)
+				return new RecordSet(recordSet);
 				return null;
 			}
 		}
@@ -77,11 +77,11 @@ namespace evrilix.cRM.COM
 		{
 			get 
 			{
-				object _evrilix_cRM_COM_RecordSet_object;
+				object recordSet;
 				// Also a method call on the automation side; each access yields a fresh wrapper.
-				_evrilix_cRM_COM_RecordSet_object = view.GetType().InvokeMember("CurrentRecordSetCopy",  BindingFlags.InvokeMethod , null, view , null);
-					if (_evrilix_cRM_COM_RecordSet_object != null)
-				return new RecordSet(_evrilix_cRM_COM_RecordSet_object);
+				recordSet = view.GetType().InvokeMember("CurrentRecordSetCopy",  BindingFlags.InvokeMethod , null, view , null);
+					if (recordSet != null)
+				return new RecordSet(recordSet);
 				return null;
 			}
 		}
@@ -176,10 +176,10 @@ namespace evrilix.cRM.COM
 		public evrilix.cRM.COM.InputForm CurrentInputForm(long mode)
 		{
 			object[] args = {mode};
-				object _evrilix_cRM_COM_InputForm_object;
-				_evrilix_cRM_COM_InputForm_object = view.GetType().InvokeMember("CurrentInputForm",  BindingFlags.InvokeMethod , null, view , args);
-				if (_evrilix_cRM_COM_InputForm_object != null)
-			return new InputForm(_evrilix_cRM_COM_InputForm_object);
+				object inputForm;
+				inputForm = view.GetType().InvokeMember("CurrentInputForm",  BindingFlags.InvokeMethod , null, view , args);
+				if (inputForm != null)
+			return new InputForm(inputForm);
 			return null;
 		}
 

@@ -90,12 +90,12 @@ namespace evrilix.cRM.COM
 		{
 			get
 			{
-				object _evrilix_cRM_COM_ListRelations_object;
+				object relations;
 				// Each access builds a new ListRelations wrapper, which registers itself again in
 				// ObjectRefList.
-				_evrilix_cRM_COM_ListRelations_object = viewConfig.GetType().InvokeMember("Relations", BindingFlags.GetProperty , null, viewConfig , null);
-					if (_evrilix_cRM_COM_ListRelations_object != null)
-				return new ListRelations(_evrilix_cRM_COM_ListRelations_object);
+				relations = viewConfig.GetType().InvokeMember("Relations", BindingFlags.GetProperty , null, viewConfig , null);
+					if (relations != null)
+				return new ListRelations(relations);
 				return null;
 			}
 		}
@@ -110,35 +110,35 @@ namespace evrilix.cRM.COM
 	
 		public evrilix.cRM.COM.RecordSet CreateRecordSet()
 		{
-			object _evrilix_cRM_COM_RecordSet_object;
+			object recordSet;
 				// Called with a null argument array, which picks the parameterless form of
 				// CreateRecordSet on the automation side.
-				_evrilix_cRM_COM_RecordSet_object = viewConfig.GetType().InvokeMember("CreateRecordSet",  BindingFlags.InvokeMethod , null, viewConfig , null);
-				if (_evrilix_cRM_COM_RecordSet_object != null)
-			return new RecordSet(_evrilix_cRM_COM_RecordSet_object);
+				recordSet = viewConfig.GetType().InvokeMember("CreateRecordSet",  BindingFlags.InvokeMethod , null, viewConfig , null);
+				if (recordSet != null)
+			return new RecordSet(recordSet);
 			return null;
 		}
 
 		public evrilix.cRM.COM.RecordSet CreateRecordSet( string initialFilter )
 		{
 			object[] args = {initialFilter};
-			object _evrilix_cRM_COM_RecordSet_object;
+			object recordSet;
 			// Same member name as the overload above; the single filter argument selects the
 			// filtered form.
-			_evrilix_cRM_COM_RecordSet_object = viewConfig.GetType().InvokeMember("CreateRecordSet",  BindingFlags.InvokeMethod , null, viewConfig , args);
-			if (_evrilix_cRM_COM_RecordSet_object != null)
-			return new RecordSet(_evrilix_cRM_COM_RecordSet_object);
+			recordSet = viewConfig.GetType().InvokeMember("CreateRecordSet",  BindingFlags.InvokeMethod , null, viewConfig , args);
+			if (recordSet != null)
+			return new RecordSet(recordSet);
 			return null;
 		}
 
 		public evrilix.cRM.COM.ListCodeDefinitions CodeDefinitions( string fieldName )
 		{
 			object[] args = {fieldName};
-			object _evrilix_cRM_COM_ListCodeDefinitions_object;
+			object codeDefinitions;
 			// Returns null when the automation object gives no code definitions for the field.
-			_evrilix_cRM_COM_ListCodeDefinitions_object = viewConfig.GetType().InvokeMember("CodeDefinitions",  BindingFlags.InvokeMethod , null, viewConfig , args);
-			if (_evrilix_cRM_COM_ListCodeDefinitions_object != null)
-			return new ListCodeDefinitions(_evrilix_cRM_COM_ListCodeDefinitions_object);
+			codeDefinitions = viewConfig.GetType().InvokeMember("CodeDefinitions",  BindingFlags.InvokeMethod , null, viewConfig , args);
+			if (codeDefinitions != null)
+			return new ListCodeDefinitions(codeDefinitions);
 			return null;
 		}
 

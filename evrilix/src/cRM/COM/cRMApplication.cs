@@ -123,29 +123,29 @@ namespace evrilix.cRM.COM
         {
             // Holds the first active instance; it is used to look up the session and becomes the
             // result when alwaysReturnInstance applies.
-            object tmpObj = null;
+            object activeInstance = null;
             // Zero is rejected because UInt32 cannot be negative and zero is not accepted as a
             // session id here.
             if (processID > 0)
             {
                 // Create local cRMApplication Object...
-                tmpObj = ActiveObjects.GetActiveObject(progID);
+                activeInstance = ActiveObjects.GetActiveObject(progID);
                 // GetActiveObject throws rather than returning null when nothing is running, so
                 // that exception reaches the caller directly and is not wrapped in this branch.
-                if (tmpObj != null)
+                if (activeInstance != null)
                 {
                     // Find the cRM-Application instance fo the passed process id.
                     object[] parameter = { processID };
                     // Asks the first running instance to locate the instance that belongs to
                     // processID; a null result means no instance has that process id.
-                    object tmp = tmpObj.GetType().InvokeMember("GetcRMByProcessID", System.Reflection.BindingFlags.InvokeMethod, null, tmpObj, parameter);
+                    object processInstance = activeInstance.GetType().InvokeMember("GetcRMByProcessID", System.Reflection.BindingFlags.InvokeMethod, null, activeInstance, parameter);
                     // A matching session wins over the fallback, so alwaysReturnInstance matters
                     // only when the lookup fails.
-                    if (tmp != null)
+                    if (processInstance != null)
                     {
-                        // Any instance found by the lookup replaces tmpObj, which is then neither
+                        // Any instance found by the lookup replaces activeInstance, which is then neither
                         // stored nor released by this wrapper.
-                        application = tmp;
+                        application = processInstance;
                         // Initialize finalizer...
                         this.finalizer = new Finalizer(this.application);
                     }
@@ -153,7 +153,7 @@ namespace evrilix.cRM.COM
                     {
                         // Fallback: binds to whichever instance GetActiveObject returned, which
                         // may belong to another process than processID.
-                        application = tmpObj;
+                        application = activeInstance;
                         // Initialize finalizer...
                         this.finalizer = new Finalizer(this.application);
                     }
@@ -330,13 +330,13 @@ application.GetType().InvokeMember("CurrentProject",
         {
             get
             {
-                string dbname =
+                string edition =
                    application.GetType().InvokeMember("Edition",
                      System.Reflection.BindingFlags.GetProperty,
                          null, application, null).ToString().ToString();
                 // Convert.ToInt64 throws FormatException on non-numeric text; for example "3"
                 // becomes 3.
-                return Convert.ToInt64(dbname);
+                return Convert.ToInt64(edition);
             }
         }
 
