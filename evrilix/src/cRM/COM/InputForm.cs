@@ -69,7 +69,7 @@ namespace evrilix.cRM.COM
 
 		public bool ConvertToLatestVersion()
 		{
-			return (bool) Boolean.Parse(inputForm.GetType().InvokeMember("ConvertToLatestVersion",  BindingFlags.InvokeMethod , null, inputForm , null).ToString());
+			return Boolean.Parse(inputForm.GetType().InvokeMember("ConvertToLatestVersion",  BindingFlags.InvokeMethod , null, inputForm , null).ToString());
 		}
 
 		public string GetContentsByName( string name )
@@ -93,26 +93,26 @@ namespace evrilix.cRM.COM
 	        object[] args = {name,contents};
 		    // Returns true only when the automation side answers with text that Boolean.Parse
 		    // reads as true.
-		    return (bool) Boolean.Parse(inputForm.GetType().InvokeMember("SetContentsByName",  BindingFlags.InvokeMethod , null, inputForm , args).ToString());
+		    return Boolean.Parse(inputForm.GetType().InvokeMember("SetContentsByName",  BindingFlags.InvokeMethod , null, inputForm , args).ToString());
 		}
 
 		public bool SetContentsValueByName( string fieldName, string formula )
 		{
 			object[] args = {fieldName,formula};	
-			return (bool) Boolean.Parse(inputForm.GetType().InvokeMember("SetContentsValueByName",  BindingFlags.InvokeMethod , null, inputForm , args).ToString());
+			return Boolean.Parse(inputForm.GetType().InvokeMember("SetContentsValueByName",  BindingFlags.InvokeMethod , null, inputForm , args).ToString());
 		}
 
 		public bool SetFocusToField( string fieldName, long selectText )
 		{
 			// selectText is passed as a 64-bit integer, not a bool.
 			object[] args = {fieldName,selectText} ;
-			return (bool) Boolean.Parse(inputForm.GetType().InvokeMember("SetFocusToField",  BindingFlags.InvokeMethod , null, inputForm , args).ToString());
+			return Boolean.Parse(inputForm.GetType().InvokeMember("SetFocusToField",  BindingFlags.InvokeMethod , null, inputForm , args).ToString());
 		}
 
 		public bool ShowField( string fieldName )
 		{
 			object[] args = {fieldName};
-			return (bool) Boolean.Parse(inputForm.GetType().InvokeMember("ShowField",  BindingFlags.InvokeMethod , null, inputForm , args).ToString());   
+			return Boolean.Parse(inputForm.GetType().InvokeMember("ShowField",  BindingFlags.InvokeMethod , null, inputForm , args).ToString());   
 		}
 
 		public void UpdateAllContainers()

@@ -45,7 +45,7 @@ namespace evrilix.cRM.COM
 			get 
 			{
 				// The count is parsed from text, so a null result throws NullReferenceException.
-				return (long) Int64.Parse(listRelations.GetType().InvokeMember("Count",  BindingFlags.GetProperty , null, listRelations , null).ToString());
+				return Int64.Parse(listRelations.GetType().InvokeMember("Count",  BindingFlags.GetProperty , null, listRelations , null).ToString());
 			}
 		}
 

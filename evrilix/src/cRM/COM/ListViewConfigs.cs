@@ -51,7 +51,7 @@ namespace evrilix.cRM.COM
 			{
 				// The late-bound result is turned into text and parsed, so a null result throws
 				// NullReferenceException and non-numeric text throws FormatException.
-				return (long)Int64.Parse(listViewConfigs.GetType().InvokeMember("Count",  BindingFlags.GetProperty , null, listViewConfigs , null).ToString());
+				return Int64.Parse(listViewConfigs.GetType().InvokeMember("Count",  BindingFlags.GetProperty , null, listViewConfigs , null).ToString());
 			}
 		}
 

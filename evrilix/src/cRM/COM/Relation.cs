@@ -81,7 +81,7 @@ namespace evrilix.cRM.COM
 			get 
 			{
 				// Parsed from text into a long; non-numeric results throw FormatException.
-				return (long) Int64.Parse(relation.GetType().InvokeMember("RelType",  BindingFlags.GetProperty , null, relation , null).ToString());
+				return Int64.Parse(relation.GetType().InvokeMember("RelType",  BindingFlags.GetProperty , null, relation , null).ToString());
 			}
 		}
 	}

@@ -43,7 +43,7 @@ namespace evrilix.cRM.COM
 		{
 			get 
 			{
-				return (long)Int64.Parse(users.GetType().InvokeMember("Count",  BindingFlags.GetProperty , null, users , null).ToString());
+				return Int64.Parse(users.GetType().InvokeMember("Count",  BindingFlags.GetProperty , null, users , null).ToString());
 			}
 		}
 
@@ -97,7 +97,7 @@ namespace evrilix.cRM.COM
 		{
 			// The result is parsed as a 64-bit integer; a non-numeric answer throws
 			// FormatException.
-			return (long)Int64.Parse(users.GetType().InvokeMember("SyncWithActiveDirectory",  BindingFlags.InvokeMethod , null, users , null).ToString());
+			return Int64.Parse(users.GetType().InvokeMember("SyncWithActiveDirectory",  BindingFlags.InvokeMethod , null, users , null).ToString());
 		}
 	}
 }

@@ -90,7 +90,7 @@ namespace evrilix.cRM.COM
 		{
 			get 
 			{
-				return (bool) Boolean.Parse(view.GetType().InvokeMember("EditMode",  BindingFlags.GetProperty , null, view , null).ToString());
+				return Boolean.Parse(view.GetType().InvokeMember("EditMode",  BindingFlags.GetProperty , null, view , null).ToString());
 			}
 
 			set 
@@ -105,7 +105,7 @@ namespace evrilix.cRM.COM
 		{
 			get 
 			{
-				return (bool) Boolean.Parse(view.GetType().InvokeMember("FilterActive",  BindingFlags.GetProperty , null, view , null).ToString());
+				return Boolean.Parse(view.GetType().InvokeMember("FilterActive",  BindingFlags.GetProperty , null, view , null).ToString());
 			}
 		}
 
@@ -113,7 +113,7 @@ namespace evrilix.cRM.COM
 		{
 			get 
 			{
-				return (long) Int64.Parse(view.GetType().InvokeMember("FilterRecCount",  BindingFlags.GetProperty , null, view , null).ToString());
+				return Int64.Parse(view.GetType().InvokeMember("FilterRecCount",  BindingFlags.GetProperty , null, view , null).ToString());
 			}
 		}
 
@@ -129,7 +129,7 @@ namespace evrilix.cRM.COM
 		{
 			get 
 			{
-				return (long) Int64.Parse(view.GetType().InvokeMember("RecCount",  BindingFlags.GetProperty , null, view , null).ToString());
+				return Int64.Parse(view.GetType().InvokeMember("RecCount",  BindingFlags.GetProperty , null, view , null).ToString());
 			}
 		}
 
@@ -153,7 +153,7 @@ namespace evrilix.cRM.COM
 			{
 				// The automation member is spelled "Viewmode"; late binding must use that exact
 				// name.
-				return (int)int.Parse(view.GetType().InvokeMember("Viewmode",  BindingFlags.GetProperty , null, view , null).ToString());
+				return int.Parse(view.GetType().InvokeMember("Viewmode",  BindingFlags.GetProperty , null, view , null).ToString());
 			}
 
 			set 
@@ -165,7 +165,7 @@ namespace evrilix.cRM.COM
 
 		public bool Activate()
 		{
-			return (bool) Boolean.Parse(view.GetType().InvokeMember("Activate",  BindingFlags.InvokeMethod , null, view , null).ToString());
+			return Boolean.Parse(view.GetType().InvokeMember("Activate",  BindingFlags.InvokeMethod , null, view , null).ToString());
 		}
 
 		public void Close()
@@ -202,24 +202,24 @@ namespace evrilix.cRM.COM
 		public bool FreezeListView(bool mode)
 		{
 			object[] args = {mode};
-			return (bool) Boolean.Parse(view.GetType().InvokeMember("FreezeListView",  BindingFlags.InvokeMethod , null, view , args).ToString());
+			return Boolean.Parse(view.GetType().InvokeMember("FreezeListView",  BindingFlags.InvokeMethod , null, view , args).ToString());
 		}
 
 		public bool InvokeMenu( long menuID, bool synchron )
 		{
 			// Both arguments are forwarded in this order: menu id, then the synchronous flag.
 			object[] args = {menuID,synchron};
-			return (bool) Boolean.Parse(view.GetType().InvokeMember("InvokeMenu",  BindingFlags.InvokeMethod , null, view , args).ToString());
+			return Boolean.Parse(view.GetType().InvokeMember("InvokeMenu",  BindingFlags.InvokeMethod , null, view , args).ToString());
 		}
 
 		public bool StartEditNew()
 		{
-			return (bool) Boolean.Parse(view.GetType().InvokeMember("StartEditNew",  BindingFlags.InvokeMethod , null, view , null).ToString());
+			return Boolean.Parse(view.GetType().InvokeMember("StartEditNew",  BindingFlags.InvokeMethod , null, view , null).ToString());
 		}
 
 		public bool Update()
 		{
-			return (bool) Boolean.Parse(view.GetType().InvokeMember("Update",  BindingFlags.InvokeMethod , null, view , null).ToString());
+			return Boolean.Parse(view.GetType().InvokeMember("Update",  BindingFlags.InvokeMethod , null, view , null).ToString());
 		}
 	}
 }

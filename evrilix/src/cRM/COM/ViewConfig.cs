@@ -66,7 +66,7 @@ namespace evrilix.cRM.COM
 			{
 				// Like every numeric getter here, this parses the text form of the result, so any
 				// non-numeric value throws FormatException.
-				return (long)Int64.Parse(viewConfig.GetType().InvokeMember("FldCount",  BindingFlags.GetProperty , null, viewConfig , null).ToString());
+				return Int64.Parse(viewConfig.GetType().InvokeMember("FldCount",  BindingFlags.GetProperty , null, viewConfig , null).ToString());
 			}
 		}
 
@@ -104,7 +104,7 @@ namespace evrilix.cRM.COM
 		{
 			get 
 			{
-				return (long)Int64.Parse(viewConfig.GetType().InvokeMember("SortOrderCount",  BindingFlags.GetProperty , null, viewConfig , null).ToString());
+				return Int64.Parse(viewConfig.GetType().InvokeMember("SortOrderCount",  BindingFlags.GetProperty , null, viewConfig , null).ToString());
 			}
 		}
 	
@@ -146,7 +146,7 @@ namespace evrilix.cRM.COM
 		{
 			object[] args = {index};
 			// Index arguments are boxed as long, so the automation side receives a 64-bit integer.
-			return (long) Int64.Parse(viewConfig.GetType().InvokeMember("FldDec",  BindingFlags.InvokeMethod , null, viewConfig , args).ToString());
+			return Int64.Parse(viewConfig.GetType().InvokeMember("FldDec",  BindingFlags.InvokeMethod , null, viewConfig , args).ToString());
 		}
 
 		public bool FldExists( string name )
@@ -154,7 +154,7 @@ namespace evrilix.cRM.COM
 			object[] args = {name} ;
 			// Boolean.Parse accepts only "True" or "False" in any case, so a numeric result such
 			// as 0 or -1 throws FormatException.
-			return (bool) Boolean.Parse(viewConfig.GetType().InvokeMember("FldExists",  BindingFlags.InvokeMethod , null, viewConfig , args).ToString());
+			return Boolean.Parse(viewConfig.GetType().InvokeMember("FldExists",  BindingFlags.InvokeMethod , null, viewConfig , args).ToString());
 		}
 
 
@@ -181,25 +181,25 @@ namespace evrilix.cRM.COM
 		public long FldLen( long index )
 		{
 			object[] args = {index};
-			return (long) Int64.Parse(viewConfig.GetType().InvokeMember("FldLen",  BindingFlags.InvokeMethod , null, viewConfig , args).ToString());
+			return Int64.Parse(viewConfig.GetType().InvokeMember("FldLen",  BindingFlags.InvokeMethod , null, viewConfig , args).ToString());
 		}
 
 		public bool FldReadOnly( long index )
 		{
 			object[] args = {index};
-			return (bool) Boolean.Parse(viewConfig.GetType().InvokeMember("FldReadOnly",  BindingFlags.InvokeMethod , null, viewConfig , args).ToString());
+			return Boolean.Parse(viewConfig.GetType().InvokeMember("FldReadOnly",  BindingFlags.InvokeMethod , null, viewConfig , args).ToString());
 		}
 
 		public long FldType( long index )
 		{
 			object[] args = {index};
-			return (long) Int64.Parse(viewConfig.GetType().InvokeMember("FldType",  BindingFlags.InvokeMethod , null, viewConfig , args).ToString());
+			return Int64.Parse(viewConfig.GetType().InvokeMember("FldType",  BindingFlags.InvokeMethod , null, viewConfig , args).ToString());
 		}
 
 		public long FldTypePhys( long index )
 		{
 			object[] args = {index};
-			return (long) Int64.Parse(viewConfig.GetType().InvokeMember("FldTypePhys",  BindingFlags.InvokeMethod , null, viewConfig , args).ToString());
+			return Int64.Parse(viewConfig.GetType().InvokeMember("FldTypePhys",  BindingFlags.InvokeMethod , null, viewConfig , args).ToString());
 		}
 
 		public string SortOrderName( long index )

@@ -304,7 +304,7 @@ application.GetType().InvokeMember("CurrentProject",
                 string dbname =
                    application.GetType().InvokeMember("DBServerName",
                      System.Reflection.BindingFlags.GetProperty,
-                         null, application, null).ToString().ToString();
+                         null, application, null).ToString();
                 return dbname;
             }
         }
@@ -333,7 +333,7 @@ application.GetType().InvokeMember("CurrentProject",
                 string edition =
                    application.GetType().InvokeMember("Edition",
                      System.Reflection.BindingFlags.GetProperty,
-                         null, application, null).ToString().ToString();
+                         null, application, null).ToString();
                 // Convert.ToInt64 throws FormatException on non-numeric text; for example "3"
                 // becomes 3.
                 return Convert.ToInt64(edition);
