@@ -106,8 +106,7 @@ namespace evrilix.cRM.COM
 		{
 			get 
 			{
-				string _result = this.user.GetType().InvokeMember("Assistant", BindingFlags.GetProperty, null, this.user, null).ToString();
-				return _result;	
+				return this.user.GetType().InvokeMember("Assistant", BindingFlags.GetProperty, null, this.user, null).ToString();
 			} 
 		}
 		/// <summary>
@@ -118,48 +117,42 @@ namespace evrilix.cRM.COM
 		{
 			get 
 			{
-				string _result = this.user.GetType().InvokeMember("Department", BindingFlags.GetProperty, null, this.user, null).ToString();
-				return _result;	
+				return this.user.GetType().InvokeMember("Department", BindingFlags.GetProperty, null, this.user, null).ToString();
 			} 
 		}
 		public string Email
 		{
 			get 
 			{
-				string _result = this.user.GetType().InvokeMember("Email", BindingFlags.GetProperty, null, this.user, null).ToString();
-				return _result;	
+				return this.user.GetType().InvokeMember("Email", BindingFlags.GetProperty, null, this.user, null).ToString();
 			} 
 		}
 		public string Email2
 		{
 			get 
 			{
-				string _result = this.user.GetType().InvokeMember("Email2", BindingFlags.GetProperty, null, this.user, null).ToString();
-				return _result;	
+				return this.user.GetType().InvokeMember("Email2", BindingFlags.GetProperty, null, this.user, null).ToString();
 			} 
 		}
 		public string Fax
 		{
 			get 
 			{
-				string _result = this.user.GetType().InvokeMember("Fax", BindingFlags.GetProperty, null, this.user, null).ToString();
-				return _result;	
+				return this.user.GetType().InvokeMember("Fax", BindingFlags.GetProperty, null, this.user, null).ToString();
 			} 
 		}
 		public string FirstName
 		{
 			get 
 			{
-				string _result = this.user.GetType().InvokeMember("FirstName", BindingFlags.GetProperty, null, this.user, null).ToString();
-				return _result;	
+				return this.user.GetType().InvokeMember("FirstName", BindingFlags.GetProperty, null, this.user, null).ToString();
 			} 
 		}
 		public string GroupNames
 		{
 			get 
 			{
-				string _result = this.user.GetType().InvokeMember("GroupNames", BindingFlags.GetProperty, null, this.user, null).ToString();
-				return _result;	
+				return this.user.GetType().InvokeMember("GroupNames", BindingFlags.GetProperty, null, this.user, null).ToString();
 			} 
 		}
 		public bool IsLoggedIn
@@ -177,64 +170,56 @@ namespace evrilix.cRM.COM
 		{
 			get 
 			{
-				string _result = this.user.GetType().InvokeMember("LastName", BindingFlags.GetProperty, null, this.user, null).ToString();
-				return _result;	
+				return this.user.GetType().InvokeMember("LastName", BindingFlags.GetProperty, null, this.user, null).ToString();
 			} 
 		}
 		public string LoginName
 		{
 			get 
 			{
-				string _result = this.user.GetType().InvokeMember("LoginName", BindingFlags.GetProperty, null, this.user, null).ToString();
-				return _result;	
+				return this.user.GetType().InvokeMember("LoginName", BindingFlags.GetProperty, null, this.user, null).ToString();
 			} 
 		}
 		public string Mobile
 		{
 			get 
 			{
-				string _result = this.user.GetType().InvokeMember("Mobile", BindingFlags.GetProperty, null, this.user, null).ToString();
-				return _result;	
+				return this.user.GetType().InvokeMember("Mobile", BindingFlags.GetProperty, null, this.user, null).ToString();
 			} 
 		}
 		public string Phone
 		{
 			get 
 			{
-				string _result = this.user.GetType().InvokeMember("Phone", BindingFlags.GetProperty, null, this.user, null).ToString();
-				return _result;	
+				return this.user.GetType().InvokeMember("Phone", BindingFlags.GetProperty, null, this.user, null).ToString();
 			} 
 		}
 		public string Phone2
 		{
 			get 
 			{
-				string _result = this.user.GetType().InvokeMember("Phone2", BindingFlags.GetProperty, null, this.user, null).ToString();
-				return _result;	
+				return this.user.GetType().InvokeMember("Phone2", BindingFlags.GetProperty, null, this.user, null).ToString();
 			} 
 		}
 		public string Position
 		{
 			get 
 			{
-				string _result = this.user.GetType().InvokeMember("Position", BindingFlags.GetProperty, null, this.user, null).ToString();
-				return _result;	
+				return this.user.GetType().InvokeMember("Position", BindingFlags.GetProperty, null, this.user, null).ToString();
 			} 
 		}
 		public string Signature
 		{
 			get 
 			{
-				string _result = this.user.GetType().InvokeMember("Signature", BindingFlags.GetProperty, null, this.user, null).ToString();
-				return _result;	
+				return this.user.GetType().InvokeMember("Signature", BindingFlags.GetProperty, null, this.user, null).ToString();
 			} 
 		}
 		public string ShortName
 		{
 			get 
 			{
-				string _result = this.user.GetType().InvokeMember("ShortName", BindingFlags.GetProperty, null, this.user, null).ToString();
-				return _result;	
+				return this.user.GetType().InvokeMember("ShortName", BindingFlags.GetProperty, null, this.user, null).ToString();
 			} 
 		}
 		[Browsable(false), EditorBrowsable(EditorBrowsableState.Never)]
@@ -242,16 +227,14 @@ namespace evrilix.cRM.COM
 		{
 			get 
 			{
-				string _result = this.user.GetType().InvokeMember("TimeZone", BindingFlags.GetProperty, null, this.user, null).ToString();
-				return _result;	
+				return this.user.GetType().InvokeMember("TimeZone", BindingFlags.GetProperty, null, this.user, null).ToString();
 			} 
 		}
 		public string Title
 		{
 			get 
 			{
-				string _result = this.user.GetType().InvokeMember("Title", BindingFlags.GetProperty, null, this.user, null).ToString();
-				return _result;	
+				return this.user.GetType().InvokeMember("Title", BindingFlags.GetProperty, null, this.user, null).ToString();
 			} 
 		}
 		[Browsable(false), EditorBrowsable(EditorBrowsableState.Never)]
@@ -259,8 +242,7 @@ namespace evrilix.cRM.COM
 		{
 			get 
 			{
-				string _result = this.user.GetType().InvokeMember("UserDefined1", BindingFlags.GetProperty, null, this.user, null).ToString();
-				return _result;	
+				return this.user.GetType().InvokeMember("UserDefined1", BindingFlags.GetProperty, null, this.user, null).ToString();
 			} 
 		}
 		[Browsable(false), EditorBrowsable(EditorBrowsableState.Never)]
@@ -268,8 +250,7 @@ namespace evrilix.cRM.COM
 		{
 			get 
 			{
-				string _result = this.user.GetType().InvokeMember("UserDefined2", BindingFlags.GetProperty, null, this.user, null).ToString();
-				return _result;	
+				return this.user.GetType().InvokeMember("UserDefined2", BindingFlags.GetProperty, null, this.user, null).ToString();
 			} 
 		}
 		[Browsable(false), EditorBrowsable(EditorBrowsableState.Never)]
@@ -277,8 +258,7 @@ namespace evrilix.cRM.COM
 		{
 			get 
 			{
-				string _result = this.user.GetType().InvokeMember("UserDefined3", BindingFlags.GetProperty, null, this.user, null).ToString();
-				return _result;	
+				return this.user.GetType().InvokeMember("UserDefined3", BindingFlags.GetProperty, null, this.user, null).ToString();
 			} 
 		}
 		[Browsable(false), EditorBrowsable(EditorBrowsableState.Never)]
@@ -286,8 +266,7 @@ namespace evrilix.cRM.COM
 		{
 			get 
 			{
-				string _result = this.user.GetType().InvokeMember("UserDefined4", BindingFlags.GetProperty, null, this.user, null).ToString();
-				return _result;	
+				return this.user.GetType().InvokeMember("UserDefined4", BindingFlags.GetProperty, null, this.user, null).ToString();
 			} 
 		}
 		[Browsable(false), EditorBrowsable(EditorBrowsableState.Never)]
@@ -295,8 +274,7 @@ namespace evrilix.cRM.COM
 		{
 			get 
 			{
-				string _result = this.user.GetType().InvokeMember("UserDefined5", BindingFlags.GetProperty, null, this.user, null).ToString();
-				return _result;	
+				return this.user.GetType().InvokeMember("UserDefined5", BindingFlags.GetProperty, null, this.user, null).ToString();
 			} 
 		}
 		#endregion Properties 
@@ -782,32 +760,28 @@ namespace evrilix.cRM.COM
 		{
 			get 
 			{
-				string _result = this.callItem.GetType().InvokeMember("FirstInfo", BindingFlags.GetProperty, null, this.callItem, null).ToString();
-				return _result;	
+				return this.callItem.GetType().InvokeMember("FirstInfo", BindingFlags.GetProperty, null, this.callItem, null).ToString();
 			} 
 		}
 		public string Info
 		{
 			get 
 			{
-				string _result = this.callItem.GetType().InvokeMember("Info", BindingFlags.GetProperty, null, this.callItem, null).ToString();
-				return _result;	
+				return this.callItem.GetType().InvokeMember("Info", BindingFlags.GetProperty, null, this.callItem, null).ToString();
 			} 
 		}
 		public string LastInfo
 		{
 			get 
 			{
-				string _result = this.callItem.GetType().InvokeMember("LastInfo", BindingFlags.GetProperty, null, this.callItem, null).ToString();
-				return _result;	
+				return this.callItem.GetType().InvokeMember("LastInfo", BindingFlags.GetProperty, null, this.callItem, null).ToString();
 			} 
 		}
 		public string Number
 		{
 			get 
 			{
-				string _result = this.callItem.GetType().InvokeMember("Number", BindingFlags.GetProperty, null, this.callItem, null).ToString();
-				return _result;	
+				return this.callItem.GetType().InvokeMember("Number", BindingFlags.GetProperty, null, this.callItem, null).ToString();
 			} 
 		}
 		#endregion Properties 
@@ -923,8 +897,7 @@ namespace evrilix.cRM.COM
 		{
 			get 
 			{
-				string _result = this.timemanager.GetType().InvokeMember("CurrentUser", BindingFlags.GetProperty, null, this.timemanager, null).ToString();
-				return _result;	
+				return this.timemanager.GetType().InvokeMember("CurrentUser", BindingFlags.GetProperty, null, this.timemanager, null).ToString();
 			} 
 		}
 		/// <summary>
@@ -934,8 +907,7 @@ namespace evrilix.cRM.COM
 		{
 			get 
 			{
-				string _result = this.timemanager.GetType().InvokeMember("HostID", BindingFlags.GetProperty, null, this.timemanager, null).ToString();
-				return _result;	
+				return this.timemanager.GetType().InvokeMember("HostID", BindingFlags.GetProperty, null, this.timemanager, null).ToString();
 			} 
 		}
 		/// <summary>

@@ -237,11 +237,9 @@ namespace evrilix.cRM.COM
         {
             get
             {
-                string retVal =
-application.GetType().InvokeMember("AppDir",
+                return application.GetType().InvokeMember("AppDir",
                     System.Reflection.BindingFlags.GetProperty,
                        null, application, null).ToString();
-                return retVal;
             }
         }
 
@@ -252,11 +250,9 @@ application.GetType().InvokeMember("AppDir",
         {
             get
             {
-                string retVal =
-                application.GetType().InvokeMember("ServerDir",
+                return application.GetType().InvokeMember("ServerDir",
                     System.Reflection.BindingFlags.GetProperty,
                        null, application, null).ToString();
-                return retVal;
             }
         }
 
@@ -267,11 +263,9 @@ application.GetType().InvokeMember("AppDir",
         {
             get
             {
-                string retVal =
-application.GetType().InvokeMember("AppTitle",
+                return application.GetType().InvokeMember("AppTitle",
                     System.Reflection.BindingFlags.GetProperty,
                        null, application, null).ToString();
-                return retVal;
             }
         }
 
@@ -301,11 +295,9 @@ application.GetType().InvokeMember("CurrentProject",
         {
             get
             {
-                string dbname =
-                   application.GetType().InvokeMember("DBServerName",
+                return application.GetType().InvokeMember("DBServerName",
                      System.Reflection.BindingFlags.GetProperty,
                          null, application, null).ToString();
-                return dbname;
             }
         }
 
@@ -348,11 +340,9 @@ application.GetType().InvokeMember("CurrentProject",
         {
             get
             {
-                Int64 value =
-                  Int64.Parse(application.GetType().InvokeMember("FileVersion",
+                return Int64.Parse(application.GetType().InvokeMember("FileVersion",
                          System.Reflection.BindingFlags.GetProperty,
                              null, application, null).ToString());
-                return value;
             }
         }
 
@@ -505,11 +495,9 @@ application.GetType().InvokeMember("timemanagerType",
         {
             get
             {
-                Int64 value =
-                    Int64.Parse(application.GetType().InvokeMember("Version",
+                return Int64.Parse(application.GetType().InvokeMember("Version",
                          System.Reflection.BindingFlags.GetProperty,
                          null, application, null).ToString());
-                return value;
             }
         }
 
