@@ -97,10 +97,10 @@ Public Class CIPHERLAB
             port.Write(Me.DATADELN, 0, 10)
 
             Thread.Sleep(sleep)
-            Dim parseError As Boolean
+            Dim answerComplete As Boolean
             Do
-                parseError = parser.ParseByte(port.ReadByte())
-            Loop Until parseError
+                answerComplete = parser.ParseByte(port.ReadByte())
+            Loop Until answerComplete
             Select Case parser.Response
                 Case Responses.Unrecognized
                     Throw New System.IO.IOException("Scannerantwort konnte nicht ausgewertet Werden.")
@@ -466,12 +466,12 @@ Public Class CIPHERLAB
                 logger.DebugFormat("{0}:{1}: {2}", Me.GetType(), MethodBase.GetCurrentMethod(), "5 Bytes. auf OVER\r prüfen")
                 '<prüfen, ob Over>
                 '<wenn 5 Bytes gelsen über ParseBytes Response auf Over prüfen!!!!>
-                Dim parseError As Boolean
+                Dim answerComplete As Boolean
                 Dim index As Integer = 0
                 Do
-                    parseError = parser.ParseByte(readBytes(index))
+                    answerComplete = parser.ParseByte(readBytes(index))
                     index += 1
-                Loop Until parseError Or index = readBytes.Count
+                Loop Until answerComplete Or index = readBytes.Count
                 Select Case parser.Response
                     Case Responses.Unrecognized
                         Throw New System.IO.IOException("Scannerantwort konnte nicht ausgewertet Werden.")
@@ -722,7 +722,7 @@ Public Class CIPHERLAB
     ''' </summary>
     Private Function sendAndWait(ByVal buffer() As Byte, offset As Integer, count As Integer) As Boolean
         For i As Integer = 0 To 2
-            Dim parseError As Boolean
+            Dim answerComplete As Boolean
             wait.Reset()
             port.Write(buffer, offset, count)
             ' wait is set only by DataReceivedHandler, which only SendFile attaches; elsewhere
@@ -730,13 +730,13 @@ Public Class CIPHERLAB
             wait.WaitOne(2000, False)
             Do
                 Try
-                    parseError = parser.ParseByte(port.ReadByte())
+                    answerComplete = parser.ParseByte(port.ReadByte())
                 Catch ex As Exception
                     Exit Do
                 End Try
-            Loop Until parseError
+            Loop Until answerComplete
             ' A complete Ack ends the retries; any other result resends the same bytes.
-            If parser.Response = Responses.Ack And parseError Then
+            If parser.Response = Responses.Ack And answerComplete Then
                 Exit For
             End If
         Next

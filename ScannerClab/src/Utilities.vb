@@ -9,14 +9,14 @@ Public Class Utilities
     ''' existing file.
     ''' </summary>
     Public Sub WriteToFile(ByVal data As DataTable, ByVal file As String)
-        Dim userConfig As StreamWriter = New StreamWriter(file)
+        Dim writer As StreamWriter = New StreamWriter(file)
         For i As Integer = 0 To data.Rows.Count - 1
             For j As Integer = 0 To data.Columns.Count - 1
-                userConfig.WriteLine(data.Columns(j).ColumnName + "=" + data.Rows(i)(j).ToString())
+                writer.WriteLine(data.Columns(j).ColumnName + "=" + data.Rows(i)(j).ToString())
             Next
-            userConfig.WriteLine()
+            writer.WriteLine()
         Next
 
-        userConfig.Close()
+        writer.Close()
     End Sub
 End Class

@@ -255,19 +255,19 @@ Public Class SmartSCANNDY
         ' returns one, execution falls off the end, which also yields False.
         If checkReturn(ret) Then
 
-            Dim ind As Integer = 1
+            Dim recordCount As Integer = 1
 
             If checkBusy() Then
-                ' The DLL writes the record count into ind through ByRef, and only a positive
+                ' The DLL writes the record count into recordCount through ByRef, and only a positive
                 ' count means data is available.
-                ret = setSCANNDYCommand(scanndyID, 32, ind, New Byte() {}, New Byte() {})
+                ret = setSCANNDYCommand(scanndyID, 32, recordCount, New Byte() {}, New Byte() {})
             Else
                 Throw New ScannerInterface.ScannerException("Es findet eine Datenübertragung statt")
             End If
 
             If checkReturn(ret) Then
 
-                If ind > 0 Then
+                If recordCount > 0 Then
                     Return True
                 Else
                     Return False
@@ -817,7 +817,7 @@ Public Class SmartSCANNDY
             Dim tmp As String
             Dim barcode As String
             Dim timestamp As DateTime
-            Dim cmdData2() As Byte
+            Dim recordBytes() As Byte
 
             ' ret is set to DR_Ok so the loop condition holds on entry.
             ret = DR_Ok
@@ -844,16 +844,16 @@ Public Class SmartSCANNDY
                         ' at offset 0, then two-digit month, day, hour, minute and second at
                         ' offsets 5, 8, 11, 14 and 17, each after one separator character.
                         tmp = Encoding.Default.GetString(tmpData, 0, 19)
-                        cmdData2 = removeTrailingNull(tmpData)
+                        recordBytes = removeTrailingNull(tmpData)
 
-                        If cmdData2 Is Nothing Then Throw New ScannerInterface.ScannerException("Gelesener Barcode enthält keine Daten")
+                        If recordBytes Is Nothing Then Throw New ScannerInterface.ScannerException("Gelesener Barcode enthält keine Daten")
 
                         ' The barcode starts at byte 20 of the record because WAITFORSCANNDY
                         ' is 20, so changing the connection retry count also moves this
                         ' offset. A record with fewer than 20 bytes before its trailing zeros
                         ' gives a negative count, and GetString throws
                         ' ArgumentOutOfRangeException.
-                        barcode = Encoding.Default.GetString(cmdData2, WAITFORSCANNDY, cmdData2.Length - WAITFORSCANNDY)
+                        barcode = Encoding.Default.GetString(recordBytes, WAITFORSCANNDY, recordBytes.Length - WAITFORSCANNDY)
                         ' The Substring results are strings converted implicitly to Integer.
                         ' Non-numeric text throws InvalidCastException and an impossible field
                         ' value throws ArgumentOutOfRangeException; either ends the read, and

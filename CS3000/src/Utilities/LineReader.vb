@@ -3,7 +3,7 @@ Imports System.IO
 Namespace Utilities
     Public Class LineReader
         Private path As String
-        Private ds As StreamReader
+        Private reader As StreamReader
         Public Sub New(ByVal path As String)
             Me.path = path
         End Sub
@@ -17,26 +17,26 @@ Namespace Utilities
                 Throw New ArgumentException(String.Format("Die Datei {0} wurde nicht gefunden!", path))
             End If
 
-            'Grund dafür, dass ds offen ist: Es wurde zuvor eine Fehlermeldung geworfen!
-            If ds IsNot Nothing Then
-                ds.Close()
+            'Grund dafür, dass reader offen ist: Es wurde zuvor eine Fehlermeldung geworfen!
+            If reader IsNot Nothing Then
+                reader.Close()
             End If
 
             ' The file is opened anew on each call and closed in Finally even when reading throws.
-            ds = New StreamReader(New FileStream(path, FileMode.Open))
+            reader = New StreamReader(New FileStream(path, FileMode.Open))
 
             Try
                 Dim result As New List(Of String)
-                Dim line As String = ds.ReadLine
+                Dim line As String = reader.ReadLine
                 While Not String.IsNullOrEmpty(line)
                     result.Add(line)
-                    line = ds.ReadLine
+                    line = reader.ReadLine
                 End While
 
                 Return result
             Finally
-                If ds IsNot Nothing Then
-                    ds.Close()
+                If reader IsNot Nothing Then
+                    reader.Close()
                 End If
             End Try
         End Function

@@ -3,7 +3,7 @@ Imports System.IO
 Namespace Utilities
     Public Class LineWriter
         Private path As String
-        Private ds As StreamWriter
+        Private writer As StreamWriter
 
         Public Sub New(ByVal path As String)
             Me.path = path
@@ -15,27 +15,27 @@ Namespace Utilities
                 Throw New ArgumentException(String.Format("Die Datei {0} wurde nicht gefunden!", path))
             End If
 
-            If ds IsNot Nothing Then
-                ds.Close()
+            If writer IsNot Nothing Then
+                writer.Close()
             End If
 
-            ds = New StreamWriter(New FileStream(path, FileMode.Create))
+            writer = New StreamWriter(New FileStream(path, FileMode.Create))
             Try
                 ' All lines except the last end with a line break.
                 If list.Count > 1 Then
                     For i As Integer = 0 To list.Count - 2
-                        ds.WriteLine(list(i))
+                        writer.WriteLine(list(i))
                     Next
                 End If
 
                 If list.Count > 0 Then
                     ' The last line is written without a trailing break. An empty list leaves the
                     ' file empty.
-                    ds.Write(list(list.Count - 1))
+                    writer.Write(list(list.Count - 1))
                 End If
             Finally
-                If ds IsNot Nothing Then
-                    ds.Close()
+                If writer IsNot Nothing Then
+                    writer.Close()
                 End If
             End Try
         End Sub
