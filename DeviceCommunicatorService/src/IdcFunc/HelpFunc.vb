@@ -449,15 +449,15 @@ Public Class HelpFunc
                 ' With both separators present, the last one is the decimal mark and the other is
                 ' dropped: "1.234,56" and "1,234.56" both become 1234.56. A single separator is
                 ' always taken as decimal, so "1,234" is 1.234.
-                Dim bIndexKomma As Integer = sValue.LastIndexOf(",")
-                Dim bIndexPunkt As Integer = sValue.LastIndexOf(".")
+                Dim iIndexKomma As Integer = sValue.LastIndexOf(",")
+                Dim iIndexPunkt As Integer = sValue.LastIndexOf(".")
 
-                If Not bIndexKomma = -1 And Not bIndexPunkt = -1 Then
-                    If bIndexKomma > bIndexPunkt Then
+                If Not iIndexKomma = -1 And Not iIndexPunkt = -1 Then
+                    If iIndexKomma > iIndexPunkt Then
                         sValue = sValue.Replace(".", "")
                     End If
 
-                    If bIndexKomma < bIndexPunkt Then
+                    If iIndexKomma < iIndexPunkt Then
                         sValue = sValue.Replace(",", "")
                     End If
                 End If

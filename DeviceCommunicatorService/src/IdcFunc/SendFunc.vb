@@ -549,11 +549,11 @@ Public Class SendFunc
 	End Function
 	'#################################################################################################
 	Private Shared Function SendToExcelRows(ByVal actProfile As Profile_structure, ByVal actDt As DataTable) As Boolean
-		Dim iHr As Integer = 0
+		Dim rowIndex As Integer = 0
 
 		Dim objExcel As New cDS_Excel.cDS_Excel()
-		objExcel.pDateiname = HelpFunc.ReplaceVariable(actDt, actProfile.ExcelFile, iHr)
-		objExcel.pPfad = HelpFunc.ReplaceVariable(actDt, actProfile.ExcelPath, iHr)
+		objExcel.pDateiname = HelpFunc.ReplaceVariable(actDt, actProfile.ExcelFile, rowIndex)
+		objExcel.pPfad = HelpFunc.ReplaceVariable(actDt, actProfile.ExcelPath, rowIndex)
 		objExcel.pExcelStart = False
 		objExcel.pDatensatz = actDt
 		objExcel.pSchreibmodus = actProfile.ExcelMode
