@@ -504,19 +504,19 @@ Public Class AddOn
     Private Function getDataViewFiltered(items As DataTable, Optional Filter As String = "") As DataView
         logger.DebugFormat("{0}:{1}: {2}", Me.GetType(), MethodBase.GetCurrentMethod, "getDataViewFiltered")
 
-        Dim newdv As DataTable
-        newdv = items.Clone
+        Dim filteredTable As DataTable
+        filteredTable = items.Clone
 
 
         For Each line As DataRow In items.Rows
             If Filter = String.Empty Then
-                newdv.ImportRow(line)
+                filteredTable.ImportRow(line)
             Else
-                If isValidManufactor(Filter, Nothing, line) Then newdv.ImportRow(line)
+                If isValidManufactor(Filter, Nothing, line) Then filteredTable.ImportRow(line)
             End If
         Next
 
-        getDataViewFiltered = newdv.DefaultView
+        getDataViewFiltered = filteredTable.DefaultView
     End Function
 
     Private Function isValidManufactor(manufactor As String, items As DataTable, row As DataRow) As Boolean

@@ -53,11 +53,11 @@ Public Class DateTimeChooser
         Get
             Return _timeValue
         End Get
-        Set(Jahr As Date)
-            _timeValue = Jahr
+        Set(value As Date)
+            _timeValue = value
             ' With a German culture, 15 December 2019 in month mode gives "Dezember.2019", and in
             ' day mode "15.12.2019".
-            ValueLabel.Text = Format(Jahr, _timeFormat)
+            ValueLabel.Text = Format(value, _timeFormat)
         End Set
     End Property
 
