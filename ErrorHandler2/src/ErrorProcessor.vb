@@ -232,8 +232,7 @@ Public Class ErrorProcessor
                 .Append(Environment.NewLine)
                 Try
                     'add the enhanced stack trace
-                    Dim ErrStackTrace As String = getEnhancedStackTrace(ex)
-                    .Append(ErrStackTrace)
+                    .Append(getEnhancedStackTrace(ex))
                 Catch LogException As Exception
                     .Append(LogException.Message)
                 End Try
@@ -282,8 +281,7 @@ Public Class ErrorProcessor
                     .Append(Environment.NewLine)
                     Try
                         'add the enhanced stack trace
-                        Dim ErrStackTrace As String = getEnhancedStackTrace(innerEx)
-                        .Append(ErrStackTrace)
+                        .Append(getEnhancedStackTrace(innerEx))
                     Catch LogException As Exception
                         .Append(LogException.Message)
                     End Try

@@ -73,7 +73,7 @@ Public Class UnhandledExceptionManager
         End Try
 
         If showDialog Then
-            Dim errordialog As ErrorMessageDialog = New ErrorMessageDialog(Me, ErrorMessageDialog.ErrorImage.StopSign, ErrorMessageDialog.ErrorButtons.OK, My.Resources.ErrorDetails.UnhandledExceptionMessage, My.Resources.ErrorDetails.UnhandledExceptionMeaning, My.Resources.ErrorDetails.UnhandledExceptionAction, errProcessor.LocalizedException, CStr(WELNOLINLogManager.pProgrammname))
+            Dim errordialog As ErrorMessageDialog = New ErrorMessageDialog(Me, ErrorMessageDialog.ErrorImage.StopSign, ErrorMessageDialog.ErrorButtons.OK, My.Resources.ErrorDetails.UnhandledExceptionMessage, My.Resources.ErrorDetails.UnhandledExceptionMeaning, My.Resources.ErrorDetails.UnhandledExceptionAction, errProcessor.LocalizedException, WELNOLINLogManager.pProgrammname)
             errordialog.ShowDialog()
         End If
 
