@@ -149,10 +149,9 @@ Public Class CIPHERLAB
     Public Overrides Function GetParam(ByVal param As Integer) As String
         Dim errorCode As Integer = 0
         Dim value As String = Nothing
-        Dim key As Integer = param
         ' Only key 1002 is answered, with a fixed value; every other key throws via error code
         ' -2.
-        Select Case key
+        Select Case param
             Case 1002
                 value = "000000000000CLAB"
             Case Else

@@ -669,7 +669,6 @@ Public Class SmartSCANNDY
 
             '  Versuchen ob SCANNDY erreichbar ist
             Dim i As Integer
-            Dim max As Integer = WAITFORSCANNDY
             i = 0
             ' Tries up to WAITFORSCANNDY + 1 = 21 times, pausing 500 ms after each of the
             ' first 20, so an absent device takes about 10 seconds to fail. The pause also
@@ -677,7 +676,7 @@ Public Class SmartSCANNDY
             While True
                 success = isSCANNDYConnected(scanndyID)
                 oldResult = success
-                If i >= max Then Exit While
+                If i >= WAITFORSCANNDY Then Exit While
                 i = i + 1
                 Threading.Thread.Sleep(500)
                 If success = DR_Ok Then Exit While

@@ -132,8 +132,7 @@ Namespace IdcFunc
                                         For _actColumn As Integer = 0 To UBound(sArr, 1)
                                             If Val(HelpFunc.GetFieldProperty(profile.FieldPropertyString, _actColumn, 10)) <> 0 Then
                                                 _actColContent = idc.act_arrScanRows(_actColumn, existingRow)
-                                                Dim _newContent As String = HelpFunc.SumFields(_actColContent, sArr(_actColumn, _actRow))
-                                                idc.act_arrScanRows(_actColumn, existingRow) = _newContent
+                                                idc.act_arrScanRows(_actColumn, existingRow) = HelpFunc.SumFields(_actColContent, sArr(_actColumn, _actRow))
                                             End If
                                         Next
                                         ' Only the first matching existing row takes the sum.
