@@ -111,7 +111,7 @@ Namespace IdcFunc
                             _bGroup = True
                             Dim _groupValueNewRow As String = ""
                             For _actCol = 0 To UBound(sArr, 1) '## FÜR jede Spalte .....
-                                If Val(HelpFunc.GetFieldProperty(profile.FieldPropertyString, _actCol, 9)) <> 0 Then
+                                If Val(HelpFunc.GetFieldProperty(profile.FieldPropertyString, _actCol, FeldProperty.Group)) <> 0 Then
                                     _actColContent = sArr(_actCol, _actRow)
                                     _groupValueNewRow = _groupValueNewRow & _actColContent
                                 End If
@@ -122,7 +122,7 @@ Namespace IdcFunc
                                 For existingRow As Integer = 0 To _countExistingRows
                                     Dim _groupValueActRow As String = ""
                                     For _actColumn As Integer = 0 To UBound(sArr, 1)
-                                        If Val(HelpFunc.GetFieldProperty(profile.FieldPropertyString, _actColumn, 9)) <> 0 Then
+                                        If Val(HelpFunc.GetFieldProperty(profile.FieldPropertyString, _actColumn, FeldProperty.Group)) <> 0 Then
                                             _actColContent = idc.act_arrScanRows(_actColumn, existingRow)
                                             _groupValueActRow = _groupValueActRow & _actColContent
                                         End If
@@ -130,7 +130,7 @@ Namespace IdcFunc
                                     If _groupValueNewRow = _groupValueActRow Then
                                         _bGroup = False
                                         For _actColumn As Integer = 0 To UBound(sArr, 1)
-                                            If Val(HelpFunc.GetFieldProperty(profile.FieldPropertyString, _actColumn, 10)) <> 0 Then
+                                            If Val(HelpFunc.GetFieldProperty(profile.FieldPropertyString, _actColumn, FeldProperty.Summarise)) <> 0 Then
                                                 _actColContent = idc.act_arrScanRows(_actColumn, existingRow)
                                                 idc.act_arrScanRows(_actColumn, existingRow) = HelpFunc.SumFields(_actColContent, sArr(_actColumn, _actRow))
                                             End If
@@ -156,7 +156,7 @@ Namespace IdcFunc
                     If idc.act_dtScans Is Nothing Then
                         idc.act_dtScans = New DataTable("Scans")
                         For _actCol = 0 To profile.FieldCount - 1
-                            idc.act_dtScans.Columns.Add(HelpFunc.GetFieldProperty(profile.FieldPropertyString, _actCol, 1), GetType(String))
+                            idc.act_dtScans.Columns.Add(HelpFunc.GetFieldProperty(profile.FieldPropertyString, _actCol, FeldProperty.Header), GetType(String))
                         Next
                     End If
                     For _actRow = 0 To UBound(idc.act_arrScanRows, 2) '## Für jede Zeile ...
@@ -238,7 +238,7 @@ Namespace IdcFunc
                 ' A file with only a header leaves sArr with zero rows, not Nothing.
                 ReDim Preserve sArr(profile.FieldCount - 1, _actRow)
                 For _actcol = 0 To profile.FieldCount - 1
-                    Dim valueExpression As String = HelpFunc.GetFieldProperty(profile.FieldPropertyString, _actcol, 0)
+                    Dim valueExpression As String = HelpFunc.GetFieldProperty(profile.FieldPropertyString, _actcol, FeldProperty.Variable)
                     Dim newValue As String
                     ' "[import." expressions read from the parsed row. Any other expression is
                     ' taken as a constant before variables are replaced.
@@ -276,8 +276,8 @@ Namespace IdcFunc
 
             Select Case value
                 Case "-1"
-                    Dim _length As Integer = CInt(Val(HelpFunc.GetFieldProperty(profile.FieldPropertyString, actCol, 4)))
-                    Dim _start As Integer = CInt(Val(HelpFunc.GetFieldProperty(profile.FieldPropertyString, actCol, 3)))
+                    Dim _length As Integer = CInt(Val(HelpFunc.GetFieldProperty(profile.FieldPropertyString, actCol, FeldProperty.SubStringLen)))
+                    Dim _start As Integer = CInt(Val(HelpFunc.GetFieldProperty(profile.FieldPropertyString, actCol, FeldProperty.SubStringStartPos)))
                     If _length = 0 Then
                         _length = sValue.Length
                     End If
@@ -330,24 +330,24 @@ Namespace IdcFunc
         ''' </summary>
         Private Shared Sub SetCheckFieldOk(ByVal isOk As Boolean, ByVal actCol As Integer, ByVal actRow As Integer, ByRef arr(,) As String)
             If isOk Then
-                If CBool(HelpFunc.GetFieldProperty(profile.FieldPropertyString, actCol, 22)) Then
-                    Dim compCol = HelpFunc.GetFieldProperty(profile.FieldPropertyString, actCol, 23)
+                If CBool(HelpFunc.GetFieldProperty(profile.FieldPropertyString, actCol, FeldProperty.CheckOkCol)) Then
+                    Dim compCol = HelpFunc.GetFieldProperty(profile.FieldPropertyString, actCol, FeldProperty.CheckOkColName)
                     compCol = BRIVIREL.IWR_WIN.Text.WertAusString(compCol, "[col.", "]")
                     For i = 0 To arr.GetUpperBound(0)
-                        Dim compName = HelpFunc.GetFieldProperty(profile.FieldPropertyString, i, 1)
+                        Dim compName = HelpFunc.GetFieldProperty(profile.FieldPropertyString, i, FeldProperty.Header)
                         If compCol = compName Then
-                            arr(i, actRow) = HelpFunc.GetFieldProperty(profile.FieldPropertyString, actCol, 24)
+                            arr(i, actRow) = HelpFunc.GetFieldProperty(profile.FieldPropertyString, actCol, FeldProperty.CheckOkColValue)
                         End If
                     Next
                 End If
             Else
-                If CBool(HelpFunc.GetFieldProperty(profile.FieldPropertyString, actCol, 27)) Then
-                    Dim compCol = HelpFunc.GetFieldProperty(profile.FieldPropertyString, actCol, 28)
+                If CBool(HelpFunc.GetFieldProperty(profile.FieldPropertyString, actCol, FeldProperty.CheckNotOkCol)) Then
+                    Dim compCol = HelpFunc.GetFieldProperty(profile.FieldPropertyString, actCol, FeldProperty.CheckNotOkColName)
                     compCol = BRIVIREL.IWR_WIN.Text.WertAusString(compCol, "[col.", "]")
                     For i = 0 To arr.GetUpperBound(0)
-                        Dim compName = HelpFunc.GetFieldProperty(profile.FieldPropertyString, i, 1)
+                        Dim compName = HelpFunc.GetFieldProperty(profile.FieldPropertyString, i, FeldProperty.Header)
                         If compCol = compName Then
-                            arr(i, actRow) = HelpFunc.GetFieldProperty(profile.FieldPropertyString, actCol, 29)
+                            arr(i, actRow) = HelpFunc.GetFieldProperty(profile.FieldPropertyString, actCol, FeldProperty.CheckNotOkColValue)
                         End If
                     Next
                 End If

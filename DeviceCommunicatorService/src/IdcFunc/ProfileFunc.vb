@@ -66,18 +66,18 @@ Public Class ProfileFunc
                 sProfileContainer.FieldPropertyString(i) = FieldPropertyString
                 ' The string field is converted to Boolean, so "0" is False and any other number
                 ' is True. Check_Kompatible turns an empty value into "0" first.
-                If itemArray(9) Then sProfileContainer.bGroup = True
-                If itemArray(18) Then sProfileContainer.bCheck = True
+                If itemArray(FeldProperty.Group) Then sProfileContainer.bGroup = True
+                If itemArray(FeldProperty.Check) Then sProfileContainer.bCheck = True
 
                 ' Conditions are loaded only for the main profile, so the recursion goes one level
                 ' deep. Each field writes into the same five slots, so a later field that names a
                 ' condition replaces an earlier field's condition in that slot.
                 If blnHauptprofil Then
-                    If load_ProfileCondition(itemArray(11), profile_Condition1) Then sProfileContainer.bConditions = True
-                    If load_ProfileCondition(itemArray(12), profile_Condition2) Then sProfileContainer.bConditions = True
-                    If load_ProfileCondition(itemArray(13), profile_Condition3) Then sProfileContainer.bConditions = True
-                    If load_ProfileCondition(itemArray(14), profile_Condition4) Then sProfileContainer.bConditions = True
-                    If load_ProfileCondition(itemArray(15), profile_Condition5) Then sProfileContainer.bConditions = True
+                    If load_ProfileCondition(itemArray(FeldProperty.Condition1), profile_Condition1) Then sProfileContainer.bConditions = True
+                    If load_ProfileCondition(itemArray(FeldProperty.Condition2), profile_Condition2) Then sProfileContainer.bConditions = True
+                    If load_ProfileCondition(itemArray(FeldProperty.Condition3), profile_Condition3) Then sProfileContainer.bConditions = True
+                    If load_ProfileCondition(itemArray(FeldProperty.Condition4), profile_Condition4) Then sProfileContainer.bConditions = True
+                    If load_ProfileCondition(itemArray(FeldProperty.Condition5), profile_Condition5) Then sProfileContainer.bConditions = True
                 End If
                 ' FieldCount is the last non-empty index plus one, not the number of non-empty
                 ' entries. For example, keys at positions 0 and 2 with an empty entry at 1 give
@@ -247,15 +247,15 @@ Public Class ProfileFunc
         End If
         itemArray = FieldPropertyString.Split("|")
         ' Komptabilitäten für Versionen....
-        If itemArray(09) = String.Empty Then itemArray(09) = "0"
-        If itemArray(10) = String.Empty Then itemArray(10) = "0"
-        If itemArray(16) = String.Empty Then itemArray(16) = "1"
-        If itemArray(17) = String.Empty Then itemArray(17) = "1"
-        If itemArray(18) = String.Empty Then itemArray(18) = "0"
-        If itemArray(22) = String.Empty Then itemArray(22) = "0"
-        If itemArray(20) = String.Empty Then itemArray(20) = "0"
-        If itemArray(27) = String.Empty Then itemArray(27) = "0"
-        If itemArray(25) = String.Empty Then itemArray(25) = "0"
+        If itemArray(FeldProperty.Group) = String.Empty Then itemArray(FeldProperty.Group) = "0"
+        If itemArray(FeldProperty.Summarise) = String.Empty Then itemArray(FeldProperty.Summarise) = "0"
+        If itemArray(FeldProperty.Enabled) = String.Empty Then itemArray(FeldProperty.Enabled) = "1"
+        If itemArray(FeldProperty.Visible) = String.Empty Then itemArray(FeldProperty.Visible) = "1"
+        If itemArray(FeldProperty.Check) = String.Empty Then itemArray(FeldProperty.Check) = "0"
+        If itemArray(FeldProperty.CheckOkCol) = String.Empty Then itemArray(FeldProperty.CheckOkCol) = "0"
+        If itemArray(FeldProperty.CheckOkMsg) = String.Empty Then itemArray(FeldProperty.CheckOkMsg) = "0"
+        If itemArray(FeldProperty.CheckNotOkCol) = String.Empty Then itemArray(FeldProperty.CheckNotOkCol) = "0"
+        If itemArray(FeldProperty.CheckNotOkMsg) = String.Empty Then itemArray(FeldProperty.CheckNotOkMsg) = "0"
         For rg As Integer = 0 To itemArray.Length - 1
             myreturn &= "|" & itemArray(rg)
         Next
