@@ -298,7 +298,7 @@ Public Class CS4070 : Inherits TerminalAdapter
         Dim getStr As String
 
         ' The fixed ID is returned without Init or OpenConn.
-        If param = 1002 Then  ' getID
+        If param = SerialParameters.LOCAL_ID Then  ' getID
             Return ID
         ElseIf param = 1100 Or param = 1101 Or param = 1102 Or param = 1103 Then
             If param = 1100 Then

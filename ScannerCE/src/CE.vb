@@ -148,7 +148,7 @@ Public Class CE
             Case ScannerInterface.SerialParameters.LOCAL_ID
                 strBuf = "000000000000CETE"
             Case Else
-                intErr = -2
+                intErr = BAD_PARAM
         End Select
 
         If intErr = 0 Then
@@ -564,7 +564,7 @@ EndWhile:
         Dim intErr As Integer = 0
         Select Case param
             Case Else
-                intErr = -4
+                intErr = INVALID_COMMAND_NUMBER
         End Select
 
         If intErr = 0 Then

@@ -152,7 +152,7 @@ Public Class CIPHERLAB
         ' Only key 1002 is answered, with a fixed value; every other key throws via error code
         ' -2.
         Select Case param
-            Case 1002
+            Case SerialParameters.LOCAL_ID
                 value = "000000000000CLAB"
             Case Else
                 errorCode = -2
