@@ -234,13 +234,13 @@ Public Class AddOn
 
 
                         ''kompletten Datenbestand übergeben
-                        Dim export As LlExportTarget = 0
+                        Dim export As LlExportTarget = LlExportTarget.Pdf
                         Dim oConfig As ExportConfiguration = New ExportConfiguration(export, filename, report)
                         oConfig.ShowResult = False
                         .AutoShowSelectFile = False
                         .AutoShowPrintOptions = False
-                        .AutoDestination = CType(4096, LlPrintMode)
-                        .AutoBoxType = -1
+                        .AutoDestination = LlPrintMode.MultipleJobs
+                        .AutoBoxType = LlBoxType.None
                         .Variables.Add("Referenz", ReplaceVariable("[counter]", mainDt, Nothing, iniFile, section))
                         .Variables.Add("Versandadresse", ReplaceVariable("[versandadresse]", mainDt, Nothing, iniFile, section))
                         .Variables.Add("Kundennr", ReplaceVariable("[kdnr]", mainDt, Nothing, iniFile, section))
@@ -287,13 +287,13 @@ Public Class AddOn
                     .SetDataBinding(getDataViewFiltered(items), "Scans")
 
                     ''kompletten Datenbestand übergeben
-                    Dim export As LlExportTarget = 0
+                    Dim export As LlExportTarget = LlExportTarget.Pdf
                     Dim oConfig As ExportConfiguration = New ExportConfiguration(export, filename, report)
                     oConfig.ShowResult = False
                     .AutoShowSelectFile = False
                     .AutoShowPrintOptions = False
-                    .AutoDestination = CType(4096, LlPrintMode)
-                    .AutoBoxType = -1
+                    .AutoDestination = LlPrintMode.MultipleJobs
+                    .AutoBoxType = LlBoxType.None
                     .Variables.Add("Referenzzähler", ReplaceVariable("[counter]", mainDt, Nothing, iniFile, section))
                     .Variables.Add("Versandadresse Schein", ReplaceVariable("[versandadresse]", mainDt, Nothing, iniFile, "schein"))
                     .Variables.Add("Kundennr Schein", ReplaceVariable("[kdnr]", mainDt, Nothing, iniFile, "schein"))

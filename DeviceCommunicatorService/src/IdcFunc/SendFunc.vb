@@ -170,7 +170,7 @@ Public Class SendFunc
 					For Each txt As String In actProfile.PrintLayout.Split(",")
 						'Projekt laden										
 						sLayout = Proj.PathApp & "\reports\" & txt.Trim
-						If actProfile.PrintType = 1 Then sLayout = sLayout & ".lbl" Else sLayout = sLayout & ".lst"
+						If actProfile.PrintType = LlProject.Label Then sLayout = sLayout & ".lbl" Else sLayout = sLayout & ".lst"
 
 						If Proj.Debug = True Then Helper.WriteToEventLog("SendtoPrinter/Layout=" & sLayout, Proj.App, EventLogEntryType.Information, Proj.DbUser)
 
