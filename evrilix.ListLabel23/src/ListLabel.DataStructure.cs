@@ -174,13 +174,13 @@ namespace evrilix.ListLabel23
         ITable table = null;
 
          string tableName = null;
-         string filter = null;
+         string translatedExpression = null;
          bool distinct = false;
-         string filterF2 = null;
+         string translatedFilter = null;
          object[] filterValues = null;
 
          // Only a first parameter containing "." is parsed as a table-qualified expression.
-         // Otherwise tableName and filter stay null.
+         // Otherwise tableName and translatedExpression stay null.
          if (args.Parameter1.ToString().Contains("."))
          {
             var parsedExpression = Core.GetParsedNativeAggregateExpression((string)args.Parameter1);
@@ -200,13 +200,13 @@ namespace evrilix.ListLabel23
                if (table is IAdvancedFiltering)
                {
                   object[] filterValuesArray;
-                  filter = parsedExpression.GetTranslatedFilter(out filterValuesArray, tableName);
+                  translatedExpression = parsedExpression.GetTranslatedFilter(out filterValuesArray, tableName);
 
                   // The second parameter's filter and the distinct flag are read only when the
                   // first filter could be translated. Otherwise they keep null and false.
-                  if(filter != null)
+                  if(translatedExpression != null)
                   {
-                     filterF2 = Core.GetParsedNativeAggregateExpression((string)args.Parameter2).GetTranslatedFilter(out filterValues, tableName);
+                     translatedFilter = Core.GetParsedNativeAggregateExpression((string)args.Parameter2).GetTranslatedFilter(out filterValues, tableName);
 
                      if(args.Parameter3 != null)
                      {
@@ -224,10 +224,10 @@ namespace evrilix.ListLabel23
             return new CheckNativeAggregateFunctionSyntaxArguments(
                   GetNativeAggregateFunctionByName(args.FunctionName)
                   , tableName
-                  , filter
+                  , translatedExpression
                   , Core.LlExprGetUsedVars(args.Parameter1.ToString(), true)
                   , distinct
-                  , filterF2
+                  , translatedFilter
                   , filterValues
                   , (string)args.Parameter1
                   , (string)args.Parameter2);
@@ -247,10 +247,10 @@ namespace evrilix.ListLabel23
 
             return new ExecuteNativeAggregateFunctionArguments(GetNativeAggregateFunctionByName(args.FunctionName)
                                                                , tableName
-                                                               , filter
+                                                               , translatedExpression
                                                                , Core.LlExprGetUsedVars(args.Parameter1.ToString(), true)
                                                                , distinct
-                                                               , filterF2
+                                                               , translatedFilter
                                                                , filterValues
                                                                , (string)args.Parameter1
                                                                , (string)args.Parameter2

@@ -395,13 +395,13 @@ namespace evrilix.ListLabel23
         {
             // Dates are counted in days from 30 December 1899, with the time of day as a fraction.
             // For example, 1 January 2000 at 12:00 gives 36526 + 43200/86400 = 36526.5.
-            DateTime d0001 = new DateTime(1899, 12, 30, 0, 0, 0);
-            DateTime d0000 = new DateTime(myDate.Year, myDate.Month, myDate.Day, 0, 0, 0);
-            TimeSpan TS1 = d0000 - d0001;
+            DateTime baseDate = new DateTime(1899, 12, 30, 0, 0, 0);
+            DateTime dateOnly = new DateTime(myDate.Year, myDate.Month, myDate.Day, 0, 0, 0);
+            TimeSpan wholeDays = dateOnly - baseDate;
             // The time of day is measured from midnight of the same date, so the fraction always
             // stays in [0, 1).
-            TimeSpan TS2 = myDate - d0000;
-            return (TS1.TotalDays + TS2.TotalSeconds / (24.0 * 60.0 * 60.0));
+            TimeSpan timeOfDay = myDate - dateOnly;
+            return (wholeDays.TotalDays + timeOfDay.TotalSeconds / (24.0 * 60.0 * 60.0));
         }
 
         /// <summary>

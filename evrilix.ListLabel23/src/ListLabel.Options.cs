@@ -40,7 +40,7 @@ namespace evrilix.ListLabel23
 		/// <param name="tempPath">Use this argument to change the location of temporary preview files</param>
 		protected virtual void SimplePrint(object userData, LlProject projectType, string projectFile, bool showFileSelect, LlPrintMode printMode, LlBoxType boxType, IntPtr windowHandle, string dialogTitle, bool showPrintOptions, string tempPath)
 		{
-			bool aborted = false;
+			bool pageFull = false;
 			bool oldIncPrev = IncrementalPreview;
 			bool resetProjectState = false;
 			int progress = 0;
@@ -269,14 +269,14 @@ namespace evrilix.ListLabel23
 				// For lists the loop continues while records remain, or once more after the last
 				// record when access is set because the page filled and the pending record still
 				// has to be printed on the new page.
-				while ((access && lastRecord && !aborted) || (!lastRecord && !aborted))
+				while ((access && lastRecord && !pageFull) || (!lastRecord && !pageFull))
 				{
 					defineArgs = new DefineElementsEventArgs(userData, false, progress, lastRecord, false);
 					OnDefineVariables(defineArgs);
 					progress = defineArgs.ProgressPercent; // fetch progress value from event
 					lastRecord = defineArgs.IsLastRecord; // fetch "LastRecord" value from event
 
-					aborted = false;
+					pageFull = false;
 
 					try
 					{
@@ -326,7 +326,7 @@ namespace evrilix.ListLabel23
 
 						Core.LlPrintSetBoxText(boxTextPattern, progress);
 
-						aborted = Core.LlPrintFields() == -998;
+						pageFull = Core.LlPrintFields() == -998;
 
 						if (!access)
 						{
@@ -341,11 +341,11 @@ namespace evrilix.ListLabel23
 						// LlPrintFields returning -998 means the page overflowed. Setting access
 						// makes the next pass skip asking for new field data, so the same record
 						// is printed again after LlPrint starts a new page.
-						if (aborted)
+						if (pageFull)
 						{
 							// Page is full: start a new page and print the same record again
 							access = true;
-							aborted = false;
+							pageFull = false;
 							break;
 						}
 						access = false;
@@ -369,7 +369,7 @@ namespace evrilix.ListLabel23
 							resetProjectState = false;
 						}
 					}
-					while ((access && lastRecord && !aborted) || (!lastRecord && !aborted));
+					while ((access && lastRecord && !pageFull) || (!lastRecord && !pageFull));
 				}
 
 

@@ -618,7 +618,7 @@ namespace evrilix.ListLabel23
                 if (rowsEnumerator.MoveNext())
                 {
                     int progressPercentStep = Convert.ToInt32(100 / tableCount);
-                    int lrProgress = 0;
+                    int processedRowCount = 0;
                     int lastProgress = -1;
                     int rowCount = 0;
 
@@ -659,7 +659,7 @@ namespace evrilix.ListLabel23
                             }
                             else
                             {
-                                progress = progressPercentStep * (currentTableNo - 1) + Convert.ToInt32(((double)lrProgress / (double)rowCount * progressPercentStep));
+                                progress = progressPercentStep * (currentTableNo - 1) + Convert.ToInt32(((double)processedRowCount / (double)rowCount * progressPercentStep));
                             }
 
                             if (NotifyProgress != null)
@@ -808,7 +808,7 @@ namespace evrilix.ListLabel23
                         }
 
                         // continue with the next row
-                        ++lrProgress;
+                        ++processedRowCount;
                         row.Dispose();
                         row = null;
                     } while (rowsEnumerator.MoveNext());

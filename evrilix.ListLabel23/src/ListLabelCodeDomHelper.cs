@@ -71,10 +71,10 @@ namespace evrilix.ListLabel23
 
             if(obj is DomItem && obj is ObjectBase)
             {
-                ObjectBase objm = (ObjectBase)obj;
-                if( objm != null )
+                ObjectBase objectBase = (ObjectBase)obj;
+                if( objectBase != null )
                 {
-                    objectID = objm.UUID;
+                    objectID = objectBase.UUID;
                 }
             }
 
@@ -148,20 +148,20 @@ namespace evrilix.ListLabel23
             {
 
               
-                CodeExpression left2 = null;
-                CodeExpression left3 = null;
+                CodeExpression flagExpression = null;
+                CodeExpression combinedFlags = null;
 
                 string[] flags = value.ToString().Split(',');
                 for (int i = 0; i < flags.Length; i++)
                 {
                   
-                    left2 = new CodeFieldReferenceExpression(new CodeTypeReferenceExpression(value.GetType().FullName), flags[i].Trim());
-                    if (left3 == null)
-                        left3 = left2;
+                    flagExpression = new CodeFieldReferenceExpression(new CodeTypeReferenceExpression(value.GetType().FullName), flags[i].Trim());
+                    if (combinedFlags == null)
+                        combinedFlags = flagExpression;
                     else
-                        left3 = new CodeBinaryOperatorExpression(left3, CodeBinaryOperatorType.BitwiseOr, left2);
+                        combinedFlags = new CodeBinaryOperatorExpression(combinedFlags, CodeBinaryOperatorType.BitwiseOr, flagExpression);
                 }
-                statement = new CodeAssignStatement(left, left3);
+                statement = new CodeAssignStatement(left, combinedFlags);
     
             }
             else if(p.PropertyType.FullName == "System.Drawing.Color")
@@ -199,7 +199,7 @@ namespace evrilix.ListLabel23
             return true;
         }
 
-        internal static CodeVariableDeclarationStatement DeclareVariables(string DataType, string Name, string proName, CodeExpressionCollection collection)
+        internal static CodeVariableDeclarationStatement DeclareVariables(string DataType, string Name, string propertyName, CodeExpressionCollection collection)
         {
             CodeTypeReference codeTypeReference = new CodeTypeReference(DataType);
             CodeVariableDeclarationStatement variableTable = new CodeVariableDeclarationStatement(codeTypeReference, Name);
@@ -207,7 +207,7 @@ namespace evrilix.ListLabel23
             // The property reference has no target object, so the generated argument is the bare
             // property name.
             CodePropertyReferenceExpression codePropRef = new CodePropertyReferenceExpression();
-            codePropRef.PropertyName = proName;
+            codePropRef.PropertyName = propertyName;
 
             CodeObjectCreateExpression createExpression = new CodeObjectCreateExpression(codeTypeReference, new CodeExpression[] { codePropRef });
 

@@ -130,10 +130,10 @@ namespace evrilix.ListLabel23
 					    // original qualifier.
 					    if (uniqueRelationName.Contains("\t"))
 					    {
-					        string childUint = tableRelation.ChildTableName + "." + tableRelation.ChildColumnName;
+					        string childUnit = tableRelation.ChildTableName + "." + tableRelation.ChildColumnName;
 					        string parentUnit = tableRelation.ParentTableName + "." + tableRelation.ParentColumnName;
 
-					        _originalRelationQualifiersDictionary[childUint.Replace('\t', '_')] = childUint;
+					        _originalRelationQualifiersDictionary[childUnit.Replace('\t', '_')] = childUnit;
 					        _originalRelationQualifiersDictionary[parentUnit.Replace('\t', '_')] = parentUnit;
 					        uniqueRelationName = uniqueRelationName.Replace('\t', '_');
 					    }
@@ -148,10 +148,10 @@ namespace evrilix.ListLabel23
 					    string unit = prefix + tableRelation.ChildTableName + "." + tableRelation.ChildColumnName + "@" + tableRelation.ParentTableName + "." + tableRelation.ParentColumnName;
 					    if (unit.Contains("\t"))
 					    {
-					        string childUint = tableRelation.ChildTableName + "." + tableRelation.ChildColumnName;
+					        string childUnit = tableRelation.ChildTableName + "." + tableRelation.ChildColumnName;
 					        string parentUnit = tableRelation.ParentTableName + "." + tableRelation.ParentColumnName;
 
-					        _originalRelationQualifiersDictionary[childUint.Replace('\t', '_')] = childUint;
+					        _originalRelationQualifiersDictionary[childUnit.Replace('\t', '_')] = childUnit;
 					        _originalRelationQualifiersDictionary[parentUnit.Replace('\t', '_')] = parentUnit;
 					        unit = unit.Replace('\t', '_');
 					    }
@@ -657,10 +657,10 @@ namespace evrilix.ListLabel23
 							document.PreviewFile = new PreviewFile(previewFileName, true);
 						}
 
-                        ListLabelPreviewControl preview8Control = this.PreviewControl as ListLabelPreviewControl;
-                        if(preview8Control != null)
+                        ListLabelPreviewControl listLabelPreviewControl = this.PreviewControl as ListLabelPreviewControl;
+                        if(listLabelPreviewControl != null)
                         {
-                            preview8Control.FileName = previewFileName;
+                            listLabelPreviewControl.FileName = previewFileName;
                         }
 					}
 				}

@@ -185,13 +185,13 @@ namespace evrilix.ListLabel23.DataProviders
 				string[] colArray = targetParent ? relation.ParentColumnName.Split('\t') : relation.ChildColumnName.Split('\t');
 				TryReplaceUserDefinedAliases(colArray, targetParent ? relation.ParentTableName : relation.ChildTableName);
 
-				int rAoCount = 0;
+				int keyColumnIndex = 0;
 				foreach (string col in colArray)
 				{
-					if (rAoCount > 0)
+					if (keyColumnIndex > 0)
 						relationAppendixAndOpt += " AND ";
 
-					string paramname = string.Format(paramPrefix, string.Format("LLKeyVal{0}", rAoCount));
+					string paramname = string.Format(paramPrefix, string.Format("LLKeyVal{0}", keyColumnIndex));
 
 					ISchemaProvider schema = relation as ISchemaProvider;
 					if (_sqlTokens.SuccessfullyParsed && _commandSet.MinimalSelect)
@@ -211,7 +211,7 @@ namespace evrilix.ListLabel23.DataProviders
 					}
 					relationAppendixAndOpt += string.Format("={0}", paramname);
 
-					rAoCount++;
+					keyColumnIndex++;
 				}
 
 				string sql;

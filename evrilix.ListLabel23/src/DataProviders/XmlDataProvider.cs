@@ -90,16 +90,16 @@ namespace evrilix.ListLabel23.DataProviders
                 if (((IDataProvider)_provider).GetTable(_provider.GetLLSafeEntry(nav.Name)) == null)
                 {
                   string newPath = String.IsNullOrEmpty(path) ? _provider.GetLLSafeEntry(nav.Name) : path + "." + _provider.GetLLSafeEntry(nav.Name);
-                  LlFieldType fType2 = LlFieldType.Unknown;
-                  bool atts2 = XmlDataProvider.HasAttributes(nav, ref fType2, false);
+                  LlFieldType childFieldType = LlFieldType.Unknown;
+                  bool childHasAttributes = XmlDataProvider.HasAttributes(nav, ref childFieldType, false);
 
-                  if (nav.HasChildren | atts2)
+                  if (nav.HasChildren | childHasAttributes)
                   {
                     PassFlattenedNode(nav, tableName, newPath);
                   }
                   else if (_provider.FlattenStructure && !_provider.ParseFirstElementOnly && _provider.RegisterEmptyNodesAsColumnsWhenFlattening)
                   {
-                    _columns.Add(new XmlTableColumn(_provider, tableName, newPath, nav, fType2));
+                    _columns.Add(new XmlTableColumn(_provider, tableName, newPath, nav, childFieldType));
                   }
                 }
               }

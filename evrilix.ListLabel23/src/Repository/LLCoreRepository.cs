@@ -95,8 +95,8 @@ namespace evrilix.ListLabel23.Repository
                     {
                         if (infoType == RepositoryItemInfo.ThreadedAccess)
                         {
-                            var cat = System.Attribute.GetCustomAttribute(_wrappedRepository.GetType(), typeof(SingleThreadedAttribute));
-                            info = cat == null;
+                            var singleThreadedAttribute = System.Attribute.GetCustomAttribute(_wrappedRepository.GetType(), typeof(SingleThreadedAttribute));
+                            info = singleThreadedAttribute == null;
                             return 0;
                         }
                         else
