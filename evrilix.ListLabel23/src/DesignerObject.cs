@@ -98,7 +98,7 @@ namespace evrilix.ListLabel23
         [Browsable(false)]
         public LlUnits UnitSystem
         {
-            get { return (LlUnits)(int)LlCore.LlGetOption(JobHandle, 4); }
+            get { return (LlUnits)LlCore.LlGetOption(JobHandle, (int)LlOption.Units); }
         }
 
         #endregion
@@ -602,7 +602,7 @@ namespace evrilix.ListLabel23
                     RECT available = (RECT)Marshal.PtrToStructure(prcSpaceAvailable, typeof(RECT));
 
                     using (GetFieldHeightInformationEventArgs e = new GetFieldHeightInformationEventArgs(hDC, (Rectangle)available,
-                        pnMinHeight, pnIdealHeight, (int)LlCore.LlGetOption(JobHandle, 16) >= 2))
+                        pnMinHeight, pnIdealHeight, LlCore.LlGetOption(JobHandle, 16) >= 2))
                     {
 
                         OnGetFieldHeightInformation(e);

@@ -58,7 +58,7 @@ namespace evrilix.ListLabel23
         [LlCategory("Designer"), Description("If set to True, a preview will be displayed as soon as the first page is printed."), DefaultValue(true)]
         public bool IncrementalPreview
         {
-            get { return ((Int32)Core.LlGetOption(LlOption.IncrementalPreview)) == 1; }
+            get { return Core.LlGetOption(LlOption.IncrementalPreview) == 1; }
             set
             {
                 Core.LlSetOption(LlOption.IncrementalPreview, Convert.ToInt32(value));
@@ -142,7 +142,7 @@ namespace evrilix.ListLabel23
         LlCategory("Designer"), Description("Determines the used expression mode."), EditorBrowsable(EditorBrowsableState.Never), Browsable(false)]
         public LlNewExpressions NewExpressions
         {
-            get { return (LlNewExpressions)(Int32)this.Core.LlGetOption(LlOption.NewExpressions); }
+            get { return (LlNewExpressions)this.Core.LlGetOption(LlOption.NewExpressions); }
             set { this.Core.LlSetOption(LlOption.NewExpressions, (Int32)value); }
         }
 
@@ -155,7 +155,7 @@ namespace evrilix.ListLabel23
         {
             // Boolean options are stored as integers; only the value 1 reads back as true, so any
             // other stored value reads as false.
-            get { return (Int32)Core.LlGetOption(LlOption.InterCharSpacing) == 1; }
+            get { return Core.LlGetOption(LlOption.InterCharSpacing) == 1; }
             set { Core.LlSetOption(LlOption.InterCharSpacing, Convert.ToInt32(value)); }
         }
 
@@ -166,7 +166,7 @@ namespace evrilix.ListLabel23
         LlCategory("Representation Codes"), Description("Character code of the character that represents a 'line break lock' in the Designer. This value might have to be set when using foreign languages or character sets."), EditorBrowsable(EditorBrowsableState.Never), Browsable(false)]
         public Int32 LockNextChar
         {
-            get { return (Int32)Core.LlGetOption(LlOption.LockNextCharRepresentationCode); }
+            get { return Core.LlGetOption(LlOption.LockNextCharRepresentationCode); }
             set { Core.LlSetOption(LlOption.LockNextCharRepresentationCode, value); }
         }
 
@@ -178,7 +178,7 @@ namespace evrilix.ListLabel23
         [LlCategory("Print"), Description("The Windows RTF control is used. As there are different versions of this control, List & Label has to know which version to use. With this property you provide the maximum version number for List & Label to use.\nHEX0100: Version 1.0\nHEX0200: Version 2.0\n"), EditorBrowsable(EditorBrowsableState.Advanced)]
         public Int32 MaxRTFVersion
         {
-            get { return (Int32)Core.LlGetOption(LlOption.MaxRtfVersion); }
+            get { return Core.LlGetOption(LlOption.MaxRtfVersion); }
             set
             {
                 // The value is only accepted on the thread that created the component; calls from
@@ -199,7 +199,7 @@ namespace evrilix.ListLabel23
         LlCategory("Print"), Description("Sets the smallest length unit.")]
         public LlUnits Unit
         {
-            get { return (LlUnits)(Int32)Core.LlGetOption(LlOption.Units); }
+            get { return (LlUnits)Core.LlGetOption(LlOption.Units); }
             set { Core.LlSetOption(LlOption.Units, (Int32)value); }
         }
 
@@ -210,7 +210,7 @@ namespace evrilix.ListLabel23
         LlCategory("Print"), Description("Suppress spooler supervision for print out."), EditorBrowsable(EditorBrowsableState.Never), Browsable(false)]
         public Boolean NoPrintJobSupervision
         {
-            get { return (Int32)Core.LlGetOption(LlOption.NoPrintJobSupervision) == 1; }
+            get { return Core.LlGetOption(LlOption.NoPrintJobSupervision) == 1; }
             set { Core.LlSetOption(LlOption.NoPrintJobSupervision, Convert.ToInt32(value)); }
         }
 
@@ -221,7 +221,7 @@ namespace evrilix.ListLabel23
         LlCategory("Print"), Description("If a LlProject.List typed project is loaded, a check for a table is usually performed. If this option is set to TRUE, the check is ommited."), EditorBrowsable(EditorBrowsableState.Never), Browsable(false)]
         public Boolean NoNoTableCheck
         {
-            get { return (Int32)Core.LlGetOption(LlOption.NoNoTableCheck) == 1; }
+            get { return Core.LlGetOption(LlOption.NoNoTableCheck) == 1; }
             set { Core.LlSetOption(LlOption.NoNoTableCheck, Convert.ToInt32(value)); }
         }
 
@@ -232,7 +232,7 @@ namespace evrilix.ListLabel23
         LlCategory("Print"), Description("List & Label usually checks all function parameters for validity. You may switch off this check by setting this property to TRUE. This can  provide a higher printing speed.")]
         public Boolean NoParameterCheck
         {
-            get { return (Int32)Core.LlGetOption(LlOption.NoParameterCheck) == 1; }
+            get { return Core.LlGetOption(LlOption.NoParameterCheck) == 1; }
             set { Core.LlSetOption(LlOption.NoParameterCheck, Convert.ToInt32(value)); }
         }
 
@@ -243,7 +243,7 @@ namespace evrilix.ListLabel23
         LlCategory("Representation Codes"), Description("This option is used to select the representation character for the 'phantom space'. A 'phantom space' is used to mark the position in a word where a line break may occur. This value might have to be set when using foreign languages or character sets."), EditorBrowsable(EditorBrowsableState.Never), Browsable(false)]
         public Int32 PhantomSpace
         {
-            get { return (Int32)Core.LlGetOption(LlOption.PhantomspaceRepresentationCode); }
+            get { return Core.LlGetOption(LlOption.PhantomspaceRepresentationCode); }
             set { Core.LlSetOption(LlOption.PhantomspaceRepresentationCode, value); }
         }
 
@@ -258,10 +258,10 @@ namespace evrilix.ListLabel23
             {
                 // Each edge is read as its own option, so a rectangle written while another thread
                 // reads it can come back partly old and partly new.
-                var left = (Int32)Core.LlGetOption(LlOption.Preview_RectLeft);
-                var top = (Int32)Core.LlGetOption(LlOption.Preview_RectTop);
-                var width = (Int32)Core.LlGetOption(LlOption.Preview_RectWidth);
-                var height = (Int32)Core.LlGetOption(LlOption.Preview_RectHeight);
+                var left = Core.LlGetOption(LlOption.Preview_RectLeft);
+                var top = Core.LlGetOption(LlOption.Preview_RectTop);
+                var width = Core.LlGetOption(LlOption.Preview_RectWidth);
+                var height = Core.LlGetOption(LlOption.Preview_RectHeight);
                 return new Rectangle(left, top, width, height);
             }
             set
@@ -280,7 +280,7 @@ namespace evrilix.ListLabel23
         LlCategory("Preview"), Description("Initial real data preview zoom factor in percents.")]
         public Int32 PreviewZoom
         {
-            get { return (Int32)Core.LlGetOption(LlOption.Preview_Zoom_Percent); }
+            get { return Core.LlGetOption(LlOption.Preview_Zoom_Percent); }
             set { Core.LlSetOption(LlOption.Preview_Zoom_Percent, value); }
         }
 
@@ -291,7 +291,7 @@ namespace evrilix.ListLabel23
         LlCategory("Designer"), Description("Fields and variables are ordered alphabetically in the selection dialogs."), EditorBrowsable(EditorBrowsableState.Never), Browsable(false)]
         public Boolean SortVariables
         {
-            get { return (Int32)Core.LlGetOption(LlOption.SortVariables) == 1; }
+            get { return Core.LlGetOption(LlOption.SortVariables) == 1; }
             set { Core.LlSetOption(LlOption.SortVariables, Convert.ToInt32(value)); }
         }
 
@@ -302,7 +302,7 @@ namespace evrilix.ListLabel23
         LlCategory("Designer"), Description("If set to TRUE, multiple blanks in text are optimized. The property affects only texts created afterwards."), EditorBrowsable(EditorBrowsableState.Never), Browsable(false)]
         public Boolean SpaceOptimization
         {
-            get { return (Int32)Core.LlGetOption(LlOption.SpaceOptimization) == 1; }
+            get { return Core.LlGetOption(LlOption.SpaceOptimization) == 1; }
             set { Core.LlSetOption(LlOption.SpaceOptimization, Convert.ToInt32(value)); }
         }
 
@@ -313,7 +313,7 @@ namespace evrilix.ListLabel23
         LlCategory("Preview"), Description("Determines whether the uses the old (multiple files) or new (single file) method to store data for preview."), EditorBrowsable(EditorBrowsableState.Never), Browsable(false)]
         public LlStorageSystem StorageSystem
         {
-            get { return (LlStorageSystem)(Int32)Core.LlGetOption(LlOption.StorageSystem); }
+            get { return (LlStorageSystem)Core.LlGetOption(LlOption.StorageSystem); }
             set { Core.LlSetOption(LlOption.StorageSystem, (Int32)value); }
         }
 
@@ -324,7 +324,7 @@ namespace evrilix.ListLabel23
         LlCategory("Designer"), Description("Determines whether the 'page break' check box is shown and can be checked by the user."), EditorBrowsable(EditorBrowsableState.Never), Browsable(false)]
         public Boolean SupportPageBreak
         {
-            get { return (Int32)Core.LlGetOption(LlOption.SupportPagebreak) == 1; }
+            get { return Core.LlGetOption(LlOption.SupportPagebreak) == 1; }
             set { Core.LlSetOption(LlOption.SupportPagebreak, Convert.ToInt32(value)); }
         }
 
@@ -335,7 +335,7 @@ namespace evrilix.ListLabel23
         LlCategory("Print"), Description("This property sets the table coloring mode.")]
         public LlTableColoring TableColoring
         {
-            get { return (LlTableColoring)(Int32)Core.LlGetOption(LlOption.TableColoring); }
+            get { return (LlTableColoring)Core.LlGetOption(LlOption.TableColoring); }
             set { Core.LlSetOption(LlOption.TableColoring, (Int32)value); }
         }
 
@@ -346,7 +346,7 @@ namespace evrilix.ListLabel23
         LlCategory("Representation Codes"), Description("This property sets the char representing the tab."), EditorBrowsable(EditorBrowsableState.Never), Browsable(false)]
         public Int32 Tab
         {
-            get { return (Int32)Core.LlGetOption(LlOption.TabRepresentationCode); }
+            get { return Core.LlGetOption(LlOption.TabRepresentationCode); }
             set { Core.LlSetOption(LlOption.TabRepresentationCode, value); }
         }
 
@@ -357,7 +357,7 @@ namespace evrilix.ListLabel23
         LlCategory("Designer"), Description("Determines what to do with tabulators."), EditorBrowsable(EditorBrowsableState.Never), Browsable(false)]
         public LlTabStop TabStops
         {
-            get { return (LlTabStop)(Int32)Core.LlGetOption(LlOption.TabStops); }
+            get { return (LlTabStop)Core.LlGetOption(LlOption.TabStops); }
             set { Core.LlSetOption(LlOption.TabStops, (Int32)value); }
         }
 
@@ -368,7 +368,7 @@ namespace evrilix.ListLabel23
         LlCategory("Representation Codes"), Description("Sets the code of the character that is used to embrace text saved in the project file. Thus this character may not occur in the normal text.This value might have to be set when using foreign languages or character sets."), EditorBrowsable(EditorBrowsableState.Never), Browsable(false)]
         public Int32 TextQuote
         {
-            get { return (Int32)Core.LlGetOption(LlOption.TextquoteRepresentationCode); }
+            get { return Core.LlGetOption(LlOption.TextquoteRepresentationCode); }
             set { Core.LlSetOption(LlOption.TextquoteRepresentationCode, value); }
         }
 
@@ -379,7 +379,7 @@ namespace evrilix.ListLabel23
         LlCategory("Designer"), Description("If this Property is set to TRUE, the sizes of the barcode bars are printed according to the respective standard."), EditorBrowsable(EditorBrowsableState.Never), Browsable(false)]
         public Boolean UseBarcodeSizes
         {
-            get { return (Int32)Core.LlGetOption(LlOption.UseBarcodeSizes) == 1; }
+            get { return Core.LlGetOption(LlOption.UseBarcodeSizes) == 1; }
             set { Core.LlSetOption(LlOption.UseBarcodeSizes, Convert.ToInt32(value)); }
         }
 
@@ -390,7 +390,7 @@ namespace evrilix.ListLabel23
         LlCategory("Designer"), Description("If this Property is set to TRUE, the data is supplied to charting objects via the Chart-API. If set to NO, chart objects and table objects are sharing the same data."), EditorBrowsable(EditorBrowsableState.Never), Browsable(false)]
         public Boolean UseChartFields
         {
-            get { return (Int32)Core.LlGetOption(LlOption.UseChartFields) == 1; }
+            get { return Core.LlGetOption(LlOption.UseChartFields) == 1; }
             set { Core.LlSetOption(LlOption.UseChartFields, Convert.ToInt32(value)); }
         }
 
@@ -401,7 +401,7 @@ namespace evrilix.ListLabel23
         LlCategory("Print"), Description("Enables the host application to offer its own printer DC and override the printing managment in this way. If this option is set to TRUE, the Hostprinter event is triggered."), EditorBrowsable(EditorBrowsableState.Never), Browsable(false)]
         public Boolean UseHostprinter
         {
-            get { return (Int32)Core.LlGetOption(LlOption.UseHostprinter) == 1; }
+            get { return Core.LlGetOption(LlOption.UseHostprinter) == 1; }
             set { Core.LlSetOption(LlOption.UseHostprinter, Convert.ToInt32(value)); }
         }
 
@@ -412,7 +412,7 @@ namespace evrilix.ListLabel23
         LlCategory("Designer"), Description("If set to TRUE, variable and field names are treated case sensitive.")]
         public Boolean VarsCaseSensitive
         {
-            get { return (Int32)Core.LlGetOption(LlOption.VarsCaseSensitive) == 1; }
+            get { return Core.LlGetOption(LlOption.VarsCaseSensitive) == 1; }
             set { Core.LlSetOption(LlOption.VarsCaseSensitive, Convert.ToInt32(value)); }
         }
 
@@ -423,7 +423,7 @@ namespace evrilix.ListLabel23
         LlCategory("Designer"), Description("Symbol-characters in variable- and fieldnames are transformed automatically to underscores \"_\"."), EditorBrowsable(EditorBrowsableState.Never), Browsable(false)]
         public Boolean XlatVarNames
         {
-            get { return (Int32)Core.LlGetOption(LlOption.XlatVarnames) == 1; }
+            get { return Core.LlGetOption(LlOption.XlatVarnames) == 1; }
             set { Core.LlSetOption(LlOption.XlatVarnames, Convert.ToInt32(value)); }
         }
 

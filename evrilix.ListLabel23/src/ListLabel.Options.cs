@@ -481,8 +481,7 @@ namespace evrilix.ListLabel23
 
                 if (expressionHandle != IntPtr.Zero)
                 {
-                    object output = Core.LlExprEvaluateVar(expressionHandle);
-                    return output;
+                    return Core.LlExprEvaluateVar(expressionHandle);
                 }
                 else
                 {
@@ -964,7 +963,7 @@ namespace evrilix.ListLabel23
 		[LlCategory("Designer")]
 		public bool AddVarsToFields
 		{
-			get { return (int)Core.LlGetOption(LlOption.AddVarsToFields) == 1; }
+			get { return Core.LlGetOption(LlOption.AddVarsToFields) == 1; }
 			set { Core.LlSetOption(LlOption.AddVarsToFields, Convert.ToInt32(value)); }
 		}
 
@@ -978,7 +977,7 @@ namespace evrilix.ListLabel23
 		[Browsable(false)]
 		public bool AutoMultipage
 		{
-			get { return (int)Core.LlGetOption(LlOption.AutoMultiPage) == 1; }
+			get { return Core.LlGetOption(LlOption.AutoMultiPage) == 1; }
 			set { Core.LlSetOption(LlOption.AutoMultiPage, Convert.ToInt32(value)); }
 		}
 
@@ -991,7 +990,7 @@ namespace evrilix.ListLabel23
 		public bool CompressStorage
 		{
 			// Only the low byte counts as the on/off state; true is written as -1 (all bits set).
-			get { return ((int)Core.LlGetOption(LlOption.CompressStorage) & 0xFF) != 0; }
+			get { return (Core.LlGetOption(LlOption.CompressStorage) & 0xFF) != 0; }
 			set { Core.LlSetOption(LlOption.CompressStorage, value ? -1 : 0); }
 		}
 
@@ -1003,7 +1002,7 @@ namespace evrilix.ListLabel23
 		[LlCategory("Print")]
 		public bool ConvertCRLF
 		{
-			get { return (int)Core.LlGetOption(LlOption.ConvertCRLF) == 1; }
+			get { return Core.LlGetOption(LlOption.ConvertCRLF) == 1; }
 			set { Core.LlSetOption(LlOption.ConvertCRLF, Convert.ToInt32(value)); }
 		}
 
@@ -1017,7 +1016,7 @@ namespace evrilix.ListLabel23
 		[Browsable(false)]
 		public bool CreateInfo
 		{
-			get { return (int)Core.LlGetOption(LlOption.SetCreationInfo) == 1; }
+			get { return Core.LlGetOption(LlOption.SetCreationInfo) == 1; }
 			set { Core.LlSetOption(LlOption.SetCreationInfo, Convert.ToInt32(value)); }
 
 		}
@@ -1074,7 +1073,7 @@ namespace evrilix.ListLabel23
 		[EditorBrowsable(EditorBrowsableState.Advanced)]
 		public bool DelayTableHeader
 		{
-			get { return (int)Core.LlGetOption(LlOption.DelayTableHeader) == 1; }
+			get { return Core.LlGetOption(LlOption.DelayTableHeader) == 1; }
 			set { Core.LlSetOption(LlOption.DelayTableHeader, Convert.ToInt32(value)); }
 		}
 
@@ -1088,7 +1087,7 @@ namespace evrilix.ListLabel23
 		[Browsable(false)]
 		public int EMFResolution
 		{
-			get { return (int)Core.LlGetOption(LlOption.EmfResolution); }
+			get { return Core.LlGetOption(LlOption.EmfResolution); }
 			set { Core.LlSetOption(LlOption.EmfResolution, value); }
 		}
 
@@ -1102,7 +1101,7 @@ namespace evrilix.ListLabel23
 		[Browsable(false)]
 		public int ExpressionSeparator
 		{
-			get { return (int)Core.LlGetOption(LlOption.ExpressionSeparatorRepresentationCode); }
+			get { return Core.LlGetOption(LlOption.ExpressionSeparatorRepresentationCode); }
 			set { Core.LlSetOption(LlOption.ExpressionSeparatorRepresentationCode, value); }
 		}
 
@@ -1116,7 +1115,7 @@ namespace evrilix.ListLabel23
 		[Browsable(false)]
 		public bool HelpAvailable
 		{
-			get { return (int)Core.LlGetOption(LlOption.HelpAvailable) == 1; }
+			get { return Core.LlGetOption(LlOption.HelpAvailable) == 1; }
 			set { Core.LlSetOption(LlOption.HelpAvailable, Convert.ToInt32(value)); }
 		}
 
@@ -1128,7 +1127,7 @@ namespace evrilix.ListLabel23
 		[LlCategory("Print")]
 		public bool IncludeFontDescent
 		{
-			get { return (int)Core.LlGetOption(LlOption.IncludeFontDescent) == 1; }
+			get { return Core.LlGetOption(LlOption.IncludeFontDescent) == 1; }
 			set { Core.LlSetOption(LlOption.IncludeFontDescent, Convert.ToInt32(value)); }
 		}
 
