@@ -170,9 +170,9 @@ namespace evrilix.ListLabel23
         {
             switch (nOption)
             {
-                case 4:
-                case 5:
-                case 26:
+                case (int)LlxObjectOptions.UsableInCell:
+                case (int)LlxObjectOptions.UsableAsObject:
+                case (int)LlxObjectOptions.UsableInStaticCell:
                     pnValue = (IntPtr)1;
                     break;
                 case 18:
@@ -181,13 +181,13 @@ namespace evrilix.ListLabel23
                     else
                         pnValue = (IntPtr)0;
                     break;
-                case 14:
+                case (int)LlxObjectOptions.ChangesDC:
                     pnValue = (IntPtr)1;
                     break;
-                case 25:
+                case (int)LlxObjectOptions.WantsExportFormat:
                     pnValue = (IntPtr)0;
                     break;
-                case 28:
+                case (int)LlxObjectOptions.HasNoDialog:
                     pnValue = SupportsContentDialog ? (IntPtr)0 : (IntPtr)1;
                     break;
                 case 35:

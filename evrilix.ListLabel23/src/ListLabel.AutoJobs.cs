@@ -509,7 +509,7 @@ namespace evrilix.ListLabel23
                 this.m_DataSource = value;
                 this.TableAdapters = null;
 
-                if ((Int32)this.DataBindingMode == 0)
+                if (this.DataBindingMode == DataBindingMode.None)
                 {
                     return;
                 }
@@ -553,7 +553,7 @@ namespace evrilix.ListLabel23
                     // DataProviderThreadSafenessAttribute, inherited attributes included, and
                     // falls back to None when no attribute is present.
                     if (this.ForceSingleThread)
-                        Core.LlSetOption(257, 0);
+                        Core.LlSetOption((int)LlOption.DataproviderThreadedness, 0);
                     else
                     {
                         DataProviderThreadSafeness threadSafeness = DataProviderThreadSafeness.None;
@@ -561,7 +561,7 @@ namespace evrilix.ListLabel23
                         if (attribs.Length > 0)
                             threadSafeness = attribs[0].DataProviderThreadSafeness;
 
-                        Core.LlSetOption(257, (Int32)threadSafeness);
+                        Core.LlSetOption((int)LlOption.DataproviderThreadedness, (Int32)threadSafeness);
                     }
                 }
             }

@@ -273,7 +273,7 @@ namespace evrilix.ListLabel23
 
 			// Binding mode zero means no data binding, so no provider is built even when a source
 			// is set.
-			if (DataSource == null || (int)DataBindingMode == 0)
+			if (DataSource == null || DataBindingMode == DataBindingMode.None)
 				return null;
 
 			if (DataSource is IDataProvider)
@@ -307,7 +307,7 @@ namespace evrilix.ListLabel23
 				DataTable table = DataSource as DataTable;
 				// The mode test is always true here because mode zero returned earlier; an unnamed
 				// table is therefore always rejected.
-				if (string.IsNullOrEmpty(table.TableName) && (int)DataBindingMode != 0)
+				if (string.IsNullOrEmpty(table.TableName) && DataBindingMode != DataBindingMode.None)
 					throw new LL_BadDatabaseStructure_Exception("The passed DataTable or DataView object does not have its TableName property assigned. Make sure to assign a TableName to all used DataTable or DataView objects.");
 				return new SingleTableDataProvider(new DataViewWrapper(table.DefaultView));
 			}
@@ -315,7 +315,7 @@ namespace evrilix.ListLabel23
 			if (DataSource is DataView)
 			{
 				DataView view = DataSource as DataView;
-				if (string.IsNullOrEmpty(view.Table.TableName) && (int)DataBindingMode != 0)
+				if (string.IsNullOrEmpty(view.Table.TableName) && DataBindingMode != DataBindingMode.None)
 					throw new LL_BadDatabaseStructure_Exception("The passed DataTable or DataView object does not have its TableName property assigned. Make sure to assign a TableName to all used DataTable or DataView objects.");
 				return new SingleTableDataProvider(new DataViewWrapper(view));
 			}
@@ -364,7 +364,7 @@ namespace evrilix.ListLabel23
 		public bool NewDataBindingMode
 		{
 			// Any mode numbered two or higher counts as the delayed mode.
-			get { return (int)DataBindingMode >= 2; }
+			get { return DataBindingMode >= DataBindingMode.Eager; }
 			// Setting false leaves the current mode unchanged; there is no way back to immediate
 			// binding through this property.
 			set { DataBindingMode = value ? DataBindingMode.DelayLoad : DataBindingMode; }
@@ -396,7 +396,7 @@ namespace evrilix.ListLabel23
 				{
 					// Mode two and above use the delay-load print path; lower non-zero modes use
 					// the immediate one.
-					if ((int)DataBindingMode >= 2)
+					if (DataBindingMode >= DataBindingMode.Eager)
 						PrintReportFromRelationalDataSourceNewMode(provider, projectFile, showFileSelect, printMode, boxType, windowHandle, dialogTitle, showPrintOptions, tempPath);
 					else
 						PrintReportFromRelationalDataSource(provider, projectFile, showFileSelect, printMode, boxType, windowHandle, dialogTitle, showPrintOptions, tempPath);

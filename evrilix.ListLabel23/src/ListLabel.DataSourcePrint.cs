@@ -200,7 +200,7 @@ namespace evrilix.ListLabel23
           Core.LlPrintOptionsDialog(Core.GetActiveWindow(), dialogTitle);
           // Update in case destination changed
           if (printMode != LlPrintMode.PreviewControl) // In preview control mode we get always printmode = preview from our end - so don't overwrite that with LL_PREVIEW mode
-            previewModePreview = (Core.LlPrintGetOption(LlPrintOption.Dialog_Destination) == 2);
+            previewModePreview = (Core.LlPrintGetOption(LlPrintOption.Dialog_Destination) == DialogDestinationPreview);
         }
       }
 

@@ -135,7 +135,7 @@ namespace evrilix.ListLabel23
                 // engine may call it.
                 _callbackHandler = new LlCallbackHandler(GeneralLlCallback);
                 Core.LlSetNotificationCallback(_callbackHandler);
-                Core.LlSetOption(LlOption.CallbackMask, 0x7EFFFFFF);
+                Core.LlSetOption(LlOption.CallbackMask, AllCallbacksMask);
             }
 
             _designerFunctions = new DesignerFunctionCollection();

@@ -326,7 +326,7 @@ namespace evrilix.ListLabel23
 
 						Core.LlPrintSetBoxText(boxTextPattern, progress);
 
-						pageFull = Core.LlPrintFields() == -998;
+						pageFull = Core.LlPrintFields() == LlConst.LL_WRN_REPEAT_DATA;
 
 						if (!access)
 						{
@@ -356,7 +356,7 @@ namespace evrilix.ListLabel23
 						// next section.
 						if (resetProjectState && !lastRecord)
 						{
-							while (Core.LlPrintFieldsEnd() == -998) ;
+							while (Core.LlPrintFieldsEnd() == LlConst.LL_WRN_REPEAT_DATA) ;
 
 							Core.LlPrintResetProjectState();
 
@@ -373,7 +373,7 @@ namespace evrilix.ListLabel23
 				}
 
 
-				while (Core.LlPrintFieldsEnd() == -998) ;
+				while (Core.LlPrintFieldsEnd() == LlConst.LL_WRN_REPEAT_DATA) ;
 			}
 
 

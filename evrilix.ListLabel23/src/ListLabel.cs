@@ -309,7 +309,7 @@ namespace evrilix.ListLabel23
                         Core.LlPrintOptionsDialog(Core.GetActiveWindow(), dialogTitle);
                         if (printMode != LlPrintMode.PreviewControl)
                         {
-                            shouldPreview = (Core.LlPrintGetOption(LlPrintOption.Dialog_Destination) == 2) ? true : false;
+                            shouldPreview = Core.LlPrintGetOption(LlPrintOption.Dialog_Destination) == DialogDestinationPreview;
                         }
                     }
                 }
@@ -390,7 +390,7 @@ namespace evrilix.ListLabel23
                                     // printing fields of the main layout
                                     //
                                     nResult = Core.LlPrintFields();
-                                    for (; nResult == -998; nResult = Core.LlPrintFields())
+                                    for (; nResult == LlConst.LL_WRN_REPEAT_DATA; nResult = Core.LlPrintFields())
                                     {
                                         // do nothing here, main layout fields can not be separated by pages
                                         OnAutoDefineNewPage(new AutoDefineNewPageEventArgs(false));
@@ -401,7 +401,7 @@ namespace evrilix.ListLabel23
                                     // run LlPrintFieldsEnd() to end this table and process remaining pagebreaks
                                     //
                                     nResult = Core.LlPrintFieldsEnd();
-                                    for (; nResult == -998; nResult = Core.LlPrintFieldsEnd())
+                                    for (; nResult == LlConst.LL_WRN_REPEAT_DATA; nResult = Core.LlPrintFieldsEnd())
                                     {
                                         // service notifications
                                         OnAutoDefineNewPage(new AutoDefineNewPageEventArgs(false));
@@ -682,7 +682,7 @@ namespace evrilix.ListLabel23
 
                         // print the current table
                         nResult = Core.LlPrintFields();
-                        for (; nResult == -998; nResult = Core.LlPrintFields())
+                        for (; nResult == LlConst.LL_WRN_REPEAT_DATA; nResult = Core.LlPrintFields())
                         {
                             // new page?
                             OnAutoDefineNewPage(new AutoDefineNewPageEventArgs(false));
@@ -712,7 +712,7 @@ namespace evrilix.ListLabel23
                                 // printing fields of the main layout
                                 //
                                 nResult = Core.LlPrintFields();
-                                for (; nResult == -998; nResult = Core.LlPrintFields())
+                                for (; nResult == LlConst.LL_WRN_REPEAT_DATA; nResult = Core.LlPrintFields())
                                 {
                                     // do nothing here, main layout fields can not be separated by pages
                                     OnAutoDefineNewPage(new AutoDefineNewPageEventArgs(false));
@@ -723,7 +723,7 @@ namespace evrilix.ListLabel23
                                 // run LlPrintFieldsEnd() to end this table and process remaining pagebreaks
                                 //
                                 nResult = Core.LlPrintFieldsEnd();
-                                for (; nResult == -998; nResult = Core.LlPrintFieldsEnd())
+                                for (; nResult == LlConst.LL_WRN_REPEAT_DATA; nResult = Core.LlPrintFieldsEnd())
                                 {
                                     // service notifications
                                     OnAutoDefineNewPage(new AutoDefineNewPageEventArgs(false));
@@ -793,7 +793,7 @@ namespace evrilix.ListLabel23
                                 {
                                     // end detail fields
                                     nResult = Core.LlPrintFieldsEnd();
-                                    for (; nResult == -998; nResult = Core.LlPrintFieldsEnd())
+                                    for (; nResult == LlConst.LL_WRN_REPEAT_DATA; nResult = Core.LlPrintFieldsEnd())
                                     {
                                         // service notifications
                                         OnAutoDefineNewPage(new AutoDefineNewPageEventArgs(false));
@@ -818,7 +818,7 @@ namespace evrilix.ListLabel23
                 // end printing of the master table
                 //
                 nResult = Core!.LlPrintFieldsEnd();
-                for (; nResult == -998; nResult = Core.LlPrintFieldsEnd())
+                for (; nResult == LlConst.LL_WRN_REPEAT_DATA; nResult = Core.LlPrintFieldsEnd())
                 {
                     // service notifications
                     OnAutoDefineNewPage(new AutoDefineNewPageEventArgs(false));

@@ -571,7 +571,7 @@ namespace evrilix.ListLabel23
                 case CallbackPrintProgress:
                     // Progress is reported only in binding modes numbered 2 and higher, and only
                     // for non-negative values of lParam. Zero is always returned.
-                    if ((int)DataBindingMode >= 2 && NotifyProgress != null)
+                    if (DataBindingMode >= DataBindingMode.Eager && NotifyProgress != null)
                     {
                         string progressText = string.Empty;
                         if ((int)lParam >= 0)

@@ -481,7 +481,7 @@ namespace evrilix.ListLabel23
 			            copies = Core.LlPrintGetOption(LlPrintOption.Copies);
 			            // Destination value 2 from the options dialog means preview.
 			            if (printMode != LlPrintMode.PreviewControl)
-			                preview = Core.LlPrintGetOption(LlPrintOption.Dialog_Destination) == 2;
+			                preview = Core.LlPrintGetOption(LlPrintOption.Dialog_Destination) == DialogDestinationPreview;
 			        }
 			    }
 
@@ -806,7 +806,7 @@ namespace evrilix.ListLabel23
 		    OnAutoDefineNewPage(new AutoDefineNewPageEventArgs(true));
 
             // Clears bit 0x8000 from the project type before it is passed to the designer.
-            projectType &= (LlProject)(~0x8000);
+            projectType &= ~LlProject.FileAlsoNew;
 
             object obj = null;
 

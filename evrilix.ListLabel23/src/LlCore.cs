@@ -379,7 +379,7 @@ namespace evrilix.ListLabel23
 		public IntPtr LlEnumGetNextEntry(IntPtr handle, LlFieldType fieldType)
 		{
 			for (int i = (int)handle; i < Job.Fields.Count; i++)
-				if (fieldType == LlFieldType.Unknown || (Job.Fields[i].Type & 0x7FF00000) == ((int)fieldType & 0x7FF00000))
+				if (fieldType == LlFieldType.Unknown || (Job.Fields[i].Type & LlConst.LL_TYPEMASK) == ((int)fieldType & LlConst.LL_TYPEMASK))
 					return (IntPtr)(i + 1);
 			return IntPtr.Zero;
 		}

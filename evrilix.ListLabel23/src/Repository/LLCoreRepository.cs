@@ -56,7 +56,7 @@ namespace evrilix.ListLabel23.Repository
                     var logger = _externalLogger ?? sl;
                     logger.Error(LogCategory.Net, "Error while defining repository items (last item: '{0}'): {1}", lastItemId, ex);
                 }
-                return -2147467259; // E_FAIL
+                return (int)Error.E_FAIL;
             }
             finally
             {
@@ -79,7 +79,7 @@ namespace evrilix.ListLabel23.Repository
                     var logger = _externalLogger ?? sl;
                     logger.Error(LogCategory.Net, "Error while deleting repository item '{0}': {1}", id, ex);
                 }
-                return -2147467259; // E_FAIL
+                return (int)Error.E_FAIL;
             }
         }
 
@@ -111,7 +111,7 @@ namespace evrilix.ListLabel23.Repository
                     {
                         var logger = _externalLogger ?? sl;
                         logger.Error(LogCategory.Net, "Error while getting info '{0}' for repository item '{1}': Item does not exist", infoType, id);
-                        return -2147467259; // E_FAIL
+                        return (int)Error.E_FAIL;
                     }
 
                     switch (infoType)
@@ -146,7 +146,7 @@ namespace evrilix.ListLabel23.Repository
                 {
                     var logger = _externalLogger ?? sl;
                     logger.Error(LogCategory.Net, "Error while getting info '{0}' for repository item '{1}': {2}", infoType, id, ex);
-                    return -2147467259; // E_FAIL
+                    return (int)Error.E_FAIL;
                 }
                 
             }
@@ -183,7 +183,7 @@ namespace evrilix.ListLabel23.Repository
                     var logger = _externalLogger ?? sl;
                     logger.Error(LogCategory.Net, "Error while loading repository item '{0}': {1}", id, ex);
                 }
-                return -2147467259; // E_FAIL
+                return (int)Error.E_FAIL;
             }
         }
 
@@ -217,7 +217,7 @@ namespace evrilix.ListLabel23.Repository
                     var logger = _externalLogger ?? sl;
                     logger.Error(LogCategory.Net, "Error while saving repository item '{0}' (importUserData: '{1}'): {2}", id, importUserData, ex);
                 }
-                return -2147467259; // E_FAIL
+                return (int)Error.E_FAIL;
             }
         }
 
@@ -238,7 +238,7 @@ namespace evrilix.ListLabel23.Repository
                     var logger = _externalLogger ?? sl;
                     logger.Error(LogCategory.Net, "Error while aborting repository load of '{0}': {1}", id, ex);
                 }
-                return -2147467259; // E_FAIL
+                return (int)Error.E_FAIL;
             }
         }
 
@@ -258,7 +258,7 @@ namespace evrilix.ListLabel23.Repository
                     var logger = _externalLogger ?? sl;
                     logger.Error(LogCategory.Net, "Error while locking repository item '{0}': {1}", id, ex);
                 }
-                return -2147467259; // E_FAIL
+                return (int)Error.E_FAIL;
             }
         }
 
@@ -276,7 +276,7 @@ namespace evrilix.ListLabel23.Repository
                     var logger = _externalLogger ?? sl;
                     logger.Error(LogCategory.Net, "Error while locking repository item '{0}': {1}", id, ex);
                 }
-                return -2147467259; // E_FAIL
+                return (int)Error.E_FAIL;
             }
         }
 
