@@ -286,7 +286,7 @@ namespace evrilix.ListLabel23
                     Core!.LlXSetParameter(LlExtensionType.Export, executeExportFormat, "Export.Path", o.ExportPath);
                     Core.LlXSetParameter(LlExtensionType.Export, executeExportFormat, "Export.File", o.ExportFile);
 
-                    #region #369
+                    #region Quiet export for triggered print jobs
                     Core.LlXSetParameter(LlExtensionType.Export, executeExportFormat, "Export.Quiet", "1");
                     Core.LlSetOption(259, 1);
                     #endregion

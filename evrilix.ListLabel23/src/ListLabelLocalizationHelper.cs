@@ -184,7 +184,7 @@ namespace evrilix.ListLabel23
             }
 
 
-            //Ticket 1979: Better check for '@' char
+            // Find the first '@' and ':' separators.
             var firstArrobaIndex = complexItem.IndexOf("@");
             var firstColonIndex = complexItem.IndexOf(":");
 
