@@ -12,8 +12,8 @@ namespace evrilix.ListLabel23.Wpf
         {
 
             // A factor of 1.25 becomes "125%"; rounding to one decimal turns 0.33333 into "33.3%".
-            double _value = ((double)value) * 100.0;
-            return string.Format("{0}%", Math.Round(_value, 1));
+            double percent = ((double)value) * 100.0;
+            return string.Format("{0}%", Math.Round(percent, 1));
         }
 
         public object ConvertBack(object value, Type targetType, object parameter, CultureInfo culture)
@@ -24,10 +24,10 @@ namespace evrilix.ListLabel23.Wpf
             // 15.
             strValue = strValue.Substring(0, strValue.Length - 1);
 
-            Double _value = 0.0;
+            Double percent = 0.0;
             try
             {
-                _value = System.Convert.ToDouble(strValue);
+                percent = System.Convert.ToDouble(strValue);
             }
             catch (FormatException)
             {
@@ -35,7 +35,7 @@ namespace evrilix.ListLabel23.Wpf
                 return 1;
             }
 
-            return _value / 100;
+            return percent / 100;
         }
 
     }

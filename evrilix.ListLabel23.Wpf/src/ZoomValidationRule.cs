@@ -18,19 +18,19 @@ namespace evrilix.ListLabel23.Wpf
             else
                 return new ValidationResult(false, "Value is not a valid zoom value!");
 
-            Double _value = 0.0;
+            Double zoomPercent = 0.0;
             try
             {
                 // Parses with the current thread culture, not the cultureInfo argument, so the
                 // decimal separator follows the thread setting.
-                _value = Convert.ToDouble(strValue);
+                zoomPercent = Convert.ToDouble(strValue);
             }
             catch (FormatException)
             {
                 return new ValidationResult(false, "Value is not a valid zoom value!");
             }
 
-            if (_value < 0.0)
+            if (zoomPercent < 0.0)
                 return new ValidationResult(false, "Value is not a valid zoom value!");
 
             return new ValidationResult(true, null);

@@ -37,13 +37,13 @@ namespace evrilix.ListLabel23.AdhocDesign.Converter
             {
                 // NOTE: Necessary because otherwise design loading will attempt to load type set as project code, which will fail if its invalid, because chart designs are handled by the SimpleChart project
                 ll.Core.LlSetOption(LlOption.IgnoreProjectCode, 1);
-                using (var p0 = new ProjectList(ll))
+                using (var llProj = new ProjectList(ll))
                 {
-                    p0.Open(outputFile, LlDomFileMode.Create, LlDomAccessMode.ReadWrite);
-                    _utils.SetGeneralProjectLayoutProperties(p0, layout);
+                    llProj.Open(outputFile, LlDomFileMode.Create, LlDomAccessMode.ReadWrite);
+                    _utils.SetGeneralProjectLayoutProperties(llProj, layout);
                     // Note we assume that we do not need any grouping,
                     // since the entire project is dedicated to the chart.
-                    var paperSize = p0.Regions[0].Paper.Extent.Get();
+                    var paperSize = llProj.Regions[0].Paper.Extent.Get();
 
                     // Load design for chart project
                     _design = _context.DesignProvider.CreateDesignInstance<IChartDesign>(projectToRender.ProjectTypeCode, projectToRender.Layout.DesignScheme, paperSize);
@@ -52,24 +52,24 @@ namespace evrilix.ListLabel23.AdhocDesign.Converter
                     // file always exists after a normal return.
                     if (projectToRender.ChartDefinition is null)
                     {
-                        _utils.RenderEmptyProject(p0.Objects, paperSize);
-                        p0.Save();
+                        _utils.RenderEmptyProject(llProj.Objects, paperSize);
+                        llProj.Save();
                         return result;
                     }
 
                     ObjectChart c;
                     if (projectToRender.ChartDefinition is PieChartDefinition)
-                        c = RenderPieChart(projectToRender.ChartDefinition as PieChartDefinition, p0.Objects);
+                        c = RenderPieChart(projectToRender.ChartDefinition as PieChartDefinition, llProj.Objects);
                     else if (projectToRender.ChartDefinition is FunnelChartDefinition)
-                        c = RenderFunnelChart(projectToRender.ChartDefinition as FunnelChartDefinition, p0.Objects);
+                        c = RenderFunnelChart(projectToRender.ChartDefinition as FunnelChartDefinition, llProj.Objects);
                     else if (projectToRender.ChartDefinition is LineChartDefinition)
-                        c = RenderLineOrAreaChart(projectToRender.ChartDefinition as LineChartDefinition, p0.Objects, layout);
+                        c = RenderLineOrAreaChart(projectToRender.ChartDefinition as LineChartDefinition, llProj.Objects, layout);
                     else if (projectToRender.ChartDefinition is BarChartDefinition)
-                        c = RenderBarChart(projectToRender.ChartDefinition as BarChartDefinition, p0.Objects, layout);
+                        c = RenderBarChart(projectToRender.ChartDefinition as BarChartDefinition, llProj.Objects, layout);
                     else if (projectToRender.ChartDefinition is RadarChartDefinition rcd)
-                        c = RenderRadarChart(((ChartProjectLayout)projectToRender.Layout), rcd, p0.Objects);
+                        c = RenderRadarChart(layout, rcd, llProj.Objects);
                     else if (projectToRender.ChartDefinition is TreeMapChartDefinition tcd)
-                        c = RenderTreeMapChart(((ChartProjectLayout)projectToRender.Layout), tcd, p0.Objects);
+                        c = RenderTreeMapChart(layout, tcd, llProj.Objects);
                     else
                         throw new ArgumentException("Invalid project type for SimpleChartConverter: " + projectToRender.ChartDefinition.GetType().Name);
 
@@ -95,7 +95,7 @@ namespace evrilix.ListLabel23.AdhocDesign.Converter
                             {
                                 filterExpr += " .and. ";
                             }
-                            filterExpr += _utils.CreateReportParameter(f, p0.ReportParameters);
+                            filterExpr += _utils.CreateReportParameter(f, llProj.ReportParameters);
                             result.HasCreatedReportParameters = true;
                         }
                     }
@@ -103,7 +103,7 @@ namespace evrilix.ListLabel23.AdhocDesign.Converter
                     // the constant "True", so every record is charted.
                     c.Filter = string.IsNullOrEmpty(filterExpr) ? "True" : filterExpr;
 
-                    p0.Save();
+                    llProj.Save();
                     return result;
                 }
             }
@@ -221,7 +221,7 @@ namespace evrilix.ListLabel23.AdhocDesign.Converter
                 engine.YAxis.Value = ApplyAggregate(chartDef.AxisY.AggregateFunction, chartDef.AxisY.Content);
 
                 // Radar needs different label configuration
-                ApplyLabelsOnAxisOrDataPoints(layout, ((PropertyValueAxisBase)engine.YAxis).CoordinateLabel, ((PropertyValueAxisBase)engine.YAxis).CoordinateLabelOnObject);
+                ApplyLabelsOnAxisOrDataPoints(layout, engine.YAxis.CoordinateLabel, engine.YAxis.CoordinateLabelOnObject);
             }
             else
             {
@@ -340,14 +340,13 @@ namespace evrilix.ListLabel23.AdhocDesign.Converter
 
             // Only bar, line/area and radar secondary axes have a caption; for treemaps both casts
             // yield null and no caption is written.
-            PropertyChartLabel _label = null;
-            _label = (secondaryCategoryAxis as PropertyCategoryAxisY)?.Label;
-            _label ??= (secondaryCategoryAxis as PropertyCategoryAxisYRadar)?.Label;
+            PropertyChartLabel secondaryAxisLabel = (secondaryCategoryAxis as PropertyCategoryAxisY)?.Label;
+            secondaryAxisLabel ??= (secondaryCategoryAxis as PropertyCategoryAxisYRadar)?.Label;
 
-            if (!string.IsNullOrEmpty(zLabel) && _label != null)
+            if (!string.IsNullOrEmpty(zLabel) && secondaryAxisLabel != null)
             {
                 // here for bar, 3B bar, stacked area, stacked line
-                _label.Contents = zLabel;
+                secondaryAxisLabel.Contents = zLabel;
             }
         }
 

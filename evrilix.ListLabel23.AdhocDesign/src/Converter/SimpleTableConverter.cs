@@ -48,16 +48,16 @@ namespace evrilix.ListLabel23.AdhocDesign.Converter
                     //do general page settings
                     _utils.SetGeneralProjectLayoutProperties(llProj, project.Layout);
 
-                    Size paperSizeInThreetieths = llProj.Regions[0].Paper.Extent.Get();
+                    Size paperSize = llProj.Regions[0].Paper.Extent.Get();
 
-                    _design = _context.DesignProvider.CreateDesignInstance<ITableDesign>(project.ProjectTypeCode, project.Layout.DesignScheme, paperSizeInThreetieths);
+                    _design = _context.DesignProvider.CreateDesignInstance<ITableDesign>(project.ProjectTypeCode, project.Layout.DesignScheme, paperSize);
                     _design.InitializeRenderState(_state);
 
                     // A project with no source table is still saved as a valid, empty layout file,
                     // and the result reports no parameters.
                     if(project.TableDefinition == null || string.IsNullOrEmpty(project.TableDefinition.SourceTablePath))
                     {
-                        _utils.RenderEmptyProject(llProj.Objects, paperSizeInThreetieths);
+                        _utils.RenderEmptyProject(llProj.Objects, paperSize);
                         llProj.Save();
                         return result;
                     }

@@ -74,8 +74,8 @@ namespace evrilix.ListLabel23.AdhocDesign.Designs
         private static IAdhocDesignProvider CreateStaticInstance()
         {
             var result = new DefaultAdhocDesignProvider();
-            result.RegisterDesignFactory("SimpleTable", p => new DefaultTableDesign(p));
-            result.RegisterDesignFactory("SimpleChart", _ => new DefaultChartDesign());
+            result.RegisterDesignFactory(ObjectModel.AdhocProject.PROJECTTYPE_SIMPLETABLE, p => new DefaultTableDesign(p));
+            result.RegisterDesignFactory(ObjectModel.AdhocProject.PROJECTTYPE_SIMPLECHART, _ => new DefaultChartDesign());
             return result;
         }
     }

@@ -45,7 +45,7 @@ namespace evrilix.ListLabel23.AdhocDesign.SessionHandling
                                                    // Set, stay usable.
                                                    if (args.RemovedReason == CacheEntryRemovedReason.Expired)
                                                    {
-                                                       ((args.CacheItem.Value as IDisposable) as IDisposable)?.Dispose();
+                                                       (args.CacheItem.Value as IDisposable)?.Dispose();
                                                    }
                                                }
                        };
