@@ -368,9 +368,9 @@ public class Android : TerminalAdapter
                 subDir.Delete(true);
             }
             string[] fileNames = System.IO.Directory.GetFiles(loadFolder, "*.*");
-            foreach (var i in fileNames)
+            foreach (var fileName in fileNames)
             {
-                File.Delete(i);
+                File.Delete(fileName);
             }
         }
         else

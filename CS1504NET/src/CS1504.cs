@@ -62,18 +62,18 @@ namespace CS1504NET
         //Resets the scanner to its default settings
         protected bool setDefaults()
         {
-            bool retVol;
+            bool retVal;
 
             if (Opticon.csp2.SetDefaults() == 0)
             {
-                retVol = true;
+                retVal = true;
             }
             else
             {
-                retVol = false;
+                retVal = false;
             }
 
-            return retVol;
+            return retVal;
 
         }
 
@@ -120,7 +120,7 @@ namespace CS1504NET
         //Clears the barcode buffer in the scanner 
         public override bool ClearData()
         {
-            bool retVol;
+            bool retVal;
             // This waits for the pause left by the previous read or clear, then opens a new
             // one-second pause after this command.
             TimerWait();
@@ -130,7 +130,7 @@ namespace CS1504NET
             switch (stat)
             {
                 case STATUS_OK:
-                    retVol = true;
+                    retVal = true;
                     break;
                 case COMMUNICATIONS_ERROR:
                     throw new ScannerException("Scanner meldet einen Fehler in der Kommunikation");
@@ -141,16 +141,16 @@ namespace CS1504NET
                 case GENERAL_ERROR:
                     throw new ScannerException("Scanner meldet einen allgemeinen Fehler");
                 default:
-                    retVol = false;
+                    retVal = false;
                     break;
             }
-            return retVol;
+            return retVal;
         }
 
         //Closes the com port conenction to the scanner 
         public override bool CloseConn()
         {
-            bool retVol;
+            bool retVal;
 
             // Restore is called without a timer wait. Unlisted nonzero statuses return false.
             int stat = Opticon.csp2.Restore();
@@ -159,7 +159,7 @@ namespace CS1504NET
             switch (stat)
             {
                 case STATUS_OK:
-                    retVol = true;
+                    retVal = true;
                     break;
                 case COMMUNICATIONS_ERROR:
                     throw new ScannerException("Scanner meldet einen Fehler in der Kommunikation");
@@ -170,17 +170,17 @@ namespace CS1504NET
                 case GENERAL_ERROR:
                     throw new ScannerException("Scanner meldet einen allgemeinen Fehler");
                 default:
-                    retVol = false;
+                    retVal = false;
                     break;
             }
-            return retVol;
+            return retVal;
 
         }
 
         //Checks if there is data in the scanner, only works with poll sync comtype 
         public override bool DataAvailable()
         {
-            bool retVol;
+            bool retVal;
             // No timer wait runs here, so this call can fall inside the one-second pause after a
             // read or clear.
             var stat = Opticon.csp2.DataAvailable();
@@ -188,10 +188,10 @@ namespace CS1504NET
             switch (stat)
             {
                 case DATA_AVAILABLE:
-                    retVol = true;
+                    retVal = true;
                     break;
                 case NO_DATA_AVAILABLE:
-                    retVol = false;
+                    retVal = false;
                     break;
                 case COMMUNICATIONS_ERROR:
                     throw new ScannerException("Scanner meldet einen Fehler in der Kommunikation");
@@ -206,14 +206,14 @@ namespace CS1504NET
                     // failure.
                     throw new ScannerException("Unbekannte Fehler");
             }
-            return retVol;
+            return retVal;
 
         }
 
         //Reads a parameter of the scanner
         public override string GetParam(int param)
         {
-            string retVol;
+            string retVal;
 
             int stat = 0;
             string strWert = null;
@@ -228,9 +228,9 @@ namespace CS1504NET
                     TimerStart();
                     if (stat >= 0)
                     {
-                        string pStr = "";
-                        stat = Opticon.csp2.GetDeviceId(ref pStr);
-                        strWert = pStr;
+                        string deviceId = "";
+                        stat = Opticon.csp2.GetDeviceId(ref deviceId);
+                        strWert = deviceId;
                     }
                     stat = 0;
                     break;
@@ -278,7 +278,7 @@ namespace CS1504NET
             // Any nonzero status throws. This method never returns null because of an error code.
             if (stat == 0)
             {
-                retVol = strWert;
+                retVal = strWert;
             }
             else
             {
@@ -308,7 +308,7 @@ namespace CS1504NET
                 }
             }
 
-            return retVol;
+            return retVal;
 
         }
 
@@ -338,7 +338,7 @@ namespace CS1504NET
         //Opens the scanner connection for use 
         public override bool OpenConn()
         {
-            bool retVol;
+            bool retVal;
 
             long statusCode = Opticon.csp2.Init(Conversions.ToInteger(pComPort));
 
@@ -349,7 +349,7 @@ namespace CS1504NET
             {
                 case 2L:
                     {
-                        retVol = true;
+                        retVal = true;
                         break;
                     }
                 case 0L:
@@ -362,12 +362,12 @@ namespace CS1504NET
                     }
                 default:
                     {
-                        retVol = false;
+                        retVal = false;
                         break;
                     }
             }
 
-            return retVol;
+            return retVal;
 
         }
 
@@ -378,21 +378,21 @@ namespace CS1504NET
             get
             {
                 TimerWait();
-                int retVol;
+                int retVal;
                 int stat = Opticon.csp2.ReadData();
                 TimerStart();
                 // A positive result is the number of stored records. Zero means the buffer is
                 // empty, and negative values are error codes.
                 if (stat > 0)
                 {
-                    retVol = stat;
+                    retVal = stat;
                 }
                 else
                 {
                     switch (stat)
                     {
                         case STATUS_OK:
-                            retVol = 0;
+                            retVal = 0;
                             break;
                         case COMMUNICATIONS_ERROR:
                             throw new ScannerException("Scanner meldet einen Fehler in der Kommunikation");
@@ -407,7 +407,7 @@ namespace CS1504NET
 
                     }
                 }
-                return retVol;
+                return retVal;
             }
         }
 
@@ -539,21 +539,21 @@ namespace CS1504NET
         //Reads all data in the barcode buffer and appends it to the datatable
         public override bool ReadAll()
         {
-            bool retVol;
+            bool retVal;
 
-            var lossbag = false;
+            var isError = false;
             // Reading this property runs ReadData and opens a one-second pause. The record count
             // therefore comes from the same read as the packets fetched below.
-            int x = pAnzahlSaetze;
+            int anzahl = pAnzahlSaetze;
 
-            if (x > 0)
+            if (anzahl > 0)
             {
                 // The table is cleared only when records exist. If the count is zero, the rows
                 // from the previous read stay in place.
                 inhaltAll.Rows.Clear();
                 int statusCode;
                 Opticon.csp2.BarCodeDataPacket pBarcodePacket = new Opticon.csp2.BarCodeDataPacket();
-                for (int i = 0, loopTo = x - 1; i <= loopTo; i++)
+                for (int i = 0, loopTo = anzahl - 1; i <= loopTo; i++)
                 {
                     try
                     {
@@ -566,7 +566,7 @@ namespace CS1504NET
                         // the packet object is reused.
                         statusCode = 0;
                         pBarcodePacket.dtTimestamp = Conversions.ToDate("01/01/2009 12:00:00");
-                        lossbag = true;
+                        isError = true;
                     }
 
 
@@ -591,31 +591,31 @@ namespace CS1504NET
                             default:
                                 // An unlisted negative status stops the loop. The rows added so
                                 // far stay in the table.
-                                retVol = false;
-                                return retVol;
+                                retVal = false;
+                                return retVal;
                         }
                     }
                 }
-                if (lossbag)
+                if (isError)
                 {
                     // This is thrown only after every record has been added. Callers catching it
                     // still find all rows in inhaltAll.
                     throw new ScannerException("LOW POWER");
                 }
-                retVol = true;
+                retVal = true;
             }
             else
             {
-                retVol = false;
+                retVal = false;
             }
-            return retVol;
+            return retVal;
 
         }
 
         //Sets a parameter
         public override bool SetParam(int param, string wert)
         {
-            bool retVol;
+            bool retVal;
 
             int stat = 0;
             //this is that the scanner can work with the parameter, it saves the passed value as a byte array
@@ -663,7 +663,7 @@ namespace CS1504NET
             switch (stat)
             {
                 case STATUS_OK:
-                    retVol = true;
+                    retVal = true;
                     break;
                 case COMMUNICATIONS_ERROR:
                     throw new ScannerException("Scanner meldet einen Fehler in der Kommunikation");
@@ -684,10 +684,10 @@ namespace CS1504NET
                 case ACCESS_DENIED:
                     throw new ScannerException("Scanner meldet: Zugriff verweigert");
                 default:
-                    retVol = false;
+                    retVal = false;
                     break;
             }
-            return retVol;
+            return retVal;
 
 
         }
@@ -715,7 +715,7 @@ namespace CS1504NET
         //Sets the time of the scanner
         public override bool SetTime(DateTime datum)
         {
-            bool retVol;
+            bool retVal;
 
             // This is not preceded by TimerWait or WakeUp, unlike GetTime.
             int stat = Opticon.csp2.SetTime(datum);
@@ -723,7 +723,7 @@ namespace CS1504NET
             switch (stat)
             {
                 case STATUS_OK:
-                    retVol = true;
+                    retVal = true;
                     break;
                 case COMMUNICATIONS_ERROR:
                     throw new ScannerException("Scanner meldet einen Fehler in der Kommunikation");
@@ -734,17 +734,17 @@ namespace CS1504NET
                 case GENERAL_ERROR:
                     throw new ScannerException("Scanner meldet einen allgemeinen Fehler");
                 default:
-                    retVol = false;
+                    retVal = false;
                     break;
             }
 
-            return retVol;
+            return retVal;
         }
 
         //Gets the time of the scanner
         public override DateTime GetTime()
         {
-            var retVol = default(DateTime);
+            var retVal = default(DateTime);
             TimerWait();
             Opticon.csp2.WakeUp();
             try
@@ -752,16 +752,16 @@ namespace CS1504NET
                 // An exception from GetTime is handled as a low battery. The method then returns a
                 // fixed date and shows a modal message box, which blocks until the user dismisses
                 // it.
-                Opticon.csp2.GetTime(ref retVol);
+                Opticon.csp2.GetTime(ref retVal);
             }
             catch (Exception ex)
             {
-                retVol = Conversions.ToDate("01/01/2009 12:00:00");
+                retVal = Conversions.ToDate("01/01/2009 12:00:00");
                 Interaction.Beep();
                 Interaction.MsgBox("Scanner meldet schwache Batterie. Bitte wechseln Sie die Batterie und stellen die Uhrzeit neu.\r\nAchtung: Durch die schwache Batterie kann das Scan-Datum nicht korrekt dargestellt werden", MsgBoxStyle.Critical, "Warnung");
             }
 
-            return retVol;
+            return retVal;
 
         }
 
@@ -780,7 +780,7 @@ namespace CS1504NET
         public override bool SetMultParam(Dictionary<int, string> paramValues)
         {
 
-            bool retVol = true;
+            bool retVal = true;
             if (paramValues.Count > 0)
             {
                 // The entries are applied in dictionary order, and the loop stops at the first
@@ -790,7 +790,7 @@ namespace CS1504NET
 
                     if (!SetParam(pair.Key, pair.Value))
                     {
-                        retVol = false;
+                        retVal = false;
                         break;
                     }
                 }
@@ -800,7 +800,7 @@ namespace CS1504NET
                 // An empty dictionary throws here instead of returning true.
                 throw new WrongParameterException("Es wurden keine Parameter übergeben!");
             }
-            return retVol;
+            return retVal;
 
 
         }

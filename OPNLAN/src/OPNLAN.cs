@@ -13,7 +13,7 @@ public class OPNLAN : CollectorAdapter
 
     bool debugging = false;
     DataTable inhaltAll = null;
-    int count = 1;
+    int messageCount = 1;
     public override bool pDebugging { get => debugging; set => debugging = value; }
     public override DataTable pInhaltAll { get => inhaltAll; }
     /// <summary>
@@ -120,18 +120,18 @@ public class OPNLAN : CollectorAdapter
             // the false return.
             mqttClient.Connect(mqttClientId, user, password, withSSL, maxWaitInSec);
             mqttClient.Subscribe(new[] { "ixsania/opndock/scan" }, new byte[] { MqttMsgBase.QOS_LEVEL_EXACTLY_ONCE });
-            int countdown = 0;
+            int lastCount = 0;
 
             // Polls once per second: the loop ends only after a full second in which no message
-            // raised count. At least one second always passes, since countdown starts at 0 and
-            // count at 1.
+            // raised messageCount. At least one second always passes, since lastCount starts at 0
+            // and messageCount at 1.
             while (true)
             {
-                if (countdown == count)
+                if (lastCount == messageCount)
                 {
                     break;
                 }
-                countdown = count;
+                lastCount = messageCount;
                 Thread.Sleep(1000);
             }
             mqttClient.Disconnect();
@@ -154,7 +154,7 @@ public class OPNLAN : CollectorAdapter
     {
         // Incremented on the client's receive thread and read by the ReadAll loop without locking;
         // any message, even one that yields no rows, keeps the wait going.
-        count++;
+        messageCount++;
         var receivedMessage = (Encoding.UTF8.GetString(e.Message));
         // Only CRLF separates records; a payload using bare LF stays one line and is split by ';'
         // as a whole.

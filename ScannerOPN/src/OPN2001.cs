@@ -313,50 +313,50 @@ namespace ScannerOPN
 
             set
             {
-                int Value;
+                int baudCode;
                 // Baud rates map to device codes 3 to 9; any other rate throws and baudRate is
                 // left unchanged.
                 switch (value)
                 {
                     case 300:
                         {
-                            Value = 3;
+                            baudCode = 3;
                             break;
                         }
 
                     case 600:
                         {
-                            Value = 4;
+                            baudCode = 4;
                             break;
                         }
 
                     case 1200:
                         {
-                            Value = 5;
+                            baudCode = 5;
                             break;
                         }
 
                     case 2400:
                         {
-                            Value = 6;
+                            baudCode = 6;
                             break;
                         }
 
                     case 4800:
                         {
-                            Value = 7;
+                            baudCode = 7;
                             break;
                         }
 
                     case 9600:
                         {
-                            Value = 8;
+                            baudCode = 8;
                             break;
                         }
 
                     case 19200:
                         {
-                            Value = 9;
+                            baudCode = 9;
                             break;
                         }
 
@@ -365,7 +365,7 @@ namespace ScannerOPN
                             throw new ScannerInterface.WrongParameterException("Falsche Baud-Wert");
                         }
                 }
-                byte[] wert = BitConverter.GetBytes(Value);
+                byte[] wert = BitConverter.GetBytes(baudCode);
                 int ret = 0;
 
                 // ret is always 0 here, so the rate is only stored and never sent to the device.
@@ -534,7 +534,7 @@ namespace ScannerOPN
         {
             bool result;
 
-            int warte_logo = 0;
+            int versuche = 0;
             int anzahl;
             // ReadData is tried up to six times while it returns -1; any other value, including
             // other negative codes, ends the loop at once.
@@ -544,9 +544,9 @@ namespace ScannerOPN
                 if (anzahl != -1)
                     break;
                 
-                warte_logo += 1;
+                versuche += 1;
             }
-            while (!(warte_logo > 5));
+            while (!(versuche > 5));
             // The table is emptied even when no record could be read, so after a failed read
             // pInhaltAll holds no rows.
             inhaltAll.Clear();
