@@ -17,7 +17,7 @@ namespace AddOnGalviZa
             string loginUrl;
             string loginUserId;
             string loginPassword;
-            string loginJasonString;
+            string loginJsonString;
             public class articles
             {
                 public string article { get; set; }
@@ -25,7 +25,7 @@ namespace AddOnGalviZa
             }
             public AddOn()
             {
-                loginJasonString = "{\"user\":\"@1\",\"pwd\":\"@2\",\"articles\": [@3]}";
+                loginJsonString = "{\"user\":\"@1\",\"pwd\":\"@2\",\"articles\": [@3]}";
             }
 	#endregion
 	#region "IAddOn"
@@ -79,7 +79,7 @@ namespace AddOnGalviZa
                 fName = "getToken";
                 // Only the exact status text "success" counts as success; any other or absent
                 // status returns false, while retMessage still carries the shop's "msg".
-                if (callJason(loginUrl, loginJasonString, items, ref retMessage) == "success")
+                if (callJson(loginUrl, loginJsonString, items, ref retMessage) == "success")
                 {
                     sendData = true;
                 }
@@ -122,7 +122,7 @@ namespace AddOnGalviZa
             return Article;
 
         }
-        private string callJason(string Url, string JsonString, List<string> items, ref string retMsg)
+        private string callJson(string Url, string JsonString, List<string> items, ref string retMsg)
         {
             Uri uri = new Uri(Url);
             // Placeholders are swapped by plain text replacement, in the order @1, @2, @3; an @

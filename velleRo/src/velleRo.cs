@@ -254,11 +254,11 @@ namespace velleRo
             // indexing throws.
             if (sPfad != null & sDateiname != null)
             {
-                string[] array = sPfad.Split(',');
-                string[] array2 = sDateiname.Split(',');
-                int num = array2.Length - 1;
+                string[] pfade = sPfad.Split(',');
+                string[] dateinamen = sDateiname.Split(',');
+                int num = dateinamen.Length - 1;
                 for (int i = 0; i <= num; i = checked(i + 1))
-                    mailMessage.Attachments.Add(new Attachment(array[i] + array2[i]));
+                    mailMessage.Attachments.Add(new Attachment(pfade[i] + dateinamen[i]));
             }
             mailMessage.Subject = sMailBetreff;
             mailMessage.Body = sMailText;
