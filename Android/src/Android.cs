@@ -262,10 +262,9 @@ public class Android : TerminalAdapter
             }
 
             sourcePath = sourcePath.Replace(@"\", "/");
-            char trimmer = '\\';
             // A trailing backslash is removed because, followed by the closing quote, it would
             // escape that quote in the argument string.
-            if (destinationPath.EndsWith(@"\")) { destinationPath = destinationPath.TrimEnd(trimmer); }
+            if (destinationPath.EndsWith(@"\")) { destinationPath = destinationPath.TrimEnd('\\'); }
             string dPath = "'" + destinationPath + "'";
             // Single quotes become double quotes, so the destination is passed to adb as one
             // quoted Windows argument.

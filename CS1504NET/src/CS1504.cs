@@ -698,7 +698,7 @@ namespace CS1504NET
             //converts the string that was passed in a seperat char for every letter 
             char[] charArr = wert.ToCharArray();
             //byte array for the return with 2 bytes per character
-            byte[] bytes = new byte[(Convert.ToInt32(charArr.Length) * 2 - 1) + 1];
+            byte[] bytes = new byte[(charArr.Length * 2 - 1) + 1];
             //loops through every char and writes its value in the byte array
 
             for (int i = 0, loopTo = charArr.Length - 1; i <= loopTo; i++)

@@ -147,7 +147,7 @@ namespace ScannerComDevice
                 // Accepts COM1 to COM255; a non-numeric string makes Convert.ToInt32 throw instead
                 // of WrongParameterException.
                 if (Convert.ToInt32(value) > 0 & Convert.ToInt32(value) <= 255)
-                    comPort = (int)Convert.ToInt32(value);
+                    comPort = Convert.ToInt32(value);
                 else
                     throw new WrongParameterException("Der COM-Port ist ungültig.");
             }

@@ -294,11 +294,11 @@ namespace ScannerOPN
                 var wert = Opticon.csp2.ReadData();
                 if (wert >= 0)
                 {
-                    anzahlSaetze = Conversions.ToInteger(wert);
+                    anzahlSaetze = wert;
                 }
                 else
                 {
-                    throw BestimmeException(Conversions.ToInteger(wert));
+                    throw BestimmeException(wert);
                 }
                 return anzahlSaetze;
             }
@@ -567,9 +567,7 @@ namespace ScannerOPN
                     catch (Exception ex)
                     {
                         isError = true;
-                        var dt = default(DateTime);
-                        dt = new DateTime(2000, 1, 1, 12, 0, 0);
-                        inhaltAll.Rows.Add(dt, paket.strBarData, paket.strId, comPort);
+                        inhaltAll.Rows.Add(new DateTime(2000, 1, 1, 12, 0, 0), paket.strBarData, paket.strId, comPort);
                     }
                 }
 
@@ -755,7 +753,7 @@ namespace ScannerOPN
                 // CopyArray trims the array to the number of matches plus one, so the result
                 // always ends with one null entry, e.g. two matching ports give a three-element
                 // array.
-                comports = (string[])Utils.CopyArray((Array)comports, new string[Conversions.ToInteger(i) + 1]);
+                comports = (string[])Utils.CopyArray(comports, new string[Conversions.ToInteger(i) + 1]);
             }
             catch (ManagementException ex)
             {

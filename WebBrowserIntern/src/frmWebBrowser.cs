@@ -573,7 +573,7 @@ namespace WebBrowserIntern
             {
                 string sFrmOut = _Url;
                 foreach (DataRow R in _Datatable.Rows)
-                    sFrmOut = Conversions.ToString(sFrmOut + R[0] + "=" + R[1] + "&");
+                    sFrmOut = sFrmOut + R[0] + "=" + R[1] + "&";
                 StartBrowser(sFrmOut);
                 // The form closes because the page is handed to the system browser.
                 Close();

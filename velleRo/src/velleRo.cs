@@ -94,14 +94,12 @@ namespace velleRo
                 catch (FormatException ex)
                 {
                     ProjectData.SetProjectError(ex);
-                    FormatException ex2 = ex;
-                    throw new ArgumentException("Die Adresse hat das falsche Format", ex2);
+                    throw new ArgumentException("Die Adresse hat das falsche Format", ex);
                 }
-                catch (Exception ex3)
+                catch (Exception ex)
                 {
-                    ProjectData.SetProjectError(ex3);
-                    Exception ex4 = ex3;
-                    throw new ArgumentException("Es wurde keine Adresse angegeben", ex4);
+                    ProjectData.SetProjectError(ex);
+                    throw new ArgumentException("Es wurde keine Adresse angegeben", ex);
                 }
             }
         }
@@ -123,14 +121,12 @@ namespace velleRo
                 catch (FormatException ex)
                 {
                     ProjectData.SetProjectError(ex);
-                    FormatException ex2 = ex;
-                    throw new ArgumentException("Die Adresse hat das falsche Format", ex2);
+                    throw new ArgumentException("Die Adresse hat das falsche Format", ex);
                 }
-                catch (Exception ex3)
+                catch (Exception ex)
                 {
-                    ProjectData.SetProjectError(ex3);
-                    Exception ex4 = ex3;
-                    throw new ArgumentException("Es wurde keine Adresse angegeben", ex4);
+                    ProjectData.SetProjectError(ex);
+                    throw new ArgumentException("Es wurde keine Adresse angegeben", ex);
                 }
             }
         }
