@@ -322,8 +322,8 @@ public class Android : TerminalAdapter
         string output = "";
         switch (param)
         {
-            // Only parameter 1002 (device ID) is supported; any other value throws.
-            case 1002:
+            // Only LOCAL_ID (device ID) is supported; any other value throws.
+            case SerialParameters.LOCAL_ID:
                 //DeviceInfo
                 string args2 = "devices -l";
                 string output1 = ShellExecute("adb.exe", args2);

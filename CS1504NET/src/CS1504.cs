@@ -64,7 +64,7 @@ namespace CS1504NET
         {
             bool retVal;
 
-            if (Opticon.csp2.SetDefaults() == 0)
+            if (Opticon.csp2.SetDefaults() == STATUS_OK)
             {
                 retVal = true;
             }
@@ -220,7 +220,7 @@ namespace CS1504NET
 
             switch (param)
             {
-                case 1002: // device id
+                case SerialParameters.LOCAL_ID: // device id
                     TimerWait();
                     // ReadData runs before GetDeviceId. stat is then forced to 0, so a failed ID
                     // read returns the current strWert and does not throw.
@@ -232,7 +232,7 @@ namespace CS1504NET
                         stat = Opticon.csp2.GetDeviceId(ref deviceId);
                         strWert = deviceId;
                     }
-                    stat = 0;
+                    stat = STATUS_OK;
                     break;
                 case 1008:
 
@@ -249,7 +249,7 @@ namespace CS1504NET
                     if (stat >= 0)
                     {
                         strWert = sbuilder.ToString();
-                        stat = 0;
+                        stat = STATUS_OK;
                     }
                     break;
                 case 38: // scanner name
@@ -276,7 +276,7 @@ namespace CS1504NET
             }
 
             // Any nonzero status throws. This method never returns null because of an error code.
-            if (stat == 0)
+            if (stat == STATUS_OK)
             {
                 retVal = strWert;
             }
@@ -564,7 +564,7 @@ namespace CS1504NET
                         // When GetPacket throws, the row is still added. It gets a fixed timestamp
                         // and keeps the barcode and type fields of the previous packet, because
                         // the packet object is reused.
-                        statusCode = 0;
+                        statusCode = STATUS_OK;
                         pBarcodePacket.dtTimestamp = Conversions.ToDate("01/01/2009 12:00:00");
                         isError = true;
                     }

@@ -29,7 +29,7 @@ public class OPNLAN : CollectorAdapter
         //Params sind festgelegt
         switch (param)
         {
-            case 1002:
+            case SerialParameters.LOCAL_ID:
                 return "0000000000OPNLAN"; 
 
             default:

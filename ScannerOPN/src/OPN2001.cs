@@ -185,7 +185,7 @@ namespace ScannerOPN
             string wert = null;
             switch (param)
             {
-                case 1002:
+                case ScannerInterface.SerialParameters.LOCAL_ID:
                     {
                         // ReadData is called before the device id is read; its result and that of
                         // GetDeviceId are overwritten, so this case never throws.
