@@ -25,10 +25,10 @@ namespace evrilix.ListLabel23.Web
         {
             // The static constructor wires the controller event to this class once, so every
             // viewer request is routed to OnListLabelRequest.
-            Html5ViewerController.OnListLabelRequest += ReportViewController_OnListLabelRequest;
+            Html5ViewerController.OnListLabelRequest += Html5ViewerController_OnListLabelRequest;
         }
 
-        internal static void ReportViewController_OnListLabelRequest(object sender, ListLabelRequestEventArgs e)
+        internal static void Html5ViewerController_OnListLabelRequest(object sender, ListLabelRequestEventArgs e)
         {
             if (OnListLabelRequest != null)
             { 

@@ -19,8 +19,8 @@ namespace evrilix.ListLabel23.Web
     public static string GetAbsoluteUrl(HttpContextBase httpContext, string fileUrl)
     {
       var url = httpContext.Request.Url;
-      UrlHelper url2 = new UrlHelper(httpContext.Request.RequestContext);
-      var relativeUrl = url2.Content(fileUrl);
+      UrlHelper urlHelper = new UrlHelper(httpContext.Request.RequestContext);
+      var relativeUrl = urlHelper.Content(fileUrl);
       return (WebHelper.GetServerAdress(httpContext).TrimEnd('/') + relativeUrl);
     }
 

@@ -167,11 +167,11 @@ namespace evrilix.ListLabel23.Web.Html5Viewer
 							else
 							{
 								//Step deeper
-								var hasListChildren = (currentDepends as Dictionary<string, System.Collections.IEnumerable>).First();
+								var firstChild = (currentDepends as Dictionary<string, System.Collections.IEnumerable>).First();
 								// If the children are plain lists, this is the last level: the
 								// lists of all selected branches are merged into one candidate key
 								// list.
-								if (hasListChildren.Value.GetType().IsAssignableFrom(typeof(List<string>)))
+								if (firstChild.Value.GetType().IsAssignableFrom(typeof(List<string>)))
 								{
 									var result = new List<string>();
 									foreach (var dependendBuffer in flattenedChain as Dictionary<string, System.Collections.IEnumerable>)

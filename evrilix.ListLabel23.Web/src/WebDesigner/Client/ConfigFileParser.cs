@@ -178,10 +178,10 @@ namespace evrilix.ListLabel23.Web.WebDesigner.Client
                 {
                     this.ServerSetupFileVersion = System.Version.Parse(tmpVersionString);
                 }
-                string tmpSDManager = GetTextFromXmlNode(doc, "SetDesignerGUIDUrl");
-                if (tmpSDManager != null)
+                string setDesignerGuidUrl = GetTextFromXmlNode(doc, "SetDesignerGUIDUrl");
+                if (setDesignerGuidUrl != null)
                 {
-                    _setDesignerGUIDUrl = tmpSDManager;
+                    _setDesignerGUIDUrl = setDesignerGuidUrl;
                 }
                 this.RenewInstanceLifetimeUrl = this.GetTextFromXmlNode(doc, "RenewInstanceLifetimeUrl");
                 if (this.RenewInstanceLifetimeUrl != null)

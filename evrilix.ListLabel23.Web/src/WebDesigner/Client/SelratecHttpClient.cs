@@ -218,14 +218,14 @@ namespace evrilix.ListLabel23.Web.WebDesigner.Client
             {
                 lock (_lock)
                 {
-                    using (var streamWriter = request.GetRequestStream())
+                    using (var requestStream = request.GetRequestStream())
                     {
                         // The JSON path writes through a StreamWriter and does not apply the write
                         // timeout. StreamWriter's default UTF-8 encoding adds no byte-order mark,
                         // so the byte count still matches ContentLength.
                         if (postDataIsJson)
                         {
-                            using (var sw = new StreamWriter(streamWriter))
+                            using (var sw = new StreamWriter(requestStream))
                             {
                                 sw.Write(postData);
                                 sw.Flush();
@@ -234,10 +234,10 @@ namespace evrilix.ListLabel23.Web.WebDesigner.Client
                         }
                         else
                         {
-                            streamWriter.WriteTimeout = _writeTimeoutMilliSeconds;
-                            streamWriter.Write(data, 0, data.Length);
-                            streamWriter.Flush();
-                            streamWriter.Close();
+                            requestStream.WriteTimeout = _writeTimeoutMilliSeconds;
+                            requestStream.Write(data, 0, data.Length);
+                            requestStream.Flush();
+                            requestStream.Close();
                         }
 
                         // The response is requested only after the request stream has been closed,

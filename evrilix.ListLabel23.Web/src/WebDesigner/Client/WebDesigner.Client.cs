@@ -301,12 +301,12 @@ namespace evrilix.ListLabel23.Web.WebDesigner.Client
             }
 
             this._cachedRows.Clear();
-            bool mightHaveMoreRows = false;
-            // The flag name is inverted: the loop ends once the flag becomes true, which happens
+            bool allRowsFetched = false;
+            // The loop ends once the flag becomes true, which happens
             // when the server says no more rows may follow or sends an empty batch. The same
             // parameters and iterator guid are sent with every batch, so the server carries on
             // from where it stopped.
-            while (!mightHaveMoreRows)
+            while (!allRowsFetched)
             {
                 var response = this._client.PostAsJson(parameters, "GetNextRowsForTable", _client.DesignerInstanceID.ToString(), TableGuid, iteratorGuid, true.ToString());
 
@@ -325,7 +325,7 @@ namespace evrilix.ListLabel23.Web.WebDesigner.Client
 
                     if (!result.MightHaveMoreRows || result.Rows.Count == 0)
                     {
-                        mightHaveMoreRows = true;
+                        allRowsFetched = true;
                     }
                 }
                 else

@@ -218,7 +218,7 @@ namespace evrilix.ListLabel23.Web.WebDesigner.Client
         }
 
         /// <summary>
-        /// Adds each translation under its integer key type into the designer dictionary.
+        /// Adds each translation under its LCID into the designer dictionary.
         /// </summary>
         private void ApplyTranslationDictionary(Dictionary<int, Dictionary<string, string>> translations, IQueryableTranslationList dictionary)
         {
@@ -229,12 +229,12 @@ namespace evrilix.ListLabel23.Web.WebDesigner.Client
 
             foreach (var kvp in translations)
             {
-                int keyType = kvp.Key;
+                int lcid = kvp.Key;
                 foreach (var translation in kvp.Value)
                 {
                     string key = translation.Key;
                     string translatedValue = translation.Value;
-                    ((ITranslationList)dictionary).Add(key, translatedValue, keyType);
+                    ((ITranslationList)dictionary).Add(key, translatedValue, lcid);
                 }
             }
         }

@@ -519,27 +519,27 @@ namespace evrilix.ListLabel23.Web.WebDesigner.Server
 				}
 				else
 				{
-					ITableRow nContent = row.GetParentRow(relation);
-					if (nContent == null)
+					ITableRow foundParentRow = row.GetParentRow(relation);
+					if (foundParentRow == null)
 					{
 						return null;
 					}
 					else
 					{
-						parentRow = new SerializableServerTableRow(nContent);
+						parentRow = new SerializableServerTableRow(foundParentRow);
 					}
 				}
 			}
 			else
 			{
-				ITableRow nContent = row.GetParentRow(relation);
-				if (nContent == null)
+				ITableRow foundParentRow = row.GetParentRow(relation);
+				if (foundParentRow == null)
 				{
 					return null;
 				}
 				else
 				{
-					parentRow = new SerializableServerTableRow(nContent);
+					parentRow = new SerializableServerTableRow(foundParentRow);
 				}
 			}
 
@@ -672,8 +672,8 @@ namespace evrilix.ListLabel23.Web.WebDesigner.Server
 				var table = tableWrapper as IAdvancedFiltering;
 
 				LlExpressionPart part = (LlExpressionPart)Convert.ToInt32(postData[0]);
-				object value = postData[1];
-				int state = Convert.ToInt32(postData[2]);
+				object parameterName = postData[1];
+				int argumentCount = Convert.ToInt32(postData[2]);
 
 				object[] filterParams = null;
 
@@ -683,11 +683,11 @@ namespace evrilix.ListLabel23.Web.WebDesigner.Server
 					filterParams = JArray.Load(reader).ToObject<object[]>();
 				}
 
-				object transform = table.TranslateFilterSyntax(part, ref value, state, filterParams);
+				object transform = table.TranslateFilterSyntax(part, ref parameterName, argumentCount, filterParams);
 
 				if (transform != null)
 				{
-					return Request.CreateResponse(HttpStatusCode.OK, new TransformedFilterSyntaxElement(transform.ToString(), value));
+					return Request.CreateResponse(HttpStatusCode.OK, new TransformedFilterSyntaxElement(transform.ToString(), parameterName));
 				}
 
 				return transform;
