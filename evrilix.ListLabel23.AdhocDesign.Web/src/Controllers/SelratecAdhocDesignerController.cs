@@ -301,7 +301,7 @@ namespace evrilix.ListLabel23.AdhocDesign.Web.Controllers
         /// </summary>
         private double HundredsOfInchToMm(double hundredsOfAnInch)
         {
-            return Math.Round((double)(hundredsOfAnInch * 0.254));
+            return Math.Round(hundredsOfAnInch * 0.254);
         }
 
 
@@ -381,7 +381,7 @@ namespace evrilix.ListLabel23.AdhocDesign.Web.Controllers
                     // then merged in after it.
                     writer.Write(System.IO.File.ReadAllText(file));
                     var projectJson = AdhocObjectJsonSerializer.Instance.EncodeJson(request.Project);
-                    ProjectMergeUtil.ExtendClassicProjectWithAdhocProject((TextWriter)writer, session.ProjectType, projectJson);
+                    ProjectMergeUtil.ExtendClassicProjectWithAdhocProject(writer, session.ProjectType, projectJson);
                     session.SaveProject(writer.ToString(), new SaveProjectContext(request.Project));
                 }
             }
