@@ -71,7 +71,7 @@ namespace evrilix.ListLabel23.Web {
           g.InterpolationMode = InterpolationMode.HighQualityBicubic;
           
           System.Drawing.Rectangle targetRectangle = new System.Drawing.Rectangle( 0, image.Size.Height, image.Size.Width, image.Size.Height);
-          int slice = ((int)image.Height * reflectivity / 255);
+          int slice = (image.Height * reflectivity / 255);
           System.Drawing.Image reflectedPart = new Bitmap( image.Width, slice);
           
           using (Graphics gReflection = Graphics.FromImage(reflectedPart))

@@ -340,8 +340,7 @@ namespace evrilix.ListLabel23.Web
 				       response.Content = new StreamContent(stream);
 				    }
                 
-                    var headerValue = new MediaTypeHeaderValue("text/html") { CharSet = "UTF-8" };
-                    response.Content.Headers.ContentType = headerValue;
+                    response.Content.Headers.ContentType = new MediaTypeHeaderValue("text/html") { CharSet = "UTF-8" };
                 }
 			
 				return response;
@@ -367,8 +366,7 @@ namespace evrilix.ListLabel23.Web
 			try
 			{
 				state.TriggerExport(target, data);
-				var msg = new HttpResponseMessage(HttpStatusCode.OK) { Content = new StringContent(string.Empty) };
-				return msg;
+				return new HttpResponseMessage(HttpStatusCode.OK) { Content = new StringContent(string.Empty) };
 			}
             catch (Exception exception)
             {

@@ -31,8 +31,7 @@ namespace evrilix.ListLabel23.Web
         objBuilder.MergeAttribute("height", viewerOptions.Height);
         objBuilder.AddCssClass(viewerOptions.CssClass);
         
-        TagBuilder paramBuilder = objBuilder;
-        paramBuilder.InnerHtml =
+        objBuilder.InnerHtml =
         WebHelper.ParamMaker("FileURL", VirtualPathUtility.ToAbsolute(viewerOptions.FileUrl)) + 
         WebHelper.ParamMaker("ShowExitButton", viewerOptions.ShowExitButton.ToString()) +
         WebHelper.ParamMaker("ToolbarEnabled", viewerOptions.ToolbarEnabled.ToString()) +

@@ -269,7 +269,7 @@ namespace evrilix.ListLabel23.Web.DataProviders
         {
             if (_enumerator != null)
             {
-                ((IDisposable)_enumerator).Dispose();
+                _enumerator.Dispose();
                 _enumerator = null;
             }
         }

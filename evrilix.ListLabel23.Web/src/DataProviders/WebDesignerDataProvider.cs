@@ -213,7 +213,7 @@ namespace evrilix.ListLabel23.Web.DataProviders
                     {
                         // Cross-provider relations are wrapped so that ICrossRelationProvider can
                         // find them later through OfType<ICrossProviderTableRelation>.
-                        _relations = nativeRelations.Select(relation => ((ITableRelation)this.RemapRelation(relation))).ToList();
+                        _relations = nativeRelations.Select(relation => this.RemapRelation(relation)).ToList();
                     }
                     else
                     {

@@ -95,8 +95,7 @@ namespace evrilix.ListLabel23.Web.WebDesigner.Client
             try
             {
 				// Only InvalidCastException is caught; invalid JSON or a null result still throws.
-				var result = JsonConvert.DeserializeObject<T>(_resultObj.ToString());
-				return result;
+				return JsonConvert.DeserializeObject<T>(_resultObj.ToString());
             }
             catch (InvalidCastException)
             {

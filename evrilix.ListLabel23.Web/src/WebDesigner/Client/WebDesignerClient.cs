@@ -420,7 +420,7 @@ namespace evrilix.ListLabel23.Web.WebDesigner.Client
         private void ListLabel_DefineDatastructure (object sender, DefineDatastructureEventArgs e)
         {
             // The stream is consumed from its current position each time the event fires.
-            e.LlCore.LlJobStateRestore((Stream)this._cachedLlJobState, JobStateFlags.Datasource | JobStateFlags.Structure);
+            e.LlCore.LlJobStateRestore(this._cachedLlJobState, JobStateFlags.Datasource | JobStateFlags.Structure);
         }
 
         private void ConfigureListLabel(bool allowFileReferences)
