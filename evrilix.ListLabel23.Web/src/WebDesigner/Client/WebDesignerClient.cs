@@ -439,11 +439,11 @@ namespace evrilix.ListLabel23.Web.WebDesigner.Client
             _ListLabel.Core.LlSetOption(246, 1);
             _ListLabel.Core.LlSetOption(LlOption.LL_OPTION_DESIGNER_NEW_PROJECT_ON_OPEN_ERROR, 1);
             _ListLabel.Core.LlSetOptionString(70, " ");
-            _ListLabel.Core.LlSetOption(117, 1);
-            _ListLabel.Core.LlSetOption(118, 1);
+            _ListLabel.Core.LlSetOption(LlConst.LL_OPTION_NOFAXVARS, 1);
+            _ListLabel.Core.LlSetOption(LlConst.LL_OPTION_NOMAILVARS, 1);
             _ListLabel.Core.LlSetOption(113, 0);
 
-            _ListLabel.Core.LlSetOption(137, 1);
+            _ListLabel.Core.LlSetOption(LlOption.NoPrinterPathCheck, 1);
 
             // Protects functions from the named extension module.
             this._ListLabel.Core.LlSetOptionString(LlOptionString.LL_OPTIONSTR_PROTECTED_FUNCTIONS, "^cmll23oc.llx");
