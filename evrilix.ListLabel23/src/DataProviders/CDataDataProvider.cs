@@ -177,9 +177,9 @@ namespace evrilix.ListLabel23.DataProviders
 		}
 
 		/// <summary>
-		/// Returns null when the connection string is null, or when the factory lookup or the
-		/// connection string assignment fails. In that case the error is only written to the
-		/// console.
+		/// Returns null when the connection string is null. When the factory lookup or the
+		/// connection string assignment fails, the error is written to the console and the
+		/// exception is rethrown.
 		/// </summary>
 		private static DbConnection CreateDbConnection(string providerName, string connectionString)
 		{
@@ -203,6 +203,7 @@ namespace evrilix.ListLabel23.DataProviders
 					}
 					// Display the exception message.
 					Console.WriteLine(e.Message);
+					throw;
 				}
 			}
 			return connection;
