@@ -59,13 +59,13 @@ namespace evrilix.ListLabel23.DataProviders
     public string QueryParameters  { get; set; }
 
     /// <summary>
-    /// The view runs only once, on the first access to Tables, Relations or GetTable.
-    /// QueryParameters and FlattenStructure must be set before that access. Later changes are
-    /// ignored.
+    /// The view runs on the first access to SupportsAnyBaseTable, Tables, Relations, GetTable or GetRelation,
+    /// and runs again on a later access only when that run threw. QueryParameters and FlattenStructure must
+    /// be set before that access. Later changes are ignored.
     /// </summary>
     private void Init()
     {
-      if (_initialized)
+      if (_initialized && _provider != null)
         return;
       _initialized = true;
 
@@ -79,6 +79,7 @@ namespace evrilix.ListLabel23.DataProviders
     {
       get
       {
+        Init();
         return ((IDataProvider)_provider).SupportsAnyBaseTable;
       }
     }
@@ -109,6 +110,7 @@ namespace evrilix.ListLabel23.DataProviders
 
     ITableRelation IDataProvider.GetRelation(string relationName)
     {
+      Init();
       return ((IDataProvider) _provider).GetRelation(relationName);
     }
 
