@@ -51,7 +51,8 @@ namespace evrilix.ListLabel23.DataProviders
 
       // The port is appended here, so ExecuteView builds on this rewritten ServerUrl. GetAllViews
       // must run before ExecuteView, and Port must be set before GetAllViews.
-      ServerUrl = ServerUrl + ":" + Port;
+      if(!ServerUrl.EndsWith(":" + Port))
+        ServerUrl = ServerUrl + ":" + Port;
       // This key range covers every document id that starts with "_design/", because '0' follows
       // '/' in ASCII. The range holds only design documents.
       string request = ServerUrl + "/" + DatabaseName + "/_all_docs?startkey=\"_design/\"&endkey=\"_design0\"&include_docs=true";
@@ -67,6 +68,8 @@ namespace evrilix.ListLabel23.DataProviders
       foreach (LitJson.JsonData item in jsonResult["rows"])
       {
         LitJson.JsonData doc = item["doc"];
+        if (!((System.Collections.IDictionary)doc).Contains("views"))
+          continue;
         // A design document can hold several views. Each view name yields one ViewInfo that
         // carries the id and revision of its document.
         foreach (object key in ((System.Collections.IDictionary)doc["views"]).Keys)
