@@ -141,7 +141,7 @@ namespace evrilix.ListLabel23.DataProviders
       // Handled by the proxy and never forwarded to the table; PrepareTable hands the flag on.
       if (option == TableOption.FilterIsTemporary)
       {
-        this.FilterIsTemporary = !(bool)value;
+        this.FilterIsTemporary = (bool)value;
         return 0;
       }
                
@@ -538,11 +538,11 @@ namespace evrilix.ListLabel23.DataProviders
         
         DataDefinitionModes parentMode = (DataDefinitionModes)parentRowMode;
         // When identifiers are known and none crosses a 1:1 relation, the DDM_IgnoreCrossProviders
-        // bit is cleared.
+        // bit is set.
         if (this.UsedIdentifiers != null && !this.UsedIdentifiersContain1To1Relations)
         {
           // DDM_IgnoreCrossProviders
-          parentMode &= ~(DataDefinitionModes.DDM_IgnoreCrossProviders );
+          parentMode |= DataDefinitionModes.DDM_IgnoreCrossProviders;
         }
         
         if (!hasCurrentRow)
