@@ -46,6 +46,7 @@ namespace evrilix.ListLabel23.DataProviders
 			set
 			{
 				_provider = null;
+				_initialized = false;
 				_dataSource = value;
 			}
 		}
