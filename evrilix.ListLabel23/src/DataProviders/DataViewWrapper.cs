@@ -403,7 +403,7 @@ namespace evrilix.ListLabel23.DataProviders
 						if (argumentCount == 3)
 							return String.Format("(SUBSTRING({0},{1},{2}))", arguments[0], start + 1, arguments[2]);
 						else
-							return String.Empty;
+							return null;
 					case "LEFT$":
 						return String.Format("(SUBSTRING({0},1,{1}))", arguments[0], arguments[1]);
 					case "LEN":
