@@ -1215,7 +1215,7 @@ namespace evrilix.ListLabel23.DataProviders
 			// substring test.
 			foreach (string advFilterFld in _advancedFilterColumns)
 			{
-				if (!joinedSelectFields.Contains(advFilterFld))
+				if (joinedSelectFields != "*" && !joinedSelectFields.Contains(advFilterFld))
 				{
 					joinedSelectFields = joinedSelectFields + ", " + advFilterFld;
 				}
