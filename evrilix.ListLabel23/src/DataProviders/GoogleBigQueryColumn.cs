@@ -16,8 +16,8 @@ namespace evrilix.ListLabel23.DataProviders
         public GoogleBigQueryColumn(string columnName, string dataType, object content)
         {
             ColumnName = columnName;
-            // A null cell throws here, because ToString is called on the content.
-            Content = content.ToString();
+            // A null cell keeps a null content; otherwise ToString is called on the content.
+            Content = content == null ? null : content.ToString();
             switch (dataType.ToUpperInvariant())
             {
                 case "STRING":
