@@ -158,9 +158,8 @@ namespace evrilix.ListLabel23.DataProviders
             if (init || !provider.JobIDs.ContainsKey(tableName))
             {
                 string url = String.Format("https://www.googleapis.com/bigquery/v2/projects/{0}/queries?access_token={1}", provider.ProjectId, provider.AuthToken);
-                // The query is put between single quotes as it stands, so a quote inside the query
-                // ends the JSON string early.
-                string data = "{'maxResults':" + maxResults + ", 'query': '" + query + "'}";
+                // The query is written as an escaped JSON string, so quotes inside the query are kept.
+                string data = "{\"maxResults\":" + maxResults + ", \"query\": " + new JsonData(query).ToJson() + "}";
 
                 string responseString;
                 try
@@ -172,23 +171,25 @@ namespace evrilix.ListLabel23.DataProviders
                     throw GoogleDataProviderHelper.GetLlExceptionForWebException(ex, true);
                 }
                 JsonData baseObj = JsonMapper.ToObject(responseString);
-                // Dictionary.Add throws if the key already exists, so a second init call for a
-                // table that already has a job id fails here.
-                provider.JobIDs.Add(tableName, baseObj["jobReference"]["jobId"].ToString());
+                // The stored job id for this table is replaced by the job just started.
+                provider.JobIDs[tableName] = baseObj["jobReference"]["jobId"].ToString();
 
                 if (baseObj.ContainsKey("pageToken"))
                 {
                     nextPageToken = baseObj["pageToken"].ToString();
                 }
                 yield return baseObj;
+                if (String.IsNullOrEmpty(nextPageToken))
+                {
+                    yield break;
+                }
             }
 
             do
             {
                 // Get the jobs ID - necessary for getresult.
                 string jobId = provider.JobIDs[tableName];
-                // This loop also runs once after the initial query response, so the first page is
-                // fetched again by job id.
+                // After the initial query response this loop only runs when a page token is left.
                 var urlResult = String.Format("https://www.googleapis.com/bigquery/v2/projects/{0}/queries/{1}?access_token={2}&maxResults={3}",
                     provider.ProjectId, jobId, provider.AuthToken, maxResults);
 
