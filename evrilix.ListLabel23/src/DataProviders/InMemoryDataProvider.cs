@@ -181,12 +181,14 @@ namespace evrilix.ListLabel23.DataProviders
             if (Convert.IsDBNull(column.Content))
                 return DBNull.Value;
 
-            // The value is unboxed straight to DateTime, so a column that says DateTime but holds
-            // a string, as BigQuery TIMESTAMP does, throws.
+            // Only DateTime content is formatted; a column that says DateTime but holds a string,
+            // as some timestamp sources do, is stored as it is.
             if (column.DataType == typeof(DateTime))
             {
                 // We store DateTimes as strings in ISO8601 format (https://stackoverflow.com/a/14513246).
-                return ((DateTime)column.Content).ToString("o");
+                if (column.Content is DateTime dateTimeContent)
+                    return dateTimeContent.ToString("o");
+                return column.Content;
             }
 
             // Bools are not supported by Dapper and such, therefore we convert to "1" and "0" (https://www.sqlite.org/datatype3.html#boolean_datatype). 
@@ -194,7 +196,7 @@ namespace evrilix.ListLabel23.DataProviders
             {
                 // Stored as "1"/"0" text, and RevertBoolToStringConversion turns it back into a
                 // bool when read.
-                return (Boolean)column.Content ? "1" : "0";
+                return Convert.ToBoolean(column.Content, CultureInfo.InvariantCulture) ? "1" : "0";
             }
 
             return column.Content;
@@ -241,7 +243,8 @@ namespace evrilix.ListLabel23.DataProviders
             if (DateTime.TryParseExact(valueAsString, "o", CultureInfo.InvariantCulture, DateTimeStyles.RoundtripKind, out DateTime value))
                 return value;
 
-            throw new InvalidOperationException("Tried to revert type conversion (string to date) for an invalid date string: " + valueAsString);
+            // Text that was stored as it is (content that was no DateTime) is returned as it is.
+            return valueAsString;
         }
 
         private static object RevertBoolToStringConversion(object originalValue)
