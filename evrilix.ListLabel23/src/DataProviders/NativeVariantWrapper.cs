@@ -15,7 +15,7 @@ namespace evrilix.ListLabel23.DataProviders
     bool disposed;
 
     /// <summary>
-    /// Only vt, the leading type tag, is read from this copy; the other fields are never used.
+    /// Only vt, the leading type tag, is filled from the native VARIANT; the other fields are never used.
     /// </summary>
     [StructLayout(LayoutKind.Sequential)]
     private struct Variant
@@ -44,7 +44,7 @@ namespace evrilix.ListLabel23.DataProviders
       }
       void* ptr = variant.ToPointer();
 
-      varStruct = *(Variant*)ptr;
+      varStruct.vt = *(ushort*)ptr;
 
       // Empty variants are mapped to an empty string - otherwise simply use the object we get via the native variant
 
