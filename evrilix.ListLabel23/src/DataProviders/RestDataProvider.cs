@@ -22,7 +22,7 @@ namespace evrilix.ListLabel23.DataProviders
 	public sealed class RestDataProvider : IDataProvider, ISupportsLogger
 	{
 		/// <summary>
-		/// Set before the download starts, so Init runs at most once per instance, even when the
+		/// Set before the download starts; Init runs again on a later access when the
 		/// download or parsing throws.
 		/// </summary>
 		private bool _initialized;
@@ -69,7 +69,7 @@ namespace evrilix.ListLabel23.DataProviders
 
 		void Init()
 		{
-			if (_initialized)
+			if (_initialized && _provider != null)
 				return;
 			_initialized = true;
 
