@@ -156,10 +156,10 @@ namespace evrilix.ListLabel23.DataProviders.SqlTokenizer
             }
 
             // The original query without the remaining part that starts with the WHERE clause.
-            string queryUntilWhere = originalQuery.Substring(0, originalQuery.Length - query.Length);
+            string queryUntilWhere = originalQuery.Substring(0, originalQuery.TrimEnd().Length - query.Length);
 
             // Next try to match WHERE clause
-            const string WhereRegexPattern = @"WHERE (.+?)\s?(GROUP BY.*| HAVING.*| ORDER BY.*|LIMIT.*|$)";
+            const string WhereRegexPattern = @"WHERE (.+?)\s?(GROUP BY.*| HAVING.*| ORDER BY.*|\bLIMIT\b.*|$)";
 
             match = Regex.Match(input: query, pattern: WhereRegexPattern, options: RegexOptions.IgnoreCase);
             
@@ -177,7 +177,7 @@ namespace evrilix.ListLabel23.DataProviders.SqlTokenizer
             }
 
             // Next try to match GROUP BY clause
-            const string GroupByRegexPattern = @"GROUP BY (.+?)\s?(HAVING.*| ORDER BY.*|LIMIT.*|$)";
+            const string GroupByRegexPattern = @"GROUP BY (.+?)\s?(HAVING.*| ORDER BY.*|\bLIMIT\b.*|$)";
 
             match = Regex.Match(input: query, pattern: GroupByRegexPattern, options: RegexOptions.IgnoreCase);
 
@@ -194,7 +194,7 @@ namespace evrilix.ListLabel23.DataProviders.SqlTokenizer
             }
 
             // Next try to match HAVING clause
-            const string HavingRegexPattern = @"HAVING (.+?)\s?(ORDER BY.*|LIMIT.*|$)";
+            const string HavingRegexPattern = @"HAVING (.+?)\s?(ORDER BY.*|\bLIMIT\b.*|$)";
 
             match = Regex.Match(input: query, pattern: HavingRegexPattern, options: RegexOptions.IgnoreCase);
             
@@ -212,7 +212,7 @@ namespace evrilix.ListLabel23.DataProviders.SqlTokenizer
             }
 
             // Next try to match ORDER BY clause
-            const string OrderByRegexPattern = @"ORDER BY (.+?)\s*?(LIMIT.*|$)";
+            const string OrderByRegexPattern = @"ORDER BY (.+?)\s*?(\bLIMIT\b.*|$)";
 
             match = Regex.Match(input: query, pattern: OrderByRegexPattern, options: RegexOptions.IgnoreCase);
             
@@ -226,7 +226,7 @@ namespace evrilix.ListLabel23.DataProviders.SqlTokenizer
 
                 // Found with LastIndexOf in the original query, so an "order by " in a subquery
                 // before the main one is skipped.
-                int orderByIndex = originalQuery.LastIndexOf(value: "order by ", comparisonType: StringComparison.OrdinalIgnoreCase);
+                int orderByIndex = originalQuery.Replace(oldChar: '\r', newChar: ' ').Replace(oldChar: '\n', newChar: ' ').LastIndexOf(value: "order by ", comparisonType: StringComparison.OrdinalIgnoreCase);
                 queryUntilOrderBy = orderByIndex >= 0 ? originalQuery.Substring(0, orderByIndex) : originalQuery;
             }
             else
