@@ -40,15 +40,18 @@ namespace evrilix.ListLabel23.DataProviders
       var cd = ((HttpWebResponse) res).Headers["Content-Disposition"];
       if (!string.IsNullOrEmpty(cd))
       {
-        // Takes everything after "filename=" up to the end of the header. For `attachment;
+        // Takes the value after "filename=", either a quoted string or text up to the next ";". For `attachment;
         // filename="report.csv"` this gives `"report.csv"`, and the quotes are removed below.
-        FileName = System.Text.RegularExpressions.Regex.Match(cd, @"filename=(.+?)$").Result("$1");
+        var match = System.Text.RegularExpressions.Regex.Match(cd, @"filename=(""[^""]*""|[^;]*)");
+        if (match.Success)
+          FileName = match.Groups[1].Value.Trim();
 
         var invalidChars = new string(System.IO.Path.GetInvalidFileNameChars()) + new string(System.IO.Path.GetInvalidPathChars());
         // One character class holding every character that is invalid in a file name or path.
         System.Text.RegularExpressions.Regex re = new System.Text.RegularExpressions.Regex(
           string.Format("[{0}]", System.Text.RegularExpressions.Regex.Escape(invalidChars)));
-        FileName = re.Replace(FileName, string.Empty);
+        if (match.Success)
+          FileName = re.Replace(FileName, string.Empty);
       }
       return res;
     }
