@@ -501,8 +501,13 @@ namespace evrilix.ListLabel23.DataProviders
                 provider.ColumnCache.AddColumn(tableName, this);
                 return;
 
-              // Numbers - Optimize for Integers
               case XmlTypeCode.Decimal:
+                _content = node.ValueAs(typeof(decimal));
+                DataType = typeof(decimal);
+                provider.ColumnCache.AddColumn(tableName, this);
+                return;
+
+              // Numbers - Optimize for Integers
               case XmlTypeCode.Integer:
               case XmlTypeCode.NonPositiveInteger:
               case XmlTypeCode.NegativeInteger:
