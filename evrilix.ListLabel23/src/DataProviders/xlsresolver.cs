@@ -208,7 +208,7 @@ namespace evrilix.ListLabel23.DataProviders
             {
                 // The native close runs only on an explicit Dispose. The finalizer path does not
                 // call into the native module.
-                if (disposing)
+                if (disposing && this._initialized)
                 {
                     XlsStaticMethods.CloseWorkbook(this._jobHandle);
                 }
