@@ -101,6 +101,7 @@ namespace evrilix.ListLabel23 {
 			catch (Exception e) {
 				LoggingHelper.LogExceptionDetails(e);
 			}
+			_funcBitmapResultCache.Clear();
 		}
 
 		[DefaultValue(0)]
