@@ -325,7 +325,7 @@ namespace evrilix.ListLabel23.Dom
                     try
                     {
                         //first check, if the property exists
-                        if (PropertyExists(property.Name))
+                        if (PropertyExists(property.Name) && ExportProperty(property.Name))
                         {
                             //check if the default value corresponds to the current property value. 
                             if (PropertyHasDefaultValue(property.Name))
