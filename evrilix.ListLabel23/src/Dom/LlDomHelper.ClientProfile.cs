@@ -29,19 +29,18 @@ namespace evrilix.ListLabel23.Dom
         /// <param name="index"></param>
         protected void Initialize(CollectionCollectionVariableCollectionItems collectionCollectionVarCollectionItems, int index)
         {
-            // The new native item goes in at position index - 1, one before the requested index;
-            // the constructors that append pass Count, so the item lands just before the current
-            // last entry rather than after it. Example: with 3 entries and index 3, the native
-            // item is created at 2 and the wrapper is inserted at 2 too.
-            DomItem newItem = collectionCollectionVarCollectionItems.NewItem((index - 1), "");
+            // The new native item goes in at the requested index; the constructors that append
+            // pass Count, so the item lands after the current last entry. Example: with 3 entries
+            // and index 3, the native item is created at 3 and the wrapper is inserted at 3 too.
+            DomItem newItem = collectionCollectionVarCollectionItems.NewItem(index, "");
             // The wrapper was built with a zero handle, so it only refers to a real native item
             // once this handle and the parent below are taken from the freshly created one.
             domHandle = newItem.Handle;
             internalParentComponent = newItem.Parent;
 
             // The wrapper list is kept in step with the native list by inserting at the same
-            // position, index - 1, that NewItem used.
-            collectionCollectionVarCollectionItems.Insert(index - 1, this);
+            // position, index, that NewItem used.
+            collectionCollectionVarCollectionItems.Insert(index, this);
         }
 
         /// <summary>
@@ -197,8 +196,8 @@ namespace evrilix.ListLabel23.Dom
         /// <param name="index"></param>
         protected void Initialize(CollectionCollectionVariables collectionCollectionVariables, int index)
         {
-            // Unlike the sub items, the native item and the wrapper are both placed exactly at
-            // index, so appending with Count puts the new variable last.
+            // The native item and the wrapper are both placed exactly at index, so appending
+            // with Count puts the new variable last.
             DomItem newItem = collectionCollectionVariables.NewItem(index, "");
             domHandle = newItem.Handle;
             internalParentComponent = newItem.Parent;
