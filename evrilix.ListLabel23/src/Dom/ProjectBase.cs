@@ -187,6 +187,7 @@ namespace evrilix.ListLabel23.Dom
         /// <param name="printerSettingsStream">Stream for the printer's settings.</param>
         public void Open(System.IO.Stream projectStream, System.IO.Stream printerSettingsStream, LlDomSettings domSettings)
         {
+            Close();
             this.StreamPropertyCache = new StreamPropertyCache()
             {
                 ProjectStream = projectStream,
@@ -294,6 +295,7 @@ namespace evrilix.ListLabel23.Dom
 			// Cleared unconditionally, so the lazy getters return null after Close even when
 			// nothing was loaded.
 			domHandle = IntPtr.Zero;
+			ResetInformation();
 			if (ProjectLoaded)
 			{
 				// Skips the engine call when the core handle is no longer positive, as during
@@ -463,6 +465,9 @@ namespace evrilix.ListLabel23.Dom
 			_regionCollection = null;
 			_layerCollection = null;
 			_templateCollection = null;
+			_reportParametersCollection = null;
+			_reportParametersFromTemplatesCollection = null;
+			_collectionCollectionVariables = null;
             _layout = null;
 		}
 
@@ -698,6 +703,7 @@ namespace evrilix.ListLabel23.Dom
 		/// <param name="settings">(DOM: LlDomSettings) Detailed settings for list, label or card objects</param>
 		public override void Open(string projectFile, LlDomFileMode fileMode, LlDomAccessMode accessMode, LlDomSettings settings)
 		{
+            Close();
             // Three job-parameter options are switched on before the base open. Close switches
             // them off again.
             internalParentComponent.Core.LlSetOption(LlOption.ReportParameterJobParameter, 1);
