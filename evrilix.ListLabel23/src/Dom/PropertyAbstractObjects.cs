@@ -795,7 +795,7 @@ namespace evrilix.ListLabel23.Dom
 			FaceName = "\"" + newFont.FontFamily.Name + "\"";
 			// The size is taken in points regardless of the Font's own unit. A 12 px font at 96
 			// dpi is stored as "9".
-			Size = newFont.SizeInPoints.ToString();
+			Size = newFont.SizeInPoints.ToString(System.Globalization.CultureInfo.InvariantCulture);
 
 			// The saved option value is restored, so this method leaves the correction setting as
 			// it found it.
