@@ -113,8 +113,7 @@ namespace evrilix.ListLabel23.Dom
 				{
 					for (int col = 0; col <= lastColumn; col++)
 					{
-						// This pass starts at sub cell 0, while the probe above and CopyFrom both
-						// start at 1.
+						// This pass starts at sub cell 0, while the probe above starts at 1.
 						for (int subCell = 0; subCell <= maxSubCells; subCell++)
 						{
 							CodeExpression[] ex = { new CodeSnippetExpression(row.ToString()), 
@@ -213,7 +212,7 @@ namespace evrilix.ListLabel23.Dom
 			{
 				for (int row = 0; row <= lastRow; row++)
 					for (int col = 0; col <= lastColumn; col++)
-						for (int subCell = 1; subCell <= maxSubCells; subCell++)
+						for (int subCell = 0; subCell <= maxSubCells; subCell++)
 							this[row, col, subCell].CopyFrom(sourceCells[row, col, subCell]);
 			}
 		}
