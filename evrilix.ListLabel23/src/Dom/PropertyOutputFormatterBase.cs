@@ -634,11 +634,11 @@ namespace evrilix.ListLabel23.Dom
 		{	
 			get	
 			{	
-				return GetProperty(FormatterType + ".FormatTemplate");			
+				return GetProperty(FormatterType + ".FormatType");			
 			}	
 			set	
 			{
-				SetProperty(FormatterType + ".FormatTemplate", value); 
+				SetProperty(FormatterType + ".FormatType", value); 
 			}
 		}
 	}
