@@ -72,8 +72,7 @@ namespace evrilix.ListLabel23.Dom
             // The property is cleared first so that an empty source leaves it empty; the loop
             // below would not write it otherwise.
             _parent.SetProperty(_propertyName, string.Empty);
-            // Clear goes through ClearItems, which is not overridden, so it does not touch the
-            // property again.
+            // Clear goes through ClearItems, which writes the now empty list to the property.
             Clear();
 
             // An empty source leaves both the list and the property empty.
@@ -95,6 +94,22 @@ namespace evrilix.ListLabel23.Dom
         {
             // Removing an item rewrites the full joined string, exactly as inserting does.
             base.RemoveItem(index);
+            SetTabSeparatedString();
+        }
+
+        /// <summary>Replaces the item at the given index.</summary>
+        /// <param name="index">Zero-based index of the item to be replaced.</param>
+        /// <param name="item">New string for the item.</param>
+        protected override void SetItem(int index, string item)
+        {
+            base.SetItem(index, item);
+            SetTabSeparatedString();
+        }
+
+        /// <summary>Removes all items from the collection.</summary>
+        protected override void ClearItems()
+        {
+            base.ClearItems();
             SetTabSeparatedString();
         }
 
