@@ -29,9 +29,10 @@ namespace evrilix.ListLabel23
          IntPtr val = IntPtr.Zero;
          LlFieldType type = LlFieldType.Unknown;
 
-         // The loop body runs before the handle is checked, so the first entry is read without
-         // testing whether the enumeration returned a null handle.
+         // A null handle from the first enumeration means there are no fields, so nothing is read.
          IntPtr hEnum = Core.LlEnumGetFirstField(fieldType);
+         if (hEnum == System.IntPtr.Zero)
+            return;
          do
          {
             Core.LlEnumGetEntry(hEnum, ref name, ref varType, ref val, ref type);
@@ -641,7 +642,7 @@ namespace evrilix.ListLabel23
 
             string[] sortDescriptionParts = sortDescription.Split('|');
             // The description is split on '|' as name|command|expression. With at least two parts,
-            // hasSortExpression is true and the third part is read as the expression.
+            // hasSortExpression is true, and the third part, if present, is read as the expression.
             bool hasSortExpression = (sortDescriptionParts.GetUpperBound(0) > 0);
 
             string sortOrderName = sortDescriptionParts[0];
@@ -670,7 +671,7 @@ namespace evrilix.ListLabel23
                }
             }
 
-            string sortOrderExpression = hasSortExpression ? sortDescriptionParts[2] : string.Empty;
+            string sortOrderExpression = sortDescriptionParts.Length > 2 ? sortDescriptionParts[2] : string.Empty;
             // The engine always receives the command part, which is the name itself when the
             // description has a single part.
             Core.LlDbAddTableSortOrder(table.TableName, hasSortExpression ? sortDescriptionParts[1] : sortDescriptionParts[0], sortOrderExpression);
