@@ -225,6 +225,8 @@ namespace evrilix.ListLabel23
                         child.Dispose();
 
                     Logger.Debug(LogCategory.Net, "ListLabel.Dispose(): Disposing core object and closing job");
+                    if (_worker != null)
+                        _worker.WaitForPrintFinished();
                     if (_core != null)
                     {
                         _core.Dispose();
