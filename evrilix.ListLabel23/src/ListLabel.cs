@@ -908,7 +908,7 @@ namespace evrilix.ListLabel23
 
                 if (SaveFilename != null)
                 {
-                    OnSaveFilename(new SaveFilenameEventArgs(projectFile, false));
+                    OnSaveFilename(new SaveFilenameEventArgs(fileName, false));
                 }
             }
 
