@@ -943,7 +943,7 @@ namespace evrilix.ListLabel23
             // the terminator.
             int size = this.SendMessageSynchronized((int)LlPreviewMessage.PV_CONTROL_GET_OPTION_STRING, option, "");
             StringBuilder sb = new StringBuilder(size * 2 + 1);
-            this.SendMessageSynchronized((int)LlPreviewMessage.PV_CONTROL_GET_OPTION, option, sb);
+            this.SendMessageSynchronized((int)LlPreviewMessage.PV_CONTROL_GET_OPTION_STRING, option, sb);
             return sb.ToString();
         }
         /// <summary>
