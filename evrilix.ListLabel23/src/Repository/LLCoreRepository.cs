@@ -15,9 +15,9 @@ namespace evrilix.ListLabel23.Repository
         readonly IRepository _wrappedRepository;
 
         /// <summary>
-        /// Used to cancel the current LoadItem operation in flight, since there is no other way with List & Label to do so.
+        /// The LoadItem operations in flight with their item ids, used to cancel them, since there is no other way with List & Label to do so.
         /// </summary>
-        CancellationTokenSource _loadItemCancelTokenSource = null;
+        readonly List<KeyValuePair<string, CancellationTokenSource>> _activeLoadTokenSources = new List<KeyValuePair<string, CancellationTokenSource>>();
 
         /// <summary>
         /// Custom logger that is being used to manage log output
@@ -162,17 +162,27 @@ namespace evrilix.ListLabel23.Repository
                     return _wrappedRepository.ContainsItem(id) ? 0 : 1;
                 }
 
-                if(_loadItemCancelTokenSource != null)
+                // Each load has its own source, released when that load ends.
+                var cancelTokenSource = new CancellationTokenSource();
+                var activeLoad = new KeyValuePair<string, CancellationTokenSource>(id, cancelTokenSource);
+                lock(_activeLoadTokenSources)
                 {
-                    // The previous source is disposed before being replaced. A load still running
-                    // with its token would then be using a disposed source.
-                    _loadItemCancelTokenSource.Dispose();
+                    _activeLoadTokenSources.Add(activeLoad);
                 }
-                _loadItemCancelTokenSource = new CancellationTokenSource();
-                
-                using(var stream = new ComStreamWrapper(nativeStreamPtr))
+                try
                 {
-                    _wrappedRepository.LoadItem(id, stream, _loadItemCancelTokenSource.Token);
+                    using(var stream = new ComStreamWrapper(nativeStreamPtr))
+                    {
+                        _wrappedRepository.LoadItem(id, stream, cancelTokenSource.Token);
+                    }
+                }
+                finally
+                {
+                    lock(_activeLoadTokenSources)
+                    {
+                        _activeLoadTokenSources.Remove(activeLoad);
+                    }
+                    cancelTokenSource.Dispose();
                 }
                 return 0;
             }
@@ -225,9 +235,13 @@ namespace evrilix.ListLabel23.Repository
         {
             try
             {
-                if(_loadItemCancelTokenSource != null)
+                lock(_activeLoadTokenSources)
                 {
-                    _loadItemCancelTokenSource.Cancel();
+                    foreach (var activeLoad in _activeLoadTokenSources)
+                    {
+                        if (activeLoad.Key == id)
+                            activeLoad.Value.Cancel();
+                    }
                 }
                 return 0;
             }
@@ -298,11 +312,7 @@ namespace evrilix.ListLabel23.Repository
 
         public void Dispose()
         {
-            if(this._loadItemCancelTokenSource != null)
-            {
-                this._loadItemCancelTokenSource.Dispose();
-                this._loadItemCancelTokenSource = null;
-            }
+            // Each load releases its own cancellation source when it ends.
         }
 
         #endregion
