@@ -604,11 +604,11 @@ namespace evrilix.ListLabel23
 		PrinterIndex = 12,
 		ProjectName = 100,
 		JobName = 0x65,
-		PrinterName = 0x79,
+		PrinterName = 0x66,
 		/// <summary>
-		/// Shares 0x79 with PrinterName, so a switch cannot hold both as separate cases.
+		/// Follows PrinterName, so a switch can hold both as separate cases.
 		/// </summary>
-		PrinterDevice = 0x79,
+		PrinterDevice = 0x67,
 		PrinterPort = 0x68,
 		UserValue = 0x69,
 		Creation = 0x6A,
