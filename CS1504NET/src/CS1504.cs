@@ -836,7 +836,7 @@ namespace CS1504NET
                         }
                     }
                 }
-                pPortnames = (string[])Utils.CopyArray(pPortnames, new string[Conversions.ToInteger(i) + 1]);
+                pPortnames = (string[])Utils.CopyArray(pPortnames, new string[Conversions.ToInteger(i)]);
                 return pPortnames;
             }
             catch (ManagementException ex)
