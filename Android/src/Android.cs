@@ -500,9 +500,11 @@ public class Android : TerminalAdapter
         }
         if (delete)
         {
-            // The delete uses sourcePath itself, which only removes a single named file, not the
-            // wildcard matches.
-            File.Delete(sourcePath);
+            // The delete removes every local file that matched the pattern and was pushed.
+            foreach (string csv in csv_files)
+            {
+                File.Delete(csv);
+            }
         }
 
         return true;
