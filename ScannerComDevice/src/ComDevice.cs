@@ -267,16 +267,21 @@ namespace ScannerComDevice
             {
                 errorLogger.Error("dataReceiver", ex);
             }
-            Monitor.Exit(this);
+            try
+            {
+                // The listener is notified even when ReadLine failed, so it must allow for an empty
+                // table.
+                if (delegates != null)
+                    delegates.DataReceived();
 
-            // The listener is notified even when ReadLine failed, so it must allow for an empty
-            // table.
-            if (delegates != null)
-                delegates.DataReceived();
-
-            // The table holds only the current scan: it is cleared right after the listener
-            // returns, so the listener must read pInhaltAll during the callback.
-            inhaltAll.Clear();
+                // The table holds only the current scan: it is cleared right after the listener
+                // returns, so the listener must read pInhaltAll during the callback.
+                inhaltAll.Clear();
+            }
+            finally
+            {
+                Monitor.Exit(this);
+            }
         }
 
         /// <summary>
