@@ -139,11 +139,11 @@ namespace velleRo
             }
             set
             {
-                // The pattern is unanchored, so any value that merely contains a dotted quad or
-                // three dot-separated word groups passes. For example "mail.example.com" matches,
-                // but a bare "localhost" throws. A null value throws from Regex.IsMatch rather
-                // than with the German message.
-                if (Regex.IsMatch(value, "(?<First>2[0-4]\\d|25[0-5]|[01]?\\d\\d?)\\.(?<Second>2[0-4]\\d|25[0-5]|[01]?\\d\\d?)\\.(?<Third>2[0-4]\\d|25[0-5]|[01]?\\d\\d?)\\.(?<Fourth>2[0-4]\\d|25[0-5]|[01]?\\d\\d?)|(?<Prefix>\\w+)\\.(?<Host>\\w+)\\.(?<Suffix>\\w+)"))
+                // The pattern is anchored, so the whole value must be a dotted quad or a host name
+                // of one or more dot-separated labels of word characters with inner hyphens. For
+                // example "mail.example.com", "mail-1.example" and "localhost" match. A null value
+                // throws from Regex.IsMatch rather than with the German message.
+                if (Regex.IsMatch(value, "^(?:(?<First>2[0-4]\\d|25[0-5]|[01]?\\d\\d?)\\.(?<Second>2[0-4]\\d|25[0-5]|[01]?\\d\\d?)\\.(?<Third>2[0-4]\\d|25[0-5]|[01]?\\d\\d?)\\.(?<Fourth>2[0-4]\\d|25[0-5]|[01]?\\d\\d?)|(?<Host>\\w(?:[\\w-]*\\w)?(?:\\.\\w(?:[\\w-]*\\w)?)*))\\z"))
                 {
                     sSmtp = value;
                 }

@@ -64,10 +64,11 @@ namespace velleRoTests
         }
 
         [Fact]
-        public void Setters_RejectLocalhostAndMissingAddresses()
+        public void Setters_RejectMalformedAndMissingAddresses()
         {
             var mail = new velleRo.velleRo { pBenutzername = "user", pPasswort = "secret" };
-            Assert.Throws<ArgumentException>(() => mail.pSmtp = "localhost");
+            mail.pSmtp = "localhost";
+            Assert.Throws<ArgumentException>(() => mail.pSmtp = "smtp://mail.example.com");
             Assert.Throws<ArgumentException>(() => mail.pEmpfaenger = "no address");
             mail.pSmtp = "127.0.0.1";
             Assert.Throws<ArgumentException>(() => mail.sendEmailSync());
