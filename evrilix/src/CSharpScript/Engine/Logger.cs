@@ -76,10 +76,14 @@ namespace evrilix.CSharpScript.Engine
             }
 
             line = string.Format("{0} ({1} - Thread {2}): [ {3}.{4}() ] {5}", DateTime.Now.ToString("dd.MM.yyyy, HH:mm:ss"), Constants.LOGGER.PROCESSNAME, Thread.CurrentThread.ManagedThreadId, callerClassName, callerMethodName, line);
-            // Debug-only lines are formatted but never written, in debug builds too.
+            // Debug-only lines are written in debug builds only.
             if (!debugOnly)
             {
                 WriteDebugAndRelease(line);
+            }
+            else
+            {
+                WriteDebugOnly(line);
             }
         }
 
@@ -89,6 +93,7 @@ namespace evrilix.CSharpScript.Engine
             {
                 // Flushed on every line, so the log stays complete even if the process ends
                 // abruptly.
+                _fileWriter.BaseStream.Seek(0, SeekOrigin.End);
                 _fileWriter.WriteLine(line);
                 _fileWriter.Flush();
             }
