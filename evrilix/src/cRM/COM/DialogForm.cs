@@ -169,9 +169,10 @@ namespace evrilix.cRM.COM
 		{
 			get
 			{
-				// Any value whose text is not exactly "0" counts as true, so a boolean False,
-				// which prints as "False", still reads back as true.
-				return !dialogForm.GetType().InvokeMember("Sizable", BindingFlags.GetProperty, null, dialogForm, null).ToString().Equals("0");
+				// A value whose text is "0" or "False" counts as false; any other value counts
+				// as true.
+				string text = dialogForm.GetType().InvokeMember("Sizable", BindingFlags.GetProperty, null, dialogForm, null).ToString();
+				return !text.Equals("0") && !text.Equals("False", StringComparison.OrdinalIgnoreCase);
 			}
 			set
 			{
@@ -184,7 +185,8 @@ namespace evrilix.cRM.COM
 		{
 			get
 			{
-				return !dialogForm.GetType().InvokeMember("SizeToContent", BindingFlags.GetProperty, null, dialogForm, null).ToString().Equals("0");
+				string text = dialogForm.GetType().InvokeMember("SizeToContent", BindingFlags.GetProperty, null, dialogForm, null).ToString();
+				return !text.Equals("0") && !text.Equals("False", StringComparison.OrdinalIgnoreCase);
 			}
 			set
 			{
@@ -319,11 +321,11 @@ namespace evrilix.cRM.COM
 			
 		public long GetVariableContentsVariant(string name, ref object contents)
 		{		
-			// Unlike GetVariableContents, the modifiers built below are not passed to the call.
+			// As in GetVariableContents, the modifiers built below mark contents as by-ref.
 			object[] parameters = new object[] { name, contents };
 			ParameterModifier[] mods = new ParameterModifier[] { new ParameterModifier(parameters.Length) };
 			mods[0][1] = true;
-			var result = dialogForm.GetType().InvokeMember("GetVariableContentsVariant", BindingFlags.InvokeMethod, null, dialogForm, parameters);
+			var result = dialogForm.GetType().InvokeMember("GetVariableContentsVariant", BindingFlags.InvokeMethod, null, dialogForm, parameters, mods, null, null);
 			contents = parameters[1];
 			return Int64.Parse(result.ToString());
 		}
