@@ -161,14 +161,15 @@ namespace evrilix.cRM.COM
         {
             object[] par = { tagID };
 
-            // Bound with SetProperty, not InvokeMethod, even though a result is read back from the
-            // call.
-            object retObj =
-                      listViews.GetType().InvokeMember("ItemByTagID",
-                          System.Reflection.BindingFlags.SetProperty,
-                             null, listViews, par);
-            if (retObj != null)
-                return new View(retObj);
+            // Bound with SetProperty: the automation side makes the view with this tag the active
+            // one and returns nothing, so the active view is read back and returned when its tag
+            // matches.
+            listViews.GetType().InvokeMember("ItemByTagID",
+                System.Reflection.BindingFlags.SetProperty,
+                   null, listViews, par);
+            View view = ActiveView;
+            if (view != null && view.TagID == tagID)
+                return view;
             return null;
         }
  
