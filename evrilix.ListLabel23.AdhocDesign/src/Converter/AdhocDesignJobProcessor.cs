@@ -230,6 +230,13 @@ namespace evrilix.ListLabel23.AdhocDesign.Converter
             {
                 // Releases callers whose jobs were never run. Their Error stays null, so those
                 // calls return without an exception.
+                if (_currentJob != null)
+                {
+                    _currentJob.WaitHandle.Set();
+                    _currentJob.Dispose();
+                    _currentJob = null;
+                }
+
                 while (_adhocJobs.TryTake(out var job))
                 {
                     job.WaitHandle.Set();
