@@ -109,8 +109,14 @@ namespace evrilix.ListLabel23.AdhocDesign.ObjectModel
             var extended = _parentAnalyzer.ExtendTableInfoWithColumns(table);
             lock (_listLock)
             {
-                // IndexOf is not checked, so the table must still be in the list when this runs.
-                this._tables[this._tables.IndexOf(table)] = extended;
+                // Another request may already have replaced the table; reuse its entry in that case.
+                var index = this._tables.IndexOf(table);
+                if (index < 0)
+                {
+                    return this.GetTable(tableIdentifier) as DbTableInfoWithColumns ?? extended;
+                }
+
+                this._tables[index] = extended;
             }
 
             return extended;
