@@ -65,9 +65,9 @@ namespace evrilix.ListLabel23.AdhocDesign.SessionHandling
         /// <exception cref="AdhocProjectSaveException">if the project could not be saved.</exception>
         public override void SaveProject(string combinedProject, SaveProjectContext context)
         {
-            // File.OpenWrite does not truncate, so if the new content is shorter than the old
-            // file, bytes of the old content stay after the end.
-            using (var f = File.OpenWrite(_projectFile))
+            // File.Create truncates an existing file, so if the new content is shorter than the old
+            // file, no bytes of the old content stay after the end.
+            using (var f = File.Create(_projectFile))
             {
                 var resultBytes = Encoding.Unicode.GetBytes(combinedProject);
                 // The UTF-16 byte order mark is written first so that readers using
