@@ -102,7 +102,7 @@ namespace evrilix.ListLabel23.Web
                     if (previewFile != null)
                     {
                         // Closed before disposal. Nulling the field makes later reads report no
-                        // file, so CountPages becomes 0.
+                        // file.
                         previewFile.Close();
                         previewFile.Dispose();
                         previewFile = null;
@@ -120,8 +120,8 @@ namespace evrilix.ListLabel23.Web
         {
             ScriptControlDescriptor scriptDescriptor = new ScriptControlDescriptor("evrilix.ListLabel23.Web.ClientControl1", this.ClientID);
             scriptDescriptor.AddProperty("FileUrl", this.FileUrl);
-            // Reports 0 whenever no preview file is held.
-            scriptDescriptor.AddProperty("CountPages", previewFile != null?previewFile.Count:0);
+            // The page count read while rendering; 0 when no preview file was read.
+            scriptDescriptor.AddProperty("CountPages", countPages);
 
             yield return scriptDescriptor;
         }
@@ -370,10 +370,9 @@ namespace evrilix.ListLabel23.Web
                     useTempFile = true;
                 }
             }
-            // GetDirectoryName drops the last path segment. C:\Temp\ gives C:\Temp and the file
-            // C:\Temp\<guid>.ll, while C:\Temp gives C:\.
-            tempFile = System.IO.Path.GetDirectoryName(TempDirectory) + "\\"
-                                      + currentllFileId.ToString() + ".ll";
+            // C:\Temp\ and C:\Temp both give the file C:\Temp\<guid>.ll.
+            tempFile = System.IO.Path.Combine(TempDirectory,
+                                      currentllFileId.ToString() + ".ll");
 
             // cache current id
             Context.Cache.Insert(currentllFileId.ToString(), tempFile);
@@ -404,7 +403,7 @@ namespace evrilix.ListLabel23.Web
 
 
             // Read before the preview file is closed below.
-            var pageCount = previewFile != null? previewFile.Count: 0;
+            var pageCount = countPages = previewFile != null? previewFile.Count: 0;
 
             // Start the little hand icon
             output.AddAttribute(HtmlTextWriterAttribute.Style, "cursor: pointer; ");
@@ -504,6 +503,7 @@ namespace evrilix.ListLabel23.Web
         protected PreviewFile previewFile;
         private TempFileCollection _tempFiles;
         private String tempFile;
+        private int countPages;
 	}
 #pragma warning restore 618
 	#region ViewerOptions class
