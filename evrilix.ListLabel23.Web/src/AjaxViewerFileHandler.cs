@@ -83,6 +83,7 @@ namespace evrilix.ListLabel23.Web {
           System.Drawing.Rectangle myRectangle = new System.Drawing.Rectangle( targetRectangle.X, targetRectangle.Y, targetRectangle.Width, targetRectangle.Height *reflectivity / 255);
           
           g.DrawImage( reflectedPart, myRectangle);
+          reflectedPart.Dispose();
           
           LinearGradientBrush brush = new LinearGradientBrush( myRectangle, 
                                                                Color.FromArgb(255 - reflectivity, backgroundColor), 
@@ -91,6 +92,7 @@ namespace evrilix.ListLabel23.Web {
                                                                false);
           
           g.FillRectangle(brush, myRectangle);            
+          brush.Dispose();
         }
       }
       catch (Exception) {}
@@ -163,17 +165,23 @@ namespace evrilix.ListLabel23.Web {
           if (!bDrawReflection){            
             // Resize the image to the specified size.
             if (bUseCache){
-              ResizeImage( img, imageSize.Width, imageSize.Height, bUseLowQuality).Save(outputStream, System.Drawing.Imaging.ImageFormat.Png);                                            
+              using (Bitmap resized = ResizeImage( img, imageSize.Width, imageSize.Height, bUseLowQuality))
+                resized.Save(outputStream, System.Drawing.Imaging.ImageFormat.Png);
             } else {
-              ResizeImage( img, imageSize.Width, imageSize.Height, bUseLowQuality).Save(cacheFile, System.Drawing.Imaging.ImageFormat.Png);                                            
+              using (Bitmap resized = ResizeImage( img, imageSize.Width, imageSize.Height, bUseLowQuality))
+                resized.Save(cacheFile, System.Drawing.Imaging.ImageFormat.Png);
             }
           }
           else{
             Color bgColor = (Color)context.Cache["BgColor"];
             if (bUseCache){
-              DrawReflection( ResizeImage( img, imageSize.Width, imageSize.Height, bUseLowQuality), bgColor, 70).Save(outputStream, bUseHighQuality?ImageFormat.Png:ImageFormat.Jpeg);                                          
+              using (Bitmap resized = ResizeImage( img, imageSize.Width, imageSize.Height, bUseLowQuality))
+              using (System.Drawing.Image reflected = DrawReflection( resized, bgColor, 70))
+                reflected.Save(outputStream, bUseHighQuality?ImageFormat.Png:ImageFormat.Jpeg);
             } else {
-              DrawReflection( ResizeImage( img, imageSize.Width, imageSize.Height, bUseLowQuality), bgColor, 70).Save(cacheFile, bUseHighQuality?ImageFormat.Png:ImageFormat.Jpeg);              
+              using (Bitmap resized = ResizeImage( img, imageSize.Width, imageSize.Height, bUseLowQuality))
+              using (System.Drawing.Image reflected = DrawReflection( resized, bgColor, 70))
+                reflected.Save(cacheFile, bUseHighQuality?ImageFormat.Png:ImageFormat.Jpeg);
             }
           }
           // Free image instance...
