@@ -275,9 +275,9 @@ namespace evrilix.ListLabel23.Web
         /// </summary>
         public static string FormatErrorMessage(string message, string stackTrace)
         {
-            // Message and stack trace are inserted into the HTML as given, with no encoding.
-            return "<table><tr><td class='ui-icon-alert ui-alt-icon ui-btn-icon-left ui-nodisc-icon'></td><td><div>" + message + "</div>" +
-                   "<br /><div class='stacktrace'>" + stackTrace + "</div>" +
+            // Message and stack trace are HTML-encoded before they are inserted into the HTML.
+            return "<table><tr><td class='ui-icon-alert ui-alt-icon ui-btn-icon-left ui-nodisc-icon'></td><td><div>" + HttpUtility.HtmlEncode(message) + "</div>" +
+                   "<br /><div class='stacktrace'>" + HttpUtility.HtmlEncode(stackTrace) + "</div>" +
                    "</td></tr></table>";
         }
 
