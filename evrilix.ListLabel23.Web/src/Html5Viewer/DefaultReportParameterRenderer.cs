@@ -184,7 +184,7 @@ namespace evrilix.ListLabel23.Web.Html5Viewer
 								else
 								{
 									// Build next dependency tree
-									(currentDepends as Dictionary<string, System.Collections.IEnumerable>).Clear();
+									currentDepends = new Dictionary<string, System.Collections.IEnumerable>();
 									foreach (var buffer in flattenedChain as Dictionary<string, System.Collections.IEnumerable>)
 									{
 										foreach (var newDependent in buffer.Value as Dictionary<string, System.Collections.IEnumerable>)
