@@ -242,7 +242,7 @@ namespace evrilix.ListLabel23.Web
         {
 			// Pop from state stack and use the previous instance for drill-down back printing
 			if(isBack && !isTN)
-				Html5ViewerController.PopState(instanceId);
+				Html5ViewerController.PopState(instanceId)?.Dispose();
 
             ViewerPrintState state = Html5ViewerController.GetViewerPrintState(instanceId);
             if (state == null)
@@ -490,7 +490,7 @@ namespace evrilix.ListLabel23.Web
 			                .Select(x => x.FullErrorText)
 			                .ToArray();
 			        
-			            var response = GetFormattedErrorMessage(state.GetTranslatedString(16038), String.Join("<br />", errors), state.ViewerOptions);
+			            var response = GetFormattedErrorMessage(state.GetTranslatedString(16038), String.Join(Environment.NewLine, errors), state.ViewerOptions);
 			            response.Headers.Add("rp-errors", ReportParametersHelper.GetSingleErrorsString(setParamErrors));
 			       
 			            return response;
@@ -666,10 +666,10 @@ namespace evrilix.ListLabel23.Web
 		private HttpResponseMessage GetFormattedErrorMessage(string caption, string msg, Html5ViewerOptions viewerOptions)
 		{
 			HttpResponseMessage msgResponse = new HttpResponseMessage();
-			msg = msg.Replace(Environment.NewLine, "<br />");
+			msg = HttpUtility.HtmlEncode(msg).Replace(Environment.NewLine, "<br />");
 			string dataTheme = viewerOptions != null ? viewerOptions.DataTheme : "c";
 
-			var content = string.Format("<div class='ui-corner-all custom-corners'><div class='ui-bar ui-bar-{2}'><h3>{0}</h3></div><div class='ui-body ui-body-{2}'><p>{1}</p></div></div>", caption, msg, dataTheme);
+			var content = string.Format("<div class='ui-corner-all custom-corners'><div class='ui-bar ui-bar-{2}'><h3>{0}</h3></div><div class='ui-body ui-body-{2}'><p>{1}</p></div></div>", HttpUtility.HtmlEncode(caption), msg, dataTheme);
 			msgResponse.Content = new StringContent(content);
 			msgResponse.Headers.Add("error-message", "1"); //Identify error response on client side
 			msgResponse.Content.Headers.ContentType = new MediaTypeHeaderValue("text/html");
