@@ -17,7 +17,7 @@ namespace evrilix.ListLabel23.Web
     [Obsolete("This control has been replaced with the new Html5Viewer control that supports all browsers and operating systems.")]
     public static MvcHtmlString ListLabelMvcWebViewer(this HtmlHelper html, ViewerOptions viewerOptions)
     {
-      if (html.ViewContext.HttpContext.Request.Browser.ActiveXControls |  System.Text.RegularExpressions.Regex.IsMatch(html.ViewContext.HttpContext.Request.UserAgent, "Trident/7.*rv:11")){
+      if (html.ViewContext.HttpContext.Request.Browser.ActiveXControls ||  System.Text.RegularExpressions.Regex.IsMatch(html.ViewContext.HttpContext.Request.UserAgent ?? string.Empty, "Trident/7.*rv:11")){
         // TagBuilder for the OBJECT
         TagBuilder objBuilder = new TagBuilder("object");
         objBuilder.GenerateId("ListLabelViewer");
