@@ -21,6 +21,7 @@ namespace evrilix.ListLabel23.Web.WebDesigner.Client
     {
         private readonly WebDesignerRemoteRepositoryOptions _options;
         private readonly Lazy<Dictionary<string, T>> _lazyRepoItemCache;
+        private readonly object _repoItemsLock = new object();
 
         private ILlLogger _logger;
 
@@ -69,7 +70,8 @@ namespace evrilix.ListLabel23.Web.WebDesigner.Client
 
         public virtual bool ContainsItem(string internalID)
         {
-            bool contains = RepoItems.ContainsKey(internalID);
+            bool contains;
+            lock (_repoItemsLock) contains = RepoItems.ContainsKey(internalID);
             Logger.Debug(LogCategory.Webdesigner, "RemoteRepository: Contains('{0}')?  -->  {1}", internalID, contains);
             return contains;
         }
@@ -87,20 +89,20 @@ namespace evrilix.ListLabel23.Web.WebDesigner.Client
                 throw new Exception("Could not delete repository item");
             }
             // The cache entry is removed only after the server confirms the delete.
-            RepoItems.Remove(internalID);
+            lock (_repoItemsLock) RepoItems.Remove(internalID);
         }
 
         public virtual IEnumerable<RepositoryItem> GetAllItems()
         {
             Logger.Info(LogCategory.Webdesigner, "RemoteRepository: GetAllItems() [returned from cache]");
-            return RepoItems.Values;
+            lock (_repoItemsLock) return new List<T>(RepoItems.Values);
         }
 
         public virtual RepositoryItem GetItem(string internalID)
         {
             Logger.Info(LogCategory.Webdesigner, "RemoteRepository: GetItem('{0}') [returned from cache]", internalID);
             // An ID that is not in the cache throws KeyNotFoundException; the server is not asked.
-            return RepoItems[internalID];
+            lock (_repoItemsLock) return RepoItems[internalID];
         }
 
         public virtual void LoadItem(string internalID, Stream destinationStream, CancellationToken cancelToken)
@@ -149,10 +151,13 @@ namespace evrilix.ListLabel23.Web.WebDesigner.Client
             T previousValue = default(T);
             try
             {
-                RepoItems.TryGetValue(item.InternalID, out previousValue);
-                // The cache is updated before the upload; the catch block below restores the
-                // earlier entry, or removes the new one, if anything fails.
-                RepoItems[item.InternalID] = (T)item;
+                lock (_repoItemsLock)
+                {
+                    RepoItems.TryGetValue(item.InternalID, out previousValue);
+                    // The cache is updated before the upload; the catch block below restores the
+                    // earlier entry, or removes the new one, if anything fails.
+                    RepoItems[item.InternalID] = (T)item;
+                }
                 Logger.Debug(LogCategory.Webdesigner, "RemoteRepository: Uploading {0} bytes payload.", fileContent.Length);
                 var parameters = PrepareUploadParameters(item, fileContent);
                 var requestBody = JsonConvert.SerializeObject(parameters);
@@ -164,13 +169,16 @@ namespace evrilix.ListLabel23.Web.WebDesigner.Client
             }
             catch (Exception)
             {
-                if (previousValue != null)
+                lock (_repoItemsLock)
                 {
-                    RepoItems[item.InternalID] = previousValue;
-                }
-                else
-                {
-                    RepoItems.Remove(item.InternalID);
+                    if (previousValue != null)
+                    {
+                        RepoItems[item.InternalID] = previousValue;
+                    }
+                    else
+                    {
+                        RepoItems.Remove(item.InternalID);
+                    }
                 }
                 throw;
             }
