@@ -26,6 +26,10 @@ namespace evrilix.ListLabel23.Web.WebDesigner.Client
             foreach (string part in parts)
             {
                 string urlPart = tryCreateRelativeOrAbsolute(part);
+                if (combined.Length > 0)
+                {
+                    urlPart = urlPart.TrimStart('/');
+                }
                 combined.Append(urlPart);
             }
 
