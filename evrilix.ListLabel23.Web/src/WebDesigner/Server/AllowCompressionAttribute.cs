@@ -59,6 +59,16 @@ namespace evrilix.ListLabel23.Web.WebDesigner.Server
                         // Sets the compressed content to the new response.
                         actContext.Response.Content = new ByteArrayContent(zlibbedContent);
 
+                        // Carries over the original content headers (except the length, which now differs).
+                        if (content != null)
+                        {
+                            foreach (var header in content.Headers)
+                            {
+                                if (!string.Equals(header.Key, "Content-Length", StringComparison.OrdinalIgnoreCase))
+                                    actContext.Response.Content.Headers.TryAddWithoutValidation(header.Key, header.Value);
+                            }
+                        }
+
                         // Adds the "Content-encoding: gzip" header to the response.
                         actContext.Response.Content.Headers.Add("Content-Encoding", "gzip");
                     }
