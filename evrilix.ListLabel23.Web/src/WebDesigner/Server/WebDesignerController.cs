@@ -32,8 +32,7 @@ namespace evrilix.ListLabel23.Web.WebDesigner.Server
 	public class WebDesignerController : ApiController
 	{
 		static List<ErrorObjectList> _errorObjectList = new List<ErrorObjectList>();
-		private object _locker = new object();
-		private object _locker2 = new object();
+		private static object _locker2 = new object();
 
 		internal static event EventHandler<CloseClientSessionEventArgs> OnCloseWebdesignerDataProvider;
 
@@ -161,15 +160,18 @@ namespace evrilix.ListLabel23.Web.WebDesigner.Server
 		{
 			LlCacheObject cacheObject = new LlCacheObject(objectId, obj);
 
-			List<LlCacheObject> objectList = GetObjectByIdFromCache<List<LlCacheObject>>(requestId);
-
-			if (objectList == null)
+			lock (_locker2)
 			{
-				objectList = new List<LlCacheObject>();
-				AddObjectListToCache(requestId, objectList);
-			}
+				List<LlCacheObject> objectList = GetObjectByIdFromCache<List<LlCacheObject>>(requestId);
 
-			objectList.Add(cacheObject);
+				if (objectList == null)
+				{
+					objectList = new List<LlCacheObject>();
+					AddObjectListToCache(requestId, objectList);
+				}
+
+				objectList.Add(cacheObject);
+			}
 		}
 
 		private T GetObjectByIdFromCache<T>(string requestId, string objectId = null) where T : class
@@ -223,7 +225,7 @@ namespace evrilix.ListLabel23.Web.WebDesigner.Server
 		{
 			bool removed = false;
 
-			lock (_locker)
+			lock (_locker2)
 			{
 				List<LlCacheObject> objectList = GetObjectByIdFromCache<List<LlCacheObject>>(requestId);
 				foreach (LlCacheObject obj in objectList)
@@ -476,7 +478,7 @@ namespace evrilix.ListLabel23.Web.WebDesigner.Server
 			SerializableServerTable parentTable = null;
 			List<LlCacheObject> cacheObjects;
 
-			cacheObjects = GetObjectByIdFromCache<List<LlCacheObject>>(requestId);
+			lock (_locker2) cacheObjects = GetObjectByIdFromCache<List<LlCacheObject>>(requestId)?.ToList();
 			foreach (LlCacheObject cacheObject in cacheObjects)
 			{
 				if (cacheObject.StoredObject is SerializableServerTable && (cacheObject.StoredObject as SerializableServerTable).TableName == relation.ParentTableName)
@@ -488,7 +490,7 @@ namespace evrilix.ListLabel23.Web.WebDesigner.Server
 
 			SerializableServerTableRow parentRow = null;
 
-			cacheObjects = GetObjectByIdFromCache<List<LlCacheObject>>(requestId);
+			lock (_locker2) cacheObjects = GetObjectByIdFromCache<List<LlCacheObject>>(requestId)?.ToList();
 			if (row == null)
 			{
 				foreach (LlCacheObject cacheObject in cacheObjects)
@@ -736,7 +738,8 @@ namespace evrilix.ListLabel23.Web.WebDesigner.Server
 		[TraceInWebDesignerLog]
 		public bool GetRemoveObjectsByRequestId(string requestId)
 		{
-			List<LlCacheObject> objs = GetObjectByIdFromCache<List<LlCacheObject>>(requestId);
+			List<LlCacheObject> objs;
+			lock (_locker2) objs = GetObjectByIdFromCache<List<LlCacheObject>>(requestId)?.ToList();
 			if (objs == null)
 			{
 				return true;
@@ -752,7 +755,7 @@ namespace evrilix.ListLabel23.Web.WebDesigner.Server
 
 			WebDesignerConfig.Logger.Info(LogCategory.TraceCaching, "Requested to remove designer instance " + requestId);
 
-			DefaultCache.Remove(requestId);
+			DefaultCache.Remove(requestId + "_webdesignerprovider_objects");
 
 			new Task(() =>
 			{
