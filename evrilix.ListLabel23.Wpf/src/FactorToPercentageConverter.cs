@@ -20,9 +20,9 @@ namespace evrilix.ListLabel23.Wpf
         {
 
             String strValue = value.ToString();
-            // The last character is dropped without checking that it is "%", so "150" is read as
-            // 15.
-            strValue = strValue.Substring(0, strValue.Length - 1);
+            // A trailing "%" is dropped if present, so "150" and "150%" are both read as 150.
+            if (strValue.EndsWith("%"))
+                strValue = strValue.Substring(0, strValue.Length - 1);
 
             Double percent = 0.0;
             try
