@@ -182,9 +182,9 @@ namespace evrilix.ListLabel23
             bool exportPageRange;
             switch (format)
             {
-                // An emf target is exported with the TIFF picture format, not as a metafile.
+                // An emf target is exported with the EMF picture format, as a metafile.
                 case "emf":
-                    format = "PICTURE_TIFF";
+                    format = "PICTURE_EMF";
                     exportPageRange = true;
                     break;
                 case "jpg":
