@@ -182,7 +182,7 @@ namespace GenericDB
             }
             else if (typ == typeof(DateTime))
             {
-                dbType = DbType.Date;
+                dbType = DbType.DateTime;
             }
             return dbType;
         }
@@ -451,10 +451,10 @@ namespace GenericDB
                         StringBuilder myStatement = new StringBuilder(strInsertStmt.ToString());
                         for (Int32 i = 0; i <= sDatensatz.Columns.Count - 1; i++)
                         {
-                            string delimiter = getSQLDelimiter(sDatensatz.Columns[i].DataType, ref connectionParams);
+                            string delimiter = Convert.IsDBNull(sDatensatz.Rows[j][i]) ? "" : getSQLDelimiter(sDatensatz.Columns[i].DataType, ref connectionParams);
                             myStatement.Append(delimiter);
-                            if(sDatensatz.Rows[j][i]!=null)
-                            myStatement.Append(escapeValue(sDatensatz.Rows[j][i].ToString(), delimiter));
+                            if(sDatensatz.Rows[j][i]!=null && !Convert.IsDBNull(sDatensatz.Rows[j][i]))
+                            myStatement.Append(escapeValue(sDatensatz.Rows[j][i] is DateTime ? sDatensatz.Rows[j][i].ToString() : Convert.ToString(sDatensatz.Rows[j][i], CultureInfo.InvariantCulture), delimiter));
                             else myStatement.Append("NULL");
                             myStatement.Append(delimiter);
                             myStatement.Append(", ");
