@@ -809,6 +809,10 @@ Public Class SmartSCANNDY
                 Throw New ScannerInterface.ScannerException("Es findet eine Datenübertragung statt")
             End If
 
+            If Not checkReturn(ret) Then
+                Throw New ScannerInterface.ScannerException("Es ist ein unbekannter Fehler aufgetreten")
+            End If
+
             ' The table is emptied before the count is checked, so callers holding pInhaltAll
             ' see it empty even when no records follow.
             inhaltAll.Clear()
@@ -979,6 +983,9 @@ Public Class SmartSCANNDY
 
             If checkReturn(ret) Then
                 ret = getCfgData(scanndyID, 2, 16, tmp2)
+                If Not checkReturn(ret) Then
+                    Throw New ScannerInterface.ScannerException("Es ist ein unbekannter Fehler aufgetreten")
+                End If
             Else
                 Throw New ScannerInterface.ScannerException("Es ist ein unbekannter Fehler aufgetreten")
             End If
@@ -1270,25 +1277,28 @@ Public Class SmartSCANNDY
         Try
             ' ConfigManagerErrorCode = 0 keeps only ports that Windows reports as working
             ' without device errors.
-            Dim searcher As New ManagementObjectSearcher("root\CIMV2", "SELECT * FROM Win32_SerialPort WHERE ConfigManagerErrorCode = 0")
+            Using searcher As New ManagementObjectSearcher("root\CIMV2", "SELECT * FROM Win32_SerialPort WHERE ConfigManagerErrorCode = 0")
 
-            Dim queryCollection As ManagementObjectCollection
-            queryCollection = searcher.Get()
-            ' The array is sized for all working ports and trimmed after filtering.
-            Dim portNames(queryCollection.Count - 1) As String
-            Dim i = 0
-            For Each m As ManagementObject In queryCollection
-                ' Only ports whose description contains DRIVER_NAME are kept.
-                If m("Description").ToString.Contains(Me.GetDriverName) Then
-                    portNames(i) = m("DeviceID").ToString()
-                    i += 1
-                End If
-            Next
-            ' With no match this is ReDim to -1, which yields an empty array rather than
-            ' Nothing.
-            ReDim Preserve portNames(i - 1)
+                Using queryCollection As ManagementObjectCollection = searcher.Get()
+                    ' The array is sized for all working ports and trimmed after filtering.
+                    Dim portNames(queryCollection.Count - 1) As String
+                    Dim i = 0
+                    For Each m As ManagementObject In queryCollection
+                        Using m
+                            ' Only ports whose description contains DRIVER_NAME are kept.
+                            If m("Description").ToString.Contains(Me.GetDriverName) Then
+                                portNames(i) = m("DeviceID").ToString()
+                                i += 1
+                            End If
+                        End Using
+                    Next
+                    ' With no match this is ReDim to -1, which yields an empty array rather than
+                    ' Nothing.
+                    ReDim Preserve portNames(i - 1)
 
-            Return portNames
+                    Return portNames
+                End Using
+            End Using
 
         Catch ex As ManagementException
             ' WMI failures surface as PortNotFoundException, with the ManagementException as
