@@ -80,8 +80,8 @@ Public Class Data
                         writer.WriteStartElement("ROW")
                         For columnCount As Integer = 0 To dt.Columns.Count - 1
                             ' Column names become element names, so they must be valid XML names.
-                            ' CStr throws on DBNull cells.
-                            writer.WriteElementString(dt.Columns(columnCount).ColumnName, CStr(dt.Rows(rowCount)(columnCount)))
+                            ' DBNull cells are written as empty elements.
+                            writer.WriteElementString(dt.Columns(columnCount).ColumnName, If(IsDBNull(dt.Rows(rowCount)(columnCount)), "", CStr(dt.Rows(rowCount)(columnCount))))
                         Next
                         writer.WriteEndElement()
                     Next
@@ -235,7 +235,7 @@ Module HastTableExtensions
         Dim oEnumerator As IDictionaryEnumerator
         oEnumerator = hTable.GetEnumerator()
         Do While oEnumerator.MoveNext()
-            Dim oWs As Object = oEnumerator.Current
+            Dim oWs As Object = oEnumerator.Value
             hReturn.Add(oWs.Name, oWs)
         Loop
         Return hReturn
