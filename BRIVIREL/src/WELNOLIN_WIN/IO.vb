@@ -97,7 +97,7 @@ Public Class IO
 
     Private Shared Function WritePrivateProfileSection(ByVal lpAppName As String, _
                     ByVal lpString As String, _
-                    ByVal lpFileName As String) As Long
+                    ByVal lpFileName As String) As Integer
         ' Only called with lpString = Nothing, which removes the section.
         Return WritePrivateProfileString(lpAppName, Nothing, Nothing, lpFileName)
     End Function
@@ -370,6 +370,7 @@ L0:
         Else
             sftpClient = New SftpClient(url, user, pw)
         End If
+        Try
         sftpClient.Connect()
         Dim files = sftpClient.ListDirectory(remotePath)
 
@@ -387,9 +388,10 @@ L0:
                 Using ms = New MemoryStream()
                     ' The whole file is buffered in memory before it is written to disk.
                     sftpClient.DownloadFile(remoteFile.FullName, ms)
-                    Dim fs As New FileStream(localPath & remoteFile.Name, FileMode.Create, FileAccess.Write)
-                    ms.WriteTo(fs)
-                    fs.Close()
+                    Using fs As New FileStream(localPath & remoteFile.Name, FileMode.Create, FileAccess.Write)
+                        ms.WriteTo(fs)
+                        fs.Close()
+                    End Using
                     ms.Close()
                     msg &= remoteFile.Name & vbCrLf
                 End Using
@@ -399,7 +401,9 @@ L0:
         Next
 
         sftpClient.Disconnect()
+        Finally
         sftpClient.Dispose()
+        End Try
         Return msg
     End Function
 
@@ -414,6 +418,7 @@ L0:
         Else
             sftpClient = New SftpClient(url, user, pw)
         End If
+        Try
         sftpClient.Connect()
         Dim files = sftpClient.ListDirectory(remotePath)
 
@@ -431,7 +436,9 @@ L0:
         Next
 
         sftpClient.Disconnect()
+        Finally
         sftpClient.Dispose()
+        End Try
         Return msg
     End Function
 
@@ -454,7 +461,7 @@ L0:
         End Using
 
         For Each line As String In lines
-            Dim tokens As String() = line.Split(New Char() {" "c}, 9, StringSplitOptions.RemoveEmptyEntries)
+            Dim tokens As String() = line.Split(New Char() {" "c}, 4, StringSplitOptions.RemoveEmptyEntries)
             Dim name As String = tokens(3)
             Dim permissions As String = tokens(2)
 
