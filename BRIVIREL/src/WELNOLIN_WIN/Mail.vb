@@ -88,20 +88,24 @@ Public Class Mail
 
             'wenn vorhanden, anhägen
             If Not Attachment = String.Empty Then
-                Dim objAttachment As New Attachment(Attachment)
-                objMsg.Attachments.Add(objAttachment)
+                For Each strPfad As String In Attachment.Split(","c)
+                    Dim objAttachment As New Attachment(strPfad.Trim())
+                    objMsg.Attachments.Add(objAttachment)
+                Next
             End If
 
             'nachricht versenden
             objClient.Send(objMsg)
-            ' Disposing the message also releases the attachment's file handle.
-            objMsg.Dispose()
             Return ""
         Catch ex As Exception
 
             ' An empty return means the mail was sent. Any other text is the exception message.
             Return ex.Message
 
+        Finally
+            ' Disposing the message also releases the attachment's file handle.
+            objMsg.Dispose()
+            objClient.Dispose()
         End Try
 
     End Function
