@@ -39,11 +39,15 @@ Public Class frmDownload
     Private Sub DownloadProgressChanged(sender As Object, e As DownloadProgressChangedEventArgs)
         ' ProgressPercentage runs from 0 to 100, which matches the default range of the bar.
         ProgressBar1.Value = e.ProgressPercentage
-        totalBytes = e.TotalBytesToReceive
+        totalBytes = If(e.TotalBytesToReceive < 0, e.BytesReceived, e.TotalBytesToReceive)
         actBytes = e.BytesReceived
     End Sub
     Private Sub DownloadFileCompleted(sender As Object, e As AsyncCompletedEventArgs)
-        If totalBytes = -1 Then
+        If e.Error IsNot Nothing Then
+            _errMsg = e.Error.Message
+        ElseIf e.Cancelled Then
+            _errMsg = "Download cancelled"
+        ElseIf totalBytes = -1 Then
             _errMsg = "Check rights/file in use/connection/source file exists?"
         End If
         ' Closing the form also runs the completeness check in FormClosing.
@@ -51,15 +55,20 @@ Public Class frmDownload
     End Sub
     Private Sub frmDownload_FormClosing(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
         ' This check runs on every close. Its message is put in front of any earlier message.
-        If actBytes <> totalBytes Then
+        If actBytes <> totalBytes OrElse WebClientDownload.IsBusy Then
             _errMsg = "Download not completed!" & vbNewLine & _errMsg
         End If
+        RemoveHandler WebClientDownload.DownloadProgressChanged, AddressOf DownloadProgressChanged
+        RemoveHandler WebClientDownload.DownloadFileCompleted, AddressOf DownloadFileCompleted
+        WebClientDownload.CancelAsync()
+        WebClientDownload.Dispose()
     End Sub
     Private Sub download(sourceUrl As String, destFile As String)
         Try
             WebClientDownload.DownloadFileAsync(New Uri(sourceUrl), destFile, True)
         Catch ex As Exception
             _errMsg = ex.Message
+            Me.BeginInvoke(New MethodInvoker(AddressOf Me.Close))
         End Try
     End Sub
 
