@@ -131,12 +131,15 @@ Public Class frmMessageBox
         ' The capture covers only the primary screen. It is written to a relative path in the
         ' current directory, replacing any earlier capture, and then opened with the default
         ' program for JPEG.
-        Dim screenShot As New Bitmap(My.Computer.Screen.Bounds.Width, My.Computer.Screen.Bounds.Height,
+        Using screenShot As New Bitmap(My.Computer.Screen.Bounds.Width, My.Computer.Screen.Bounds.Height,
                                      System.Drawing.Imaging.PixelFormat.Format32bppArgb)
 
-        Graphics.FromImage(screenShot).CopyFromScreen(My.Computer.Screen.Bounds.X, My.Computer.Screen.Bounds.Y, 0, 0, Screen.PrimaryScreen.Bounds.Size, CopyPixelOperation.SourceCopy)
+            Using g As Graphics = Graphics.FromImage(screenShot)
+                g.CopyFromScreen(My.Computer.Screen.Bounds.X, My.Computer.Screen.Bounds.Y, 0, 0, Screen.PrimaryScreen.Bounds.Size, CopyPixelOperation.SourceCopy)
+            End Using
 
-        screenShot.Save("screenshot.jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
+            screenShot.Save("screenshot.jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
+        End Using
         ' Mono's shell execute can't open a file by its type, so there the desktop's xdg-open takes it.
         If Type.GetType("Mono.Runtime") Is Nothing Then
             System.Diagnostics.Process.Start("screenshot.jpg", "")
