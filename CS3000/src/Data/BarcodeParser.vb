@@ -77,7 +77,12 @@ Namespace Data
                 If [date] Then
                     'WICHTIG! Wennn etwas aufgenommen wird, das nicht den Spezifikationen entspricht, das ganze unverändert einfügen und kein Validierungsfehler auslösen!!!
                     If datestamp.Match(stoken(index)).Success Then
-                        stamp = ParseDate(stoken(index), dateformat)
+                        Try
+                            stamp = ParseDate(stoken(index), dateformat)
+                        Catch ex As ArgumentOutOfRangeException
+                            bc.Rows(rowIndex)(3) = CombineTokens(stoken, index)
+                            Continue For
+                        End Try
                     Else
                         ' A failed date leaves barcode, code type and timestamp empty and stores
                         ' the whole line from the first token as raw.
@@ -88,8 +93,17 @@ Namespace Data
                 End If
 
                 If time Then
-                    If timestamp.Match(stoken(index)).Success Then
-                        timeOfDay = ParseTime(stoken(index), timeformat)
+                    If index < stoken.Length AndAlso timestamp.Match(stoken(index)).Success Then
+                        Try
+                            timeOfDay = ParseTime(stoken(index), timeformat)
+                        Catch ex As Exception When TypeOf ex Is ArgumentException OrElse TypeOf ex Is FormatException
+                            If [date] Then
+                                bc.Rows(rowIndex)(2) = stamp
+                            End If
+
+                            bc.Rows(rowIndex)(3) = CombineTokens(stoken, index)
+                            Continue For
+                        End Try
 
                         If Not [date] Then
                             ' Without a date, the time lands on day one of year 1, e.g. 13:05:00
@@ -113,7 +127,7 @@ Namespace Data
                 End If
 
                 If code Then
-                    If codeidRegex.Match(stoken(index)).Success Then
+                    If index < stoken.Length AndAlso codeidRegex.Match(stoken(index)).Success Then
                         st = ParseSymbology(stoken(index))
                     Else
                         If [date] Or time Then
@@ -279,6 +293,7 @@ Namespace Data
         ''' </summary>
         Private Function CombineTokens(ByVal tokens() As String, ByVal offset As Integer) As String
             If tokens.Length = 0 Then Return String.Empty
+            If offset = tokens.Length Then Return String.Empty
 
             If offset < 0 Or offset >= tokens.Length Then
                 Throw New ArgumentException("Das offset muss zwischen 0 und der Anzahl der tokens sein!")
