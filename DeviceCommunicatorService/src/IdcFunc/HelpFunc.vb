@@ -283,7 +283,7 @@ Public Class HelpFunc
         sInhalt = sInhalt.Replace("[system.pathapplication_data]", Proj.PathApp)
 
         sInhalt = sInhalt.Replace("[system.date_yyyymmdd]", Format(Now, "yyyyMMdd"))
-        sInhalt = sInhalt.Replace("[system.date_yyyymmdd_hhmmss]", Format(Now, "yyyyMMdd_hhmmss"))
+        sInhalt = sInhalt.Replace("[system.date_yyyymmdd_hhmmss]", Format(Now, "yyyyMMdd_HHmmss"))
         ' Named formats follow the current culture.
         sInhalt = sInhalt.Replace("[system.date]", Format(Now, "Long Date"))
         sInhalt = sInhalt.Replace("[system.time]", Format(Now, "Long Time"))
@@ -440,9 +440,9 @@ Public Class HelpFunc
 
             Case 1
                 Dim dblValue As Double
-                ' Second character of the culture's currency text for 1.1, which is its decimal
-                ' separator when the symbol follows the number ("1,10 €" gives ",").
-                Dim sFormat As String = String.Format("{0:c}", 1.1).Substring(1, 1)
+                ' The current culture's decimal separator, as CDbl below expects it ("," in
+                ' German, "." in English).
+                Dim sFormat As String = Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
 
                 ' Enthält der Wert Trennzeichen (evtl. tausendertrennzeichen)
                 If sValue = String.Empty Then sValue = "0"
