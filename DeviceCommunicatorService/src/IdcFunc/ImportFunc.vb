@@ -26,16 +26,18 @@ Namespace IdcFunc
                 If idc.act_dtScans IsNot Nothing Then idc.act_dtScans.Clear()
                 idc.UploadStartTime = Now.ToString
                 If ReceiveFromImportFile(_file, _arrScans) Then
-                    If _arrScans IsNot Nothing Then
+                    If _arrScans IsNot Nothing AndAlso UBound(_arrScans, 2) >= 0 Then
                         AddLookup(_arrScans)
                         FormatFields(_arrScans)
                         If SendFunc.DoSend(idc.act_dtScans, profile) = True Then
                             HelpFunc.MoveFile(_file, profile.ImportPath & "\import_backup\")
+                            BRIVIREL.IWR_WIN.IO.INIWrite(profile.ImportPath & "\status\serviceStatus.ini", "Import", "Success", Format(Now, "dd.MM.yyyy HH:mm:ss ") & _file & " imported.")
                         Else
                             HelpFunc.MoveFile(_file, profile.ImportPath & "\import_error\")
+                            BRIVIREL.IWR_WIN.IO.INIWrite(profile.ImportPath & "\status\serviceStatus.ini", "Import", "Error", Format(Now, "dd.MM.yyyy HH:mm:ss ") & _file & ". Error sending data, moved to import_error.")
                         End If
-                        BRIVIREL.IWR_WIN.IO.INIWrite(profile.ImportPath & "\status\serviceStatus.ini", "Import", "Success", Format(Now, "dd.MM.yyyy HH:mm:ss ") & _file & " imported.")
                     Else
+                        HelpFunc.MoveFile(_file, profile.ImportPath & "\import_backup\")
                         Helper.WriteToEventLog("No data in file " & _file, Proj.App, EventLogEntryType.Information, Proj.DbUser)
                     End If
                 End If
