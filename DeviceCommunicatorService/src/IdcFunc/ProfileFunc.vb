@@ -13,7 +13,7 @@ Public Class ProfileFunc
     ''' through the return value.
     ''' </summary>
     Public Shared Function load_Profile(ByVal ProfileName As String) As Boolean
-        Dim bRueckgabe = False
+        Dim bRueckgabe = True
         If Not read_ConfigProfile(ProfileName, True, profile) Then
             Throw New Exception("Profile " & ProfileName & " not loaded!")
         End If
@@ -270,7 +270,7 @@ Public Class ProfileFunc
     Private Shared Function load_ProfileCondition(ByVal sCondition As String, ByRef profilCondition As Profile_structure) As Boolean
         ' Ladet die Conditionstables 1-5 und übergiebt die nach 
         ' einlesen und auswerten des Feldes in Feld11-15 in die Haupttabelle
-        If Not sCondition = "=" Then
+        If Not sCondition = "=" AndAlso Not sCondition = "" Then
             ' The profile name is the second part of the split, the text after the first "=".
             Dim itemArray As String() = sCondition.Split("=")
             If Not itemArray(1) = "" Then
