@@ -243,7 +243,7 @@ Public Class CE
         ' subfolder.
         Dim rd As DataRow
         Dim rdevice As System.Devices.RemoteDevice = Nothing
-        Dim rdMang As New RemoteDeviceManager
+        Dim rdMang As RemoteDeviceManager = Nothing
         'my/documents/pdacontrol/
         Dim ergebnis As String
         Dim line As String
@@ -394,6 +394,7 @@ EndWhile:
                 strErrMessage = strErrMessage + "," + rapiEx.InnerException.Message
             End If
             Me.logger.ErrorFormat("{0}:{1}: {2}", Me.GetType(), System.Reflection.MethodBase.GetCurrentMethod, "***ERROR***" + MyStep + ":" + strErrMessage)
+            ret_ERGEBNIS = False
 
         Catch ex As Exception
             strErrMessage = ex.Message
@@ -401,6 +402,7 @@ EndWhile:
                 strErrMessage = strErrMessage + "," + ex.InnerException.Message
             End If
             Me.logger.ErrorFormat("{0}:{1}: {2}", Me.GetType(), System.Reflection.MethodBase.GetCurrentMethod, "***ERROR***" + MyStep + ":" + strErrMessage)
+            ret_ERGEBNIS = False
 
         Finally
             If Not rdevice Is Nothing Then
@@ -423,7 +425,7 @@ EndWhile:
     ''' </summary>
     Public Overrides Function ClearData() As Boolean
         Dim rdevice As System.Devices.RemoteDevice = Nothing
-        Dim rdMang As New RemoteDeviceManager
+        Dim rdMang As RemoteDeviceManager = Nothing
         Dim strErrMessage As String
 
         Me.logger.DebugFormat("{0}:{1}: {2}", Me.GetType(), System.Reflection.MethodBase.GetCurrentMethod, "CLEARDATA START")
@@ -497,6 +499,7 @@ EndWhile:
 
         Dim strChar As String
         Dim bBlank As Boolean
+        Dim bDatumOk As Boolean = False
         Dim ergebnis As String = sValue
         Me.logger.DebugFormat("{0}:{1}: {2}", Me.GetType(), System.Reflection.MethodBase.GetCurrentMethod, "CHECK>" + sValue + "<")
 
@@ -522,6 +525,7 @@ EndWhile:
             ' throws here, so the catch below prefixes the default date to it even if it is a
             ' valid date.
             ergebnis = strDatum + ";" + sValue.Substring(20)
+            bDatumOk = True
         Catch ex As Exception
             ergebnis = "01.01.2000 00:00:00;" + sValue
         End Try
@@ -529,12 +533,17 @@ EndWhile:
         'Check nur wenn nicht schon ; enthalten ist und Länge größer 20
         If sValue.IndexOf(";") = -1 AndAlso sValue.Length > 20 Then
             'SO könnte es aussehen: 2016/05/26 11:12:10 Barcode
-            sValue = sValue.Substring(0, 19) + ";" + sValue.Substring(20)
+            If Not bDatumOk AndAlso IsDate(sValue.Substring(0, 19)) Then
+                sValue = sValue.Substring(0, 19) + ";" + sValue.Substring(20)
+            Else
+                sValue = ergebnis
+            End If
             ergebnis = ""
             ' The first 20 characters (date, time and the new ";") are copied as they are. After
             ' them, spaces are dropped and any run of spaces becomes a single ";". Example:
             ' "26.05.2016 11:12:10 ABC  12" gives "26.05.2016 11:12:10;ABC;12". When this block
-            ' runs, its result replaces the one computed above.
+            ' runs, it starts from the result computed above, unless only the default date was
+            ' found there and the line itself starts with a readable date.
             For i = 0 To sValue.Length - 1
                 strChar = sValue.Substring(i, 1)
                 If i < 20 Then
@@ -642,7 +651,7 @@ EndWhile:
     ''' </summary>
     Private Function get_CeFiles(ByVal cePath As String, ByVal ceFiles As String, ByVal pcPath As String, bDelete As Boolean) As Boolean
         Dim rdevice As System.Devices.RemoteDevice
-        Dim rdMang As New RemoteDeviceManager
+        Dim rdMang As RemoteDeviceManager = Nothing
         Dim ceFile As String = ""
 
         Me.logger.DebugFormat("{0}:{1}: {2}", Me.GetType(), System.Reflection.MethodBase.GetCurrentMethod, "GET_CEFILES")
@@ -704,6 +713,10 @@ EndWhile:
             End Try
 
         Else
+            If Not rdevice Is Nothing Then
+                rdevice.Dispose()
+            End If
+            rdMang.Dispose()
             Return False
         End If
 
@@ -718,7 +731,7 @@ EndWhile:
         Dim blCopyFileASsingle As Boolean
         Dim fileNameCeFile As String
         Dim rdevice As System.Devices.RemoteDevice
-        Dim rdMang As New RemoteDeviceManager
+        Dim rdMang As RemoteDeviceManager = Nothing
         'Test auf Dateiname tm-03072015-214944.csv
         Me.logger.DebugFormat("{0}:{1}: {2}", Me.GetType(), System.Reflection.MethodBase.GetCurrentMethod, "SET_CEFILES")
         ' A path whose last "." lies within its final four characters counts as a target file
@@ -827,6 +840,10 @@ EndWhile:
             End Try
 
         Else
+            If Not rdevice Is Nothing Then
+                rdevice.Dispose()
+            End If
+            rdMang.Dispose()
             Return False
         End If
 
