@@ -47,8 +47,9 @@ Public Class HandledExceptionManager
                 ' TakeScreenshot rethrows its failures, which then leave handleException.
                 errProcessor.TakeScreenshot()
             End If
-            Dim errmsgDlg As New ErrorMessageDialog(Me, ErrorMessageDialog.ErrorImage.Exclamation, buttons, message, meaning, action, errProcessor.LocalizedException, Logging.IWRLogManager.pProgrammname)
-            result = errmsgDlg.ShowDialog
+            Using errmsgDlg As New ErrorMessageDialog(Me, ErrorMessageDialog.ErrorImage.Exclamation, buttons, message, meaning, action, errProcessor.LocalizedException, Logging.IWRLogManager.pProgrammname)
+                result = errmsgDlg.ShowDialog
+            End Using
         End If
 
 
