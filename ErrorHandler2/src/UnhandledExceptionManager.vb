@@ -64,7 +64,13 @@ Public Class UnhandledExceptionManager
             ' still run.
             errorLogger.Error("Ein Unbehandelter Fehler ist aufgetreten:", e.Exception)
 
-            If takeScreenshot Then errProcessor.TakeScreenshot()
+            If takeScreenshot Then
+                Try
+                    errProcessor.TakeScreenshot()
+                Catch ex As Exception
+                    errorLogger.Error("ExceptionHandling: beim Erstellen des Screenshots ist ein Fehler aufgetreten", ex)
+                End Try
+            End If
 
             ' Runs before the dialog, which shows errProcessor.LocalizedException.
             errProcessor.ParseException(e.Exception, Nothing)
@@ -73,8 +79,9 @@ Public Class UnhandledExceptionManager
         End Try
 
         If showDialog Then
-            Dim errordialog As ErrorMessageDialog = New ErrorMessageDialog(Me, ErrorMessageDialog.ErrorImage.StopSign, ErrorMessageDialog.ErrorButtons.OK, My.Resources.ErrorDetails.UnhandledExceptionMessage, My.Resources.ErrorDetails.UnhandledExceptionMeaning, My.Resources.ErrorDetails.UnhandledExceptionAction, errProcessor.LocalizedException, WELNOLINLogManager.pProgrammname)
-            errordialog.ShowDialog()
+            Using errordialog As ErrorMessageDialog = New ErrorMessageDialog(Me, ErrorMessageDialog.ErrorImage.StopSign, ErrorMessageDialog.ErrorButtons.OK, My.Resources.ErrorDetails.UnhandledExceptionMessage, My.Resources.ErrorDetails.UnhandledExceptionMeaning, My.Resources.ErrorDetails.UnhandledExceptionAction, errProcessor.LocalizedException, WELNOLINLogManager.pProgrammname)
+                errordialog.ShowDialog()
+            End Using
         End If
 
         If killAppOnException Then
