@@ -82,5 +82,21 @@ namespace ListLabel
             scans.ApplyAdvancedFilter((string)equal, new[] { value });
             Assert.Equal(new object[] { 2L }, ((ITable)scans).Rows.Select(r => r.Columns[1].Content).ToArray());
         }
+
+        [Fact]
+        public void AdvancedFilterOnSelectStarRunsOnPostgreSql()
+        {
+            var provider = new DbCommandSetDataProvider();
+            var command = new Npgsql.NpgsqlConnection("Host=127.0.0.1;Database=dc013;Username=dc013;Password=dc013pass").CreateCommand();
+            command.CommandText = "SELECT * FROM information_schema.schemata";
+            provider.AddCommand(command, "ns");
+            var ns = (IAdvancedFiltering)provider.GetTable("ns");
+            object name = string.Empty, index = 1;
+            object field = ns.TranslateFilterSyntax(LlExpressionPart.Field, ref name, 1, new object[] { "ns.schema_name", null, null, null });
+            object value = ns.TranslateFilterSyntax(LlExpressionPart.Text, ref index, 1, new object[] { "pg_catalog", null, null, null });
+            object equal = ns.TranslateFilterSyntax(LlExpressionPart.RelationEqual, ref name, 2, new object[] { field, index, null, null });
+            ns.ApplyAdvancedFilter((string)equal, new[] { value });
+            Assert.Equal("pg_catalog", ((ITable)ns).Rows.Single().Columns.First(c => c.ColumnName == "schema_name").Content);
+        }
     }
 }
