@@ -112,5 +112,21 @@ namespace ListLabel
                 Assert.Equal(1.0, Cell(provider, "alle", "total_rows"));
             }
         }
+
+        [Fact]
+        public void CouchDbProviderSkipsDesignDocsWithoutViewsAndKeepsPortOfUrl()
+        {
+            string server = Serve(new Dictionary<string, string>
+            {
+                ["/lager/_all_docs"] = "{\"rows\":[{\"doc\":{\"_id\":\"_design/auth\",\"_rev\":\"1-b\",\"validate_doc_update\":\"function(n){}\"}},"
+                    + "{\"doc\":{\"_id\":\"_design/scans\",\"_rev\":\"1-a\",\"views\":{\"alle\":{}}}}]}",
+                ["/lager/_design/scans/_view/alle"] = "{\"total_rows\":1,\"offset\":0,\"rows\":[{\"id\":\"s1\",\"key\":\"s1\",\"value\":{\"Barcode\":\"0815-B\"}}]}"
+            }, out var listener);
+            using (listener)
+            {
+                IDataProvider provider = new CouchDbDataProvider("http://" + server, "lager", "alle", server.Split(':')[1]);
+                Assert.Equal("0815-B", Cell(provider, "rows", "value.Barcode"));
+            }
+        }
     }
 }
