@@ -84,6 +84,18 @@ namespace ListLabel
         }
 
         [Fact]
+        public void SortKeepsWholeWhereOfQueryLeftToRegexTokenizer()
+        {
+            var command = new SqliteConnection("Data Source=" + _db).CreateCommand();
+            command.CommandText = "SELECT * FROM Scans WHERE Barcode GLOB '0*' AND Barcode <> 'Unlimited'";
+            var provider = new DbCommandSetDataProvider();
+            provider.AddCommand(command, "Scans");
+            ITable scans = provider.GetTable("Scans");
+            scans.ApplySort("Barcode DESC");
+            Assert.Equal(new object[] { "0816-C", "0815-B" }, scans.Rows.Select(r => r.Columns[0].Content).ToArray());
+        }
+
+        [Fact]
         public void AdvancedFilterOnSelectStarRunsOnPostgreSql()
         {
             var provider = new DbCommandSetDataProvider();
