@@ -17,8 +17,8 @@ namespace ListLabel
         private static object Cell(IDataProvider provider, string table, string column) =>
             provider.GetTable(table).Rows.First().Columns.First(c => c.ColumnName == column).Content;
 
-        /// <summary>Serves fixed JSON bodies by path on a free loopback port; returns the base URL.</summary>
-        private static string Serve(Dictionary<string, string> bodies, out HttpListener listener)
+        /// <summary>Serves fixed JSON bodies by path on a free loopback port, with an optional Content-Disposition header; returns the base URL.</summary>
+        private static string Serve(Dictionary<string, string> bodies, out HttpListener listener, string disposition = null)
         {
             var probe = new TcpListener(IPAddress.Loopback, 0);
             probe.Start();
@@ -35,6 +35,8 @@ namespace ListLabel
                     {
                         var context = http.GetContext();
                         byte[] body = Encoding.UTF8.GetBytes(bodies[context.Request.Url.AbsolutePath]);
+                        if (disposition != null)
+                            context.Response.AddHeader("Content-Disposition", disposition);
                         context.Response.OutputStream.Write(body, 0, body.Length);
                         context.Response.Close();
                     }
@@ -95,6 +97,14 @@ namespace ListLabel
                 Assert.Equal("4711-A", Cell(provider, "Scans", "Barcode"));
                 Assert.Equal(3.0, Cell(provider, "Scans", "Menge"));
             }
+        }
+
+        [Fact]
+        public void RestProviderReadsResponseWithContentDispositionWithoutFileName()
+        {
+            string server = Serve(new Dictionary<string, string> { ["/scans"] = "{\"Scans\":[{\"Barcode\":\"4711-A\"}]}" }, out var listener, "inline");
+            using (listener)
+                Assert.Equal("4711-A", Cell(new RestDataProvider("http://" + server + "/scans"), "Scans", "Barcode"));
         }
 
         [Fact]
