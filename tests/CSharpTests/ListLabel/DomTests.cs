@@ -50,5 +50,29 @@ namespace ListLabel
             Assert.Contains("4711-A", lines);
             Assert.DoesNotContain("Menge", File.ReadAllText(txt));
         }
+
+        [Fact]
+        public void ReopenedProjectShowsTheNewProjectAndKeepsJobParameters()
+        {
+            string empty = Path.Combine(_dir, "empty.lst"), text = Path.Combine(_dir, "text.lst");
+            using var ll = new evrilix.ListLabel23.ListLabel();
+            using (var project = new ProjectList(ll))
+            {
+                project.Open(empty, LlDomFileMode.Create, LlDomAccessMode.ReadWrite);
+                project.Save();
+                project.Open(text, LlDomFileMode.Create, LlDomAccessMode.ReadWrite);
+                new Paragraph(new ObjectText(project.Objects).Paragraphs).Contents = "\"Kopf\"";
+                project.Save();
+            }
+            using (var project = new ProjectList(ll))
+            {
+                project.Open(new MemoryStream(File.ReadAllBytes(empty)));
+                project.Open(new MemoryStream(File.ReadAllBytes(text)));
+                Assert.Single(project.Objects);
+                project.Open(empty, LlDomFileMode.Open, LlDomAccessMode.ReadOnly);
+                Assert.Empty(project.Objects);
+                Assert.Equal(1, ll.Core.LlGetOption(LlOption.ReportParameterJobParameter));
+            }
+        }
     }
 }
