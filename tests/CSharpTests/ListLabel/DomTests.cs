@@ -74,5 +74,20 @@ namespace ListLabel
                 Assert.Equal(1, ll.Core.LlGetOption(LlOption.ReportParameterJobParameter));
             }
         }
+
+        [Fact]
+        public void CollectionVariableItemsAreAppendedInOrder()
+        {
+            using var ll = new evrilix.ListLabel23.ListLabel();
+            using var project = new ProjectList(ll);
+            project.Open(Path.Combine(_dir, "coll.lst"), LlDomFileMode.Create, LlDomAccessMode.ReadWrite);
+            var variable = project.CollectionVariables.AddNew("Lager");
+            variable.Items.AddNew("\"A\"");
+            variable.Items.AddNew("\"B\"");
+            project.ResetInformation();
+            var items = project.CollectionVariables[0].Items;
+            Assert.Equal(2, items.Count);
+            Assert.Equal("\"B\"", items[1].Condition);
+        }
     }
 }
