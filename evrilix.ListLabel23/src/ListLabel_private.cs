@@ -708,9 +708,8 @@ namespace evrilix.ListLabel23
 				 if(showFileSelect)
                     Core.LlSelectFileDlgTitleEx(Core.GetActiveWindow(), designerTitle, projectType, ref retvalFilename);
 
-                 // The event receives projectFile as passed in, not the file chosen in the dialog.
                  if (SaveFilename != null)
-                     OnSaveFilename(new SaveFilenameEventArgs(projectFile, false));
+                     OnSaveFilename(new SaveFilenameEventArgs(retvalFilename, false));
 			}
 
             DisposableTable table = null;
