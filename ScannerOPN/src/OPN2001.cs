@@ -750,10 +750,9 @@ namespace ScannerOPN
                         i = Operators.AddObject(i, 1);
                     }
                 }
-                // CopyArray trims the array to the number of matches plus one, so the result
-                // always ends with one null entry, e.g. two matching ports give a three-element
-                // array.
-                comports = (string[])Utils.CopyArray(comports, new string[Conversions.ToInteger(i) + 1]);
+                // CopyArray trims the array to the number of matches, e.g. two matching ports
+                // give a two-element array.
+                comports = (string[])Utils.CopyArray(comports, new string[Conversions.ToInteger(i)]);
             }
             catch (ManagementException ex)
             {
