@@ -56,6 +56,18 @@ namespace AndroidTests
         }
 
         [Fact]
+        public void SendFileWithPatternDeletesEveryPushedFile()
+        {
+            var local = Path.Combine(device, "local");
+            Directory.CreateDirectory(local);
+            File.WriteAllText(Path.Combine(local, "a.csv"), "1");
+            File.WriteAllText(Path.Combine(local, "b.csv"), "2");
+            Assert.True(new global::Android().SendFile(local + "\\*.csv", "/pdac/download/", true));
+            Assert.Empty(Directory.GetFiles(local));
+            Assert.Equal("2", File.ReadAllText(Path.Combine(device, "storage/emulated/0/pdac/download/b.csv")));
+        }
+
+        [Fact]
         public void DeviceIdWithoutDeviceThrows()
         {
             Directory.Delete(device, true);
