@@ -18,12 +18,12 @@ namespace AdhocDesign
     public class SessionTests
     {
         /// <summary>Changes the title of the session's project and saves it merged into a classic project, as the web designer does.</summary>
-        private static void Save(IAdhocDesignerSession session, string title)
+        private static void Save(IAdhocDesignerSession session, string title, string classic = "<ReportEngineProject Type=\"Project\" />")
         {
             var project = AdhocObjectJsonSerializer.Instance.DecodeJson<AdhocProject>(session.GetProject());
             project.Title = title;
             var writer = new StringWriter();
-            writer.Write("<ReportEngineProject Type=\"Project\" />");
+            writer.Write(classic);
             ProjectMergeUtil.ExtendClassicProjectWithAdhocProject(writer, session.ProjectType, AdhocObjectJsonSerializer.Instance.EncodeJson(project));
             session.SaveProject(writer.ToString(), new SaveProjectContext(project));
         }
@@ -44,6 +44,20 @@ namespace AdhocDesign
                 Assert.Equal("SimpleChart", session.ProjectType);
                 Assert.Equal("Charts -- 2024", Assert.IsType<SimpleChartProject>(Load(session)).Title);
             }
+            File.Delete(file);
+        }
+
+        [Fact]
+        public void FileBasedSessionSavesShorterProjectOverLongerOne()
+        {
+            string file = Path.Combine(Path.GetTempPath(), Guid.NewGuid() + ".lst");
+            using (var session = new AdhocDesignerSessionFileBased(file, Adhoc.Options()))
+            {
+                Save(session, "Old layout", "<ReportEngineProject Type=\"Project\">" + new string(' ', 20000) + "</ReportEngineProject>");
+                Save(session, "Stock");
+            }
+            using (var session = new AdhocDesignerSessionFileBased(file, Adhoc.Options()))
+                Assert.Equal("Stock", Load(session).Title);
             File.Delete(file);
         }
 
