@@ -62,6 +62,17 @@ namespace cRMCOMTests
         }
 
         [Fact]
+        public void ListViews_ItemByTagIDActivatesAndReturnsTaggedView()
+        {
+            Project p = Login();
+            p.OpenNewViewByName("Address").TagID = "browser";
+            p.OpenNewViewByName("Documents");
+            Assert.Equal("Address", p.ActiveViews.ItemByTagID("browser").Name);
+            Assert.Equal("Address", p.ActiveViews.ActiveView.Name);
+            Assert.Null(p.ActiveViews.ItemByTagID("none"));
+        }
+
+        [Fact]
         public void RecordSet_FilterMoveEditSaveDelete()
         {
             View v = Login().OpenNewViewByName("Address");
