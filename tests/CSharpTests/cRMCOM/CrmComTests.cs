@@ -181,6 +181,16 @@ namespace cRMCOMTests
         }
 
         [Fact]
+        public void DialogForm_SizableReadsBackFalse()
+        {
+            DialogForm form = crm.DialogForm;
+            form.Sizable = true;
+            Assert.True(form.Sizable);
+            form.Sizable = false;
+            Assert.False(form.Sizable);
+        }
+
+        [Fact]
         public void HostApp_MailSubjectAndAttachments()
         {
             var host = new cRM.HostApp();
