@@ -155,7 +155,7 @@ namespace evrilix.ListLabel23.Web
     protected override void Render(HtmlTextWriter writer)
     {
       string html = string.Empty;
-      if (this.Page.Request.Browser.Browser.ToUpper().IndexOf("IE") >= 0 || System.Text.RegularExpressions.Regex.IsMatch(this.Page.Request.UserAgent, "Trident/7.*rv:11")) // Compatibility with IE11
+      if (this.Page.Request.Browser.Browser.ToUpper().IndexOf("IE") >= 0 || System.Text.RegularExpressions.Regex.IsMatch(this.Page.Request.UserAgent ?? string.Empty, "Trident/7.*rv:11")) // Compatibility with IE11
       {
         html += "<object \n";
         html += " id=\"" + this.ID + "\"\n";
