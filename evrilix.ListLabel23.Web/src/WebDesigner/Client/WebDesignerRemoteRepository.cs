@@ -46,7 +46,7 @@ namespace evrilix.ListLabel23.Web.WebDesigner.Client
             WebdesignerRepositoryItem item;
             // Both branches wrap the item the same way, so an existing cache entry makes no
             // difference.
-            if (RepoItems.TryGetValue(modifiedItem.InternalID, out WebdesignerRepositoryItem existingItem))
+            if (ContainsItem(modifiedItem.InternalID))
             {
                 item = new WebdesignerRepositoryItem(modifiedItem);
             }
