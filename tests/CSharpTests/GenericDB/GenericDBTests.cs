@@ -56,6 +56,20 @@ namespace GenericDBTests
         }
 
         [Fact]
+        public void WriteData_WithoutParametersInsertsMissingNumberAsNull()
+        {
+            var dt = new DataTable();
+            dt.Columns.Add("artikel");
+            dt.Columns.Add("menge", typeof(int));
+            dt.Rows.Add(art, DBNull.Value);
+            ConParams cp = Params();
+            cp.CanParameters = false;
+            cp.SQLDelmiter = "'";
+            Assert.True(db.writeData("scans", ref dt, ref cp), db.getErrorMessage);
+            Assert.Equal(DBNull.Value, ((DataRow)Assert.Single(db.readData("scans", ref cp, "artikel", art, "menge").Rows))["menge"]);
+        }
+
+        [Fact]
         public void ReadData_ReturnsFieldsOfMatchingRowsElseNull()
         {
             Assert.True(Write(), db.getErrorMessage);
