@@ -167,6 +167,13 @@ namespace ListLabelWeb
 			Assert.Contains("classid=\"CLSID:28EBE213-E7C7-11D0-B183-0040E994B58E\"", ie);
 			Assert.Contains("<embed id=\"activex\" name=\"activex\" class=\"\" style=\"height:300px;width:400px\" src=\"/report.ll\" type=\"application/ll\">", _host.Page());
 		}
+
+		[Fact]
+		public void PageWithoutUserAgentGetsTheEmbeddedViewer()
+		{
+			using (var http = new HttpClient())
+				Assert.Contains("<embed id=\"activex\"", http.GetStringAsync(HostFixture.Url + "Default.aspx").Result);
+		}
 	}
 
 	public class DesignerClient : MarshalByRefObject
