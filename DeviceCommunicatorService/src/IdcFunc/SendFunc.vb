@@ -212,7 +212,7 @@ Public Class SendFunc
 		LL.Variables.Add("system.pathapplication", Proj.PathProg)
 		LL.Variables.Add("system.pathapplication_data", Proj.PathApp)
 		LL.Variables.Add("system.date_yyyymmdd", Format(Now, "yyyyMMdd"))
-		LL.Variables.Add("system.date_yyyymmdd_hhmmss", Format(Now, "yyyyMMdd_hhmmss"))
+		LL.Variables.Add("system.date_yyyymmdd_hhmmss", Format(Now, "yyyyMMdd_HHmmss"))
 		LL.Variables.Add("system.date", Format(Now, "Long Date"))
 		LL.Variables.Add("system.time", Format(Now, "Long Time"))
 		LL.Variables.Add("system.datetime", Now.ToString)
