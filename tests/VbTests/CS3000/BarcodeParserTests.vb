@@ -36,6 +36,16 @@ Namespace CS3000Tests
         End Sub
 
         <Fact>
+        Public Sub Parse_KeepsLinesWithImpossibleDateOrTimeAsRaw()
+            Dim path = TempFile("31/02/24;10:00:00;0B;123", "14/03/24;10:00:00pm;0B;456", "14/03/24;10:00:00;0B;789")
+            Dim table = New BarcodeParser(True, True, "24h", True, "DD/MM/YY", ";"c, New LineReader(path)).Parse()
+
+            Assert.Equal("31/02/24;10:00:00;0B;123", table.Rows(0)("scan.raw"))
+            Assert.Equal("10:00:00pm;0B;456", table.Rows(1)("scan.raw"))
+            Assert.Equal("789", table.Rows(2)("scan.barcode"))
+        End Sub
+
+        <Fact>
         Public Sub LineWriter_WritesLinesWithoutTrailingBreak_AndNeedsExistingFile()
             Dim path = TempFile()
             Call New LineWriter(path).Write(New List(Of String) From {"a", "b"})
