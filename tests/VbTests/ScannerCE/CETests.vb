@@ -37,6 +37,14 @@ Namespace ScannerCE
         End Sub
 
         <Fact>
+        Public Sub ReadsSpaceSeparatedLinesAndLongBarcodes()
+            File.WriteAllLines(Path.Combine(device, "Application/pdaControl/upload/u1.csv"), {"Datum Artikel", "05/26/2016 11:12:10 ABC  12", "0101234567890128211234567"})
+            Dim ce As New Global.ScannerCE.CE()
+            Assert.True(ce.ReadAll())
+            Assert.Equal({"26.05.2016 11:12:10;ABC;12", "01.01.2000 00:00:00;0101234567890128211234567"}, ce.pInhaltAll.Rows.Cast(Of DataRow).Skip(1).Select(Function(r) r(0)))
+        End Sub
+
+        <Fact>
         Public Sub SendsAndGetsFiles()
             Dim local = Path.Combine(device, "pc")
             Directory.CreateDirectory(local)
