@@ -80,6 +80,17 @@ Namespace DeviceCommunicator
             Assert.Equal("Lager B|1: 2 x 4,00|Ende", String.Join("|", File.ReadAllLines(dir & "out/B_scans.txt")))
         End Sub
 
+        <Fact>
+        Public Sub Quantity_KeepsItsDecimalMarkUnderEnglishCulture()
+            Dim culture As CultureInfo = Thread.CurrentThread.CurrentCulture
+            Thread.CurrentThread.CurrentCulture = New CultureInfo("en-US")
+            Try
+                Assert.Equal("1.50", HelpFunc.GetValueFormated(1, "1.5"))
+            Finally
+                Thread.CurrentThread.CurrentCulture = culture
+            End Try
+        End Sub
+
         ' Rows of the table with this test's article number.
         Private Function Count(ByVal con As Data.Common.DbConnection, ByVal table As String) As Long
             Using con
