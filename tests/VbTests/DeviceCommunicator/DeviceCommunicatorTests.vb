@@ -91,6 +91,14 @@ Namespace DeviceCommunicator
             End Try
         End Sub
 
+        <Fact>
+        Public Sub LoadProfile_TakesFieldsWithoutConditions()
+            File.Copy(Proj.PathProfile & "Scans.ini", dir & "Short.ini")
+            BRIVIREL.IWR_WIN.IO.INIWrite(dir & "Short.ini", "receiving_Fields", "Field3", "OK|Status")
+            ProfileFunc.load_Profile(dir & "Short.ini")
+            Assert.Equal(4, profile.FieldCount)
+        End Sub
+
         ' Rows of the table with this test's article number.
         Private Function Count(ByVal con As Data.Common.DbConnection, ByVal table As String) As Long
             Using con
