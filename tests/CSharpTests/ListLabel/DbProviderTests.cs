@@ -43,6 +43,17 @@ namespace ListLabel
             return provider;
         }
 
+        /// <summary>Translates field = text as the engine's advanced filter does, applies it and returns the translated expression.</summary>
+        private static string ApplyEqualFilter(IAdvancedFiltering table, string field, string text)
+        {
+            object name = string.Empty, index = 1;
+            object fieldPart = table.TranslateFilterSyntax(LlExpressionPart.Field, ref name, 1, new object[] { field, null, null, null });
+            object value = table.TranslateFilterSyntax(LlExpressionPart.Text, ref index, 1, new object[] { text, null, null, null });
+            object equal = table.TranslateFilterSyntax(LlExpressionPart.RelationEqual, ref name, 2, new object[] { fieldPart, index, null, null });
+            table.ApplyAdvancedFilter((string)equal, new[] { value });
+            return (string)equal;
+        }
+
         [Fact]
         public void ExportPrintsScansWithTheirCustomerThroughTheRelation()
         {
@@ -74,12 +85,7 @@ namespace ListLabel
         public void AdvancedFilterIsTranslatedToSqlWithParameters()
         {
             var scans = (IAdvancedFiltering)Provider().GetTable("Scans");
-            object name = string.Empty, index = 1;
-            object field = scans.TranslateFilterSyntax(LlExpressionPart.Field, ref name, 1, new object[] { "Scans.Barcode", null, null, null });
-            object value = scans.TranslateFilterSyntax(LlExpressionPart.Text, ref index, 1, new object[] { "0815-B", null, null, null });
-            object equal = scans.TranslateFilterSyntax(LlExpressionPart.RelationEqual, ref name, 2, new object[] { field, index, null, null });
-            Assert.Equal("(\"Barcode\" = @LLAdvancedFilterKeyVal1)", equal);
-            scans.ApplyAdvancedFilter((string)equal, new[] { value });
+            Assert.Equal("(\"Barcode\" = @LLAdvancedFilterKeyVal1)", ApplyEqualFilter(scans, "Scans.Barcode", "0815-B"));
             Assert.Equal(new object[] { 2L }, ((ITable)scans).Rows.Select(r => r.Columns[1].Content).ToArray());
         }
 
@@ -103,11 +109,7 @@ namespace ListLabel
             command.CommandText = "SELECT * FROM information_schema.schemata";
             provider.AddCommand(command, "ns");
             var ns = (IAdvancedFiltering)provider.GetTable("ns");
-            object name = string.Empty, index = 1;
-            object field = ns.TranslateFilterSyntax(LlExpressionPart.Field, ref name, 1, new object[] { "ns.schema_name", null, null, null });
-            object value = ns.TranslateFilterSyntax(LlExpressionPart.Text, ref index, 1, new object[] { "pg_catalog", null, null, null });
-            object equal = ns.TranslateFilterSyntax(LlExpressionPart.RelationEqual, ref name, 2, new object[] { field, index, null, null });
-            ns.ApplyAdvancedFilter((string)equal, new[] { value });
+            ApplyEqualFilter(ns, "ns.schema_name", "pg_catalog");
             Assert.Equal("pg_catalog", ((ITable)ns).Rows.Single().Columns.First(c => c.ColumnName == "schema_name").Content);
         }
     }
