@@ -31,7 +31,7 @@ namespace evrilix.ListLabel23
 
          // A null handle from the first enumeration means there are no fields, so nothing is read.
          IntPtr hEnum = Core.LlEnumGetFirstField(fieldType);
-         if (hEnum == System.IntPtr.Zero)
+         if (hEnum == IntPtr.Zero)
             return;
          do
          {
