@@ -827,13 +827,13 @@ namespace evrilix.ListLabel23
                 // finally block, so when a stream is given no file is left on disk.
                 if (exportConfiguration.ExportStream != null)
                     StreamSerializationHelper.FileToStream(exportConfiguration.Path, exportConfiguration.ExportStream, true);
-
-                // The options are cleared only after a successful run. If an exception is thrown,
-                // they stay on Core.
-                Core.Options = null;
             }
             finally
             {
+                // The options are cleared after every run, also a failed one, so a later print is
+                // no export.
+                Core.Options = null;
+
                 // The file is deleted only when a stream was asked for. With no stream, the
                 // exported file is the result and is left in place.
                 if (exportConfiguration != null && exportConfiguration.ExportStream != null && File.Exists(exportConfiguration.Path))

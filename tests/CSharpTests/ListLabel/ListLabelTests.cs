@@ -76,6 +76,24 @@ namespace ListLabel
         }
 
         [Fact]
+        public void StreamPrintAfterFailedExportGoesToThePrinter()
+        {
+            Environment.SetEnvironmentVariable("REPORTENGINE_PRINTER_FOLDER", _dir);
+            using var ll = new ListLabel();
+            ll.SetDataBinding(Scans().DefaultView, "Scans");
+            string foreign = Path.Combine(_dir, "foreign.lst");
+            File.WriteAllText(foreign, "[Layout of another program]");
+            Assert.Throws<LL_CfgBadFile_Exception>(() => ll.Export(new ExportConfiguration(LlExportTarget.Pdf, Path.Combine(_dir, "x.pdf"), foreign)));
+            ll.AutoShowSelectFile = false;
+            ll.AutoDestination = LlPrintMode.Printer;
+            ll.AutoShowPrintOptions = false;
+            using var layout = new MemoryStream(Encoding.ASCII.GetBytes("# ReportEngine layout\nType=2\nTitle=Scans\nTable=Scans\nColumns=Scans.Barcode\n"));
+            ll.Print(LlProject.List, layout);
+            Assert.False(File.Exists(Path.Combine(_dir, "x.pdf")));
+            Assert.Contains("0815-B", Text(Directory.GetFiles(_dir, "*_*.pdf").Single()));
+        }
+
+        [Fact]
         public void DesignWritesLayoutThatLimitsTheExport()
         {
             using var ll = new ListLabel();
