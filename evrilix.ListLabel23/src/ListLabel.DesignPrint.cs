@@ -732,6 +732,15 @@ namespace evrilix.ListLabel23
             {
                 ExportPrintJobOptions exportOptions = Core.Options as ExportPrintJobOptions;
                 var opts = exportOptions.ExportConfiguration.ExportOptions;
+                // Export.CustomTarget takes precedence over the enum target. The target is chosen
+                // before the loop below, so the configuration's options go to that target.
+                if (opts.Contains("Export.CustomTarget"))
+                {
+                    sTarget = opts["Export.CustomTarget"];
+                }
+                else
+                    sTarget = ExportEnumHelper.GetString(exportOptions.ExportConfiguration.ExportTarget);
+
                 foreach (string key in opts.Keys)
                 {
                     string value = opts[key];
@@ -739,14 +748,6 @@ namespace evrilix.ListLabel23
                         if (key != "Export.Target")
                             Core.LlXSetParameter(LlExtensionType.Export, sTarget, key, value);
                 }
-                // Export.CustomTarget takes precedence over the enum target. The target is chosen
-                // only after the loop above, so those values were sent to the earlier target.
-                if (opts.Contains("Export.CustomTarget"))
-                {
-                    sTarget = opts["Export.CustomTarget"];
-                }
-                else
-                    sTarget = ExportEnumHelper.GetString(exportOptions.ExportConfiguration.ExportTarget);
 
                 Core.LlPrintSetOptionString(LlPrintOptionString.Export, sTarget);
                 Core.LlXSetParameter(LlExtensionType.Export, sTarget, "Export.Target", sTarget);
