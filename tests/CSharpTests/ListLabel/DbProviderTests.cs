@@ -112,5 +112,17 @@ namespace ListLabel
             ApplyEqualFilter(ns, "ns.schema_name", "pg_catalog");
             Assert.Equal("pg_catalog", ((ITable)ns).Rows.Single().Columns.First(c => c.ColumnName == "schema_name").Content);
         }
+
+        [Fact]
+        public void CastsInSelectLeaveTheAliasesForTheRelation()
+        {
+            var provider = Provider();
+            var command = new SqliteConnection("Data Source=" + _db).CreateCommand();
+            command.CommandText = "SELECT Barcode, KundeNr AS Kunde, CAST(Menge AS INTEGER) AS Anzahl, CAST(Menge * 2 AS INTEGER) AS Doppelt FROM Scans WHERE Barcode GLOB '0*'";
+            provider.AddCommand(command, "Gezaehlt");
+            provider.AddRelation("Kunden2Gezaehlt", "Kunden", "Gezaehlt", "Nr", "Kunde");
+            ITable gezaehlt = provider.GetTable("Kunden").Rows.First().GetChildTable(provider.GetRelation("Kunden2Gezaehlt"));
+            Assert.Equal(new object[] { "0816-C" }, gezaehlt.Rows.Select(r => r.Columns[0].Content).ToArray());
+        }
     }
 }

@@ -336,8 +336,10 @@ namespace evrilix.ListLabel23.DataProviders.SqlTokenizer
                 string selectNameInQuery = SuccessfullyParsed ? Select : _queryUntilOrderBy;
                 
                 // Takes each "expression AS name" pair separated by commas or spaces; an
-                // expression containing a space or comma is matched only from its last part.
-                MatchCollection matches = Regex.Matches(input: selectNameInQuery, pattern: @"([^, ]+?)\s+AS\s+([^, ]+)(?=\s|,|$)", options: RegexOptions.IgnoreCase);
+                // expression containing a space or comma outside brackets is matched only from its
+                // last part. A bracketed part, nested or not, belongs to the expression, so the AS
+                // in CAST(x AS INT) is no alias.
+                MatchCollection matches = Regex.Matches(input: selectNameInQuery, pattern: @"((?:[^, ()]|\((?>[^()]|(?<o>\()|(?<-o>\)))*(?(o)(?!))\))+?)\s+AS\s+([^, ()]+)(?=\s|,|$)", options: RegexOptions.IgnoreCase);
 
                 foreach (Match m in matches)
                 {
