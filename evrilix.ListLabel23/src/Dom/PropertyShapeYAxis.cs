@@ -11,18 +11,16 @@ namespace evrilix.ListLabel23.Dom
         {
         }
 
-        /// <summary>Takes over the item at the given position and inserts this axis into the collection.</summary>
+        /// <summary>Creates a new axis item at the given position and inserts this axis into the collection.</summary>
         /// <param name="collectionPropertyShapeAxis">The parent element's axis collection to which the element will be added</param>
         /// <param name="index">Position in the collection.</param>
         protected void Initialize(CollectionPropertyShapeAxis collectionPropertyShapeAxis, int index)
         {
-            // Unlike the shape items, no new underlying item is created; the handle is taken from
-            // the item already at index, so the index must be between 0 and Count - 1.
-            DomItem obj = collectionPropertyShapeAxis[index] as DomItem;
+            DomItem obj = collectionPropertyShapeAxis.NewItem(index, string.Empty);
             domHandle = obj.Handle;
             internalParentComponent = obj.Parent;
-            // The wrapper is then inserted at the same index, so the list holds this object
-            // alongside the item it was taken from.
+            // The wrapper is inserted at the same index, so the list and the underlying items
+            // stay in the same order.
             collectionPropertyShapeAxis.Insert(index, this);
         }
 
@@ -30,9 +28,8 @@ namespace evrilix.ListLabel23.Dom
         /// <param name="collectionPropertyShapeAxis">Collection in which to insert this <c>Y axis</c>.</param>
         public PropertyShapeYAxis(CollectionPropertyShapeAxis collectionPropertyShapeAxis) : base(collectionPropertyShapeAxis.DomItem.Parent, System.IntPtr.Zero)
         {
-            // Count - 1 targets the last existing axis; with an empty collection this is -1 and
-            // the indexer throws.
-            Initialize(collectionPropertyShapeAxis, collectionPropertyShapeAxis.Count - 1);
+            // The new axis is appended after the existing ones.
+            Initialize(collectionPropertyShapeAxis, collectionPropertyShapeAxis.Count);
         }
 
         /// <summary>Class constructor</summary>
@@ -40,7 +37,6 @@ namespace evrilix.ListLabel23.Dom
         /// <param name="index">Position in the collection.</param>
         public PropertyShapeYAxis(CollectionPropertyShapeAxis collectionPropertyShapeAxis, int index) : base(collectionPropertyShapeAxis.DomItem.Parent, System.IntPtr.Zero)
         {
-            // The index must refer to an existing item.
             Initialize(collectionPropertyShapeAxis, index);
         }
 

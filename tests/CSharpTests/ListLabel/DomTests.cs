@@ -1,6 +1,7 @@
 using System;
 using System.Data;
 using System.IO;
+using System.Linq;
 using Xunit;
 
 namespace ListLabel
@@ -88,6 +89,20 @@ namespace ListLabel
             var items = project.CollectionVariables[0].Items;
             Assert.Equal(2, items.Count);
             Assert.Equal("\"B\"", items[1].Condition);
+        }
+
+        [Fact]
+        public void NewYAxesOfShapeChartAreAddedAsOwnItems()
+        {
+            using var ll = new evrilix.ListLabel23.ListLabel();
+            using var project = new ProjectList(ll);
+            project.Open(Path.Combine(_dir, "axes.lst"), LlDomFileMode.Create, LlDomAccessMode.ReadWrite);
+            var chart = new ObjectChart(LlChartType.ShapeFile, project.Objects);
+            var engine = (PropertyChartEngineShapeFile)chart.Definition.ChartEngine;
+            new PropertyShapeYAxis(engine.YAxes).Value = "Scans.Menge";
+            new PropertyShapeYAxis(engine.YAxes).Value = "Scans.KundeNr";
+            var axes = ((PropertyChartEngineShapeFile)chart.Definition.ChartEngine).YAxes;
+            Assert.Equal(new[] { "", "Scans.Menge", "Scans.KundeNr" }, axes.Cast<PropertyShapeYAxis>().Select(a => a.Value));
         }
     }
 }
