@@ -59,14 +59,27 @@ namespace evrilix.ListLabel23.Dom
         {
             get
             {
-                // DefaultValue maps to the native DefaultValueBool. This class does not alias it
-                // in PropertyExists, unlike ObjectInputEdit.
+                // DefaultValue maps to the native DefaultValueBool.
                 return GetProperty("DefaultValueBool");
             }
             set
             {
                 SetProperty("DefaultValueBool", value);
             }
+        }
+
+        /// <summary>
+        /// Determines if a named property exists
+        /// </summary>
+        /// <param name="propertyName">Property that should be checked</param>
+        /// <returns>Property exists: true or false</returns>
+        public override bool PropertyExists(string propertyName)
+        {
+            // Reports the wrapper alias as existing, so GenerateCode and CopyFrom take DefaultValue.
+            if (propertyName == "DefaultValue")
+                return true;
+
+            return base.PropertyExists(propertyName);
         }
 
         /// <summary>

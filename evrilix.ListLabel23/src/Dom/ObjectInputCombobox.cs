@@ -75,14 +75,27 @@ namespace evrilix.ListLabel23.Dom
         {
             get
             {
-                // DefaultValue maps to the native DefaultValueText. Without a PropertyExists alias
-                // here, reflection-based export and copy skip it.
+                // DefaultValue maps to the native DefaultValueText.
                 return GetProperty("DefaultValueText");
             }
             set
             {
                 SetProperty("DefaultValueText", value);
             }
+        }
+
+        /// <summary>
+        /// Determines if a named property exists
+        /// </summary>
+        /// <param name="propertyName">Property that should be checked</param>
+        /// <returns>Property exists: true or false</returns>
+        public override bool PropertyExists(string propertyName)
+        {
+            // Reports the wrapper alias as existing, so GenerateCode and CopyFrom take DefaultValue.
+            if (propertyName == "DefaultValue")
+                return true;
+
+            return base.PropertyExists(propertyName);
         }
 
         /// <summary>

@@ -92,6 +92,33 @@ namespace ListLabel
         }
 
         [Fact]
+        public void InputDefaultValueIsCopiedAndExported()
+        {
+            using var ll = new evrilix.ListLabel23.ListLabel();
+            using var project = new ProjectList(ll);
+            project.Open(Path.Combine(_dir, "input.lst"), LlDomFileMode.Create, LlDomAccessMode.ReadWrite);
+            var objects = ReportEngine.DomNode.FromHandle(ll.Core.LlDomGetProject()).Object("Objects");
+            foreach (var (type, name, value) in new[] { ("2", "DefaultValueText", "\"Lager A\""), ("2", "DefaultValueText", "\"\""), ("1", "DefaultValueBool", "True"), ("1", "DefaultValueBool", "False") })
+            {
+                var input = objects.Insert(objects.Items.Count, "Input");
+                input.Properties["InputObjectType"] = type;
+                input.Properties[name] = value;
+            }
+            project.ResetInformation();
+            T Input<T>(int index) => (T)Activator.CreateInstance(typeof(T), System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic, null, new object[] { project.Objects[index] }, null);
+            var comboCopy = Input<ObjectInputCombobox>(1);
+            comboCopy.CopyFrom(Input<ObjectInputCombobox>(0));
+            Assert.Equal("\"Lager A\"", comboCopy.DefaultValue);
+            var checkCopy = Input<ObjectInputCheckbox>(3);
+            checkCopy.CopyFrom(Input<ObjectInputCheckbox>(2));
+            Assert.Equal("True", checkCopy.DefaultValue);
+            var method = new System.CodeDom.CodeMemberMethod();
+            comboCopy.GenerateCode(method, "combo");
+            Assert.Contains(method.Statements.OfType<System.CodeDom.CodeAssignStatement>(),
+                s => (s.Left as System.CodeDom.CodePropertyReferenceExpression)?.PropertyName == "DefaultValue");
+        }
+
+        [Fact]
         public void NewYAxesOfShapeChartAreAddedAsOwnItems()
         {
             using var ll = new evrilix.ListLabel23.ListLabel();
