@@ -541,8 +541,8 @@ namespace evrilix.ListLabel23.DataProviders
                     break;
             }
 
-            // Only Numeric, Date and Text fields get a Content value here. Other field types leave
-            // Content unset.
+            // Only Numeric, Date, Boolean and Text fields get a Content value here. Other field
+            // types leave Content unset.
             switch (this.FieldType)
             {
                 case (LlFieldType.Numeric):
@@ -593,6 +593,11 @@ namespace evrilix.ListLabel23.DataProviders
                         else
                             throw;
                     }
+                    break;
+
+                case (LlFieldType.Boolean):
+                    // "1" and "TRUE" in any case read as true, any other text as false.
+                    this.Content = content.ToString() == "1" || String.Equals(content.ToString(), Boolean.TrueString, StringComparison.OrdinalIgnoreCase);
                     break;
 
                 case (LlFieldType.Text):

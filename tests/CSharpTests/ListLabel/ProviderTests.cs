@@ -138,5 +138,18 @@ namespace ListLabel
                 Assert.Equal("0815-B", Cell(provider, "rows", "value.Barcode"));
             }
         }
+
+        [Fact]
+        public void XlsBooleanCellsGiveTheirValue()
+        {
+            var assembly = typeof(XlsDataProvider).Assembly;
+            Type column = assembly.GetType("evrilix.ListLabel23.DataProviders.XlsTableColumn");
+            object boolean = Enum.ToObject(assembly.GetType("evrilix.ListLabel23.DataProviders.CellType"), 3);
+            object general = Enum.ToObject(assembly.GetType("evrilix.ListLabel23.DataProviders.NumFormat"), 0);
+            var contents = new[] { "1", "TRUE", "0", "FALSE" }.Select(text => ((ITableColumn)Activator.CreateInstance(column,
+                System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.NonPublic,
+                null, new object[] { "Aktiv", boolean, text, general }, null)).Content);
+            Assert.Equal(new object[] { true, true, false, false }, contents.ToArray());
+        }
     }
 }
