@@ -149,6 +149,8 @@ namespace ListLabelWeb
 			var client = (DesignerClient)domain.CreateInstanceAndUnwrap(typeof(DesignerClient).Assembly.FullName, typeof(DesignerClient).FullName);
 			client.Run(_host.Text("WebDesignerHandler/WebDesignerHandler/GetConfigFile/" + instance));
 			Assert.Equal(HttpStatusCode.Gone, _host.Get("WebDesignerHandler/WebDesignerRepository/GetItems/" + Guid.NewGuid()).StatusCode);
+			Assert.Equal(HttpStatusCode.Gone, _host.Post("WebDesignerHandler/WebDesignerRepository/StoreItemContent/" + Guid.NewGuid(),
+				"{\"InternalID\":\"repository://{00000000-0000-4000-8000-000000000023}\",\"Descriptor\":\"Copy\",\"Type\":\"LST\",\"Payload\":\"AQID\"}", "application/json").StatusCode);
 		}
 
 		[Fact]

@@ -232,13 +232,17 @@ namespace evrilix.ListLabel23.Web.WebDesigner.Server
                 // reported through SerializeException.
                 using (var stream = new System.IO.MemoryStream(storeParams.Payload, false))
                 {
-                    // Unlike the other actions, the repository lookup sits inside the try block,
-                    // so an unknown client comes back as the 410 response rather than 520.
+                    // Unlike the other actions, the repository lookup sits inside the try block;
+                    // its 410 response is passed on by the first catch rather than turned into 520.
                     IRepository repo = GetRepositoryOfClient(id);
                     var item = new RepositoryItem(storeParams.InternalID, storeParams.Descriptor, storeParams.Type, storeParams.LastModificationUTC);
                     repo.CreateOrUpdateItem(item, null, stream);
                 }
                 return new HttpResponseMessage(HttpStatusCode.OK);
+            }
+            catch (HttpResponseException)
+            {
+                throw;
             }
             catch (Exception ex)
             {
