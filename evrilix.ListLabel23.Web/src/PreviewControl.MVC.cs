@@ -37,7 +37,7 @@ namespace evrilix.ListLabel23.Web
         WebHelper.ParamMaker("ToolbarEnabled", viewerOptions.ToolbarEnabled.ToString()) +
         WebHelper.ParamMaker("AsyncDownload", viewerOptions.AsyncDownload.ToString()) +
         WebHelper.ParamMaker("ShowThumbnails", viewerOptions.ShowThumbnails.ToString()) +
-        WebHelper.ParamMaker("Enabled", viewerOptions.ToolbarEnabled.ToString());
+        WebHelper.ParamMaker("Enabled", viewerOptions.Enabled.ToString());
         
         return MvcHtmlString.Create(objBuilder.ToString(TagRenderMode.Normal));
       }

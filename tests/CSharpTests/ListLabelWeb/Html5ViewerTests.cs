@@ -18,6 +18,42 @@ namespace ListLabelWeb
 			var viewer = (Html5Viewer)domain.CreateInstanceAndUnwrap(typeof(Html5Viewer).Assembly.FullName, typeof(Html5Viewer).FullName);
 			Assert.Contains("<h4 style='margin-bottom: 0.5em;'>Storage place</h4><div id='rp-control-@Lager'", viewer.InitReportParameters());
 		}
+
+		[Fact]
+		public void MvcWebViewerTakesEnabledApartFromTheToolbar()
+		{
+			var domain = AppDomain.CreateDomain("mvc viewer", null, AppDomain.CurrentDomain.SetupInformation);
+			string viewer = ((MvcViewer)domain.CreateInstanceAndUnwrap(typeof(MvcViewer).Assembly.FullName, typeof(MvcViewer).FullName)).Render();
+			Assert.Contains("name=\"ToolbarEnabled\" value=\"True\"", viewer);
+			Assert.Contains("name=\"Enabled\" value=\"False\"", viewer);
+		}
+	}
+
+	public class MvcViewer : MarshalByRefObject
+	{
+		/// <summary>The MVC viewer's markup for Internet Explorer with the default options.</summary>
+		public string Render()
+		{
+			var html = new System.Web.Mvc.HtmlHelper(new System.Web.Mvc.ViewContext { HttpContext = new ActiveXContext() }, new System.Web.Mvc.ViewPage());
+#pragma warning disable 618
+			return html.ListLabelMvcWebViewer(new ViewerOptions { FileUrl = "/report.ll" }).ToString();
+#pragma warning restore 618
+		}
+
+		private class ActiveXContext : System.Web.HttpContextBase
+		{
+			public override System.Web.HttpRequestBase Request { get; } = new ActiveXRequest();
+		}
+
+		private class ActiveXRequest : System.Web.HttpRequestBase
+		{
+			public override System.Web.HttpBrowserCapabilitiesBase Browser { get; } = new ActiveXBrowser();
+		}
+
+		private class ActiveXBrowser : System.Web.HttpBrowserCapabilitiesBase
+		{
+			public override bool ActiveXControls => true;
+		}
 	}
 
 	public class Html5Viewer : MarshalByRefObject
