@@ -125,10 +125,11 @@ namespace AddOnGalviZa
         private string callJson(string Url, string JsonString, List<string> items, ref string retMsg)
         {
             Uri uri = new Uri(Url);
-            // Placeholders are swapped by plain text replacement, in the order @1, @2, @3; an @
-            // sequence inside the user id or password is replaced by the later steps too.
-            JsonString = JsonString.Replace("@1", loginUserId);
-            JsonString = JsonString.Replace("@2", loginPassword);
+            // Placeholders are swapped by plain text replacement, in the order @1, @2, @3. User id
+            // and password go in as JSON strings with their @ written as \u0040, so no later step
+            // replaces a placeholder inside them.
+            JsonString = JsonString.Replace("\"@1\"", JsonConvert.ToString(loginUserId).Replace("@", "\\u0040"));
+            JsonString = JsonString.Replace("\"@2\"", JsonConvert.ToString(loginPassword).Replace("@", "\\u0040"));
 
             string articleStr = "";
             foreach (string item in items)
@@ -137,10 +138,10 @@ namespace AddOnGalviZa
                 // Lines without an article number are skipped; the quantity is not checked.
                 if (Article.article != string.Empty)
                 {
-                    // Values go in as raw text: the article number is quoted but not escaped, and
-                    // the quantity is unquoted, so it lands in the JSON as whatever text the line
-                    // held. Article "A1", Menge "3" gives ["A1",3].
-                    articleStr = articleStr + "," + "[\"" + Article.article + "\"," + Article.qty + "]";
+                    // The article number goes in as a JSON string; the quantity is unquoted, so it
+                    // lands in the JSON as whatever text the line held. Article "A1", Menge "3"
+                    // gives ["A1",3].
+                    articleStr = articleStr + "," + "[" + JsonConvert.ToString(Article.article) + "," + Article.qty + "]";
                 }
             }
             // Each kept item was written with a leading comma, so dropping the first one yields
