@@ -228,12 +228,12 @@ namespace velleRo
             // its attachments while sending.
             mm.Attachments.Dispose();
             mm.Dispose();
-            // The callback runs for success, failure and cancellation alike. The event arguments
-            // carrying any error are not passed on.
-            asyncDelegate();
+            // The callback runs for success, failure and cancellation alike; the event arguments
+            // it gets carry any error and the cancellation.
+            asyncDelegate(e);
         }
 
-        public delegate void EmailSend();
+        public delegate void EmailSend(System.ComponentModel.AsyncCompletedEventArgs e);
 
         private MailMessage CreateMailMessage()
         {

@@ -54,13 +54,30 @@ namespace velleRoTests
                 };
                 mail.sendEmailSync();
                 var done = new System.Threading.ManualResetEventSlim();
-                velleRo.velleRo.EmailSend callback = done.Set;
+                velleRo.velleRo.EmailSend callback = e => done.Set();
                 mail.sendEmailAsync(ref callback);
                 Assert.True(done.Wait(10000));
                 Assert.Equal(2, server.Messages.Count);
                 File.WriteAllText(dir + "scans.csv", "3;4");
                 Assert.Equal("3;4", File.ReadAllText(dir + "scans.csv"));
             }
+        }
+
+        [Fact]
+        public void SendEmailAsync_ToServerThatIsNotThere_CallsBackWithTheError()
+        {
+            // Nothing listens on 127.0.0.2:25 (the sink listens on 127.0.0.1 only).
+            var mail = new velleRo.velleRo
+            {
+                pSmtp = "127.0.0.2", pAbsender = "scanner@example.com", pEmpfaenger = "office@example.com",
+                pMailText = "Scans", pBenutzername = "user", pPasswort = "secret"
+            };
+            var done = new System.Threading.ManualResetEventSlim();
+            Exception error = null;
+            velleRo.velleRo.EmailSend callback = e => { error = e.Error; done.Set(); };
+            mail.sendEmailAsync(ref callback);
+            Assert.True(done.Wait(10000));
+            Assert.NotNull(error);
         }
 
         [Fact]
