@@ -1224,6 +1224,9 @@ Public Class SmartSCANNDY
             Case ParameterIdentifier.AP_VendorString
                 ret = setCfgData(scanndyID, 2, 18, value)
 
+            Case ParameterIdentifier.AP_DebugOutput
+                ret = setCfgData(scanndyID, 2, 20, value)
+
             Case ParameterIdentifier.AP_ClientDestAddr
                 ret = setCfgData(scanndyID, 3, 1, value)
 
@@ -1248,8 +1251,8 @@ Public Class SmartSCANNDY
             Case ParameterIdentifier.AP_DLLARRAY_header
                 ret = setCfgData(scanndyID, 4, 2, value)
 
-            ' AP_MAC_Addr, AP_ProductString and AP_DebugOutput can be read by GetParam but
-            ' have no case here, so setting any of them raises WrongParameterException.
+            ' AP_MAC_Addr and AP_ProductString can be read by GetParam but have no case
+            ' here, so setting either of them raises WrongParameterException.
             Case Else
                 Throw New ScannerInterface.WrongParameterException("Dieser Parameter wird nicht unterstützt")
 

@@ -44,6 +44,14 @@ Namespace ScannerSmartSCANNDY
         End Sub
 
         <Fact>
+        Public Sub DebuggingIsWrittenToDevice()
+            Dim host As New ScannerHost.ScannerHost(Driver, "7", 9600)
+            host.Driver.pDebugging = True
+            Assert.Contains("2.20=1", File.ReadAllLines(Path.Combine(device, "config.txt")))
+            Assert.True(host.Driver.pDebugging)
+        End Sub
+
+        <Fact>
         Public Sub NoDeviceOnPortThrows()
             Assert.Throws(Of ScannerException)(Function() New ScannerHost.ScannerHost(Driver, "8", 9600))
         End Sub
