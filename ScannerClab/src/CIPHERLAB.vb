@@ -482,9 +482,9 @@ Public Class CIPHERLAB
                 logger.DebugFormat("{0}:{1}: {2}", Me.GetType(), MethodBase.GetCurrentMethod(), ("readBytes=" + readBytes.Count.ToString()))
                 rawData.AddRange(readBytes)
 
-                ' lastSeq starts at &HA. A frame whose first byte equals the previous frame's
-                ' first byte is acknowledged but not stored, so a frame sent twice yields one
-                ' row. It still lands in rawData, which is filled before this check.
+                ' lastSeq starts at &HA. A frame whose first byte equals that of the previous
+                ' frame not refused is acknowledged but not stored, so a frame sent twice yields
+                ' one row. It still lands in rawData, which is filled before this check.
                 If lastSeq <> readBytes(0) Then
                     'Checksum berechnen:
                     For i = 0 To readBytes.Count - 4
@@ -541,6 +541,8 @@ Public Class CIPHERLAB
                         logger.DebugFormat("{0}:{1}: {2}", Me.GetType(), MethodBase.GetCurrentMethod(), "Checksum notOk")
                         port.Write(NAK, 0, 4)
                         Threading.Thread.Sleep(sleep)
+                        ' The refused frame leaves lastSeq as it was, so its resend is stored.
+                        readBytes(0) = lastSeq
                     End If
                 Else
                     logger.DebugFormat("{0}:{1}: {2}", Me.GetType(), MethodBase.GetCurrentMethod(), "Seq.Counter <>")
@@ -551,7 +553,8 @@ Public Class CIPHERLAB
             ' The accumulator is declared outside the loop, so it must be cleared for each
             ' frame.
             checksum = 0
-            ' Updated after every frame, including 5-byte control frames.
+            ' Updated after every frame but one refused with NAK, including 5-byte control
+            ' frames.
             lastSeq = readBytes(0)
             readBytes.Clear()
             logger.DebugFormat("{0}:{1}: {2}", Me.GetType(), MethodBase.GetCurrentMethod(), ("overf=" + overf.ToString()))

@@ -1,7 +1,8 @@
 // Stand-in for the data terminal that the CIPHERLAB driver (003) talks to over its serial line:
 // answers READ with ACK and one frame per stored record (sequence byte, text, checksum low/high,
-// CR; the next after ACK or NAK), then OVER; DATADEL#n with ACK while file n holds records, else
-// NOFILE; CIPHER, checked lines and OVER as an upload into Received. The baud command (07 xx 51) is skipped.
+// CR; after NAK the same frame again with its right checksum, the next after ACK), then OVER;
+// DATADEL#n with ACK while file n holds records, else NOFILE; CIPHER, checked lines and OVER as an
+// upload into Received. The baud command (07 xx 51) is skipped.
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -59,10 +60,14 @@ namespace ClabDevice
                     {
                         var frame = new List<byte> { (byte)('0' + i % 2) };
                         frame.AddRange(Encoding.ASCII.GetBytes(Records[i]));
-                        int sum = Sum(frame) + (Corrupt.Contains(i) ? 1 : 0);
-                        frame.AddRange(new[] { Fix(sum % 256), Fix(sum / 256), (byte)13 });
-                        line.Write(frame.ToArray());
-                        if (ReadCommand() == "NAK") Naks++;
+                        int sum = Sum(frame);
+                        line.Write(frame.Concat(new[] { Fix((sum + (Corrupt.Contains(i) ? 1 : 0)) % 256), Fix(sum / 256), (byte)13 }).ToArray());
+                        if (ReadCommand() == "NAK")
+                        {
+                            Naks++;
+                            line.Write(frame.Concat(new[] { Fix(sum % 256), Fix(sum / 256), (byte)13 }).ToArray());
+                            ReadCommand();
+                        }
                     }
                     line.Write("OVER\r");
                 }

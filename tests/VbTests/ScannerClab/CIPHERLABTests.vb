@@ -34,11 +34,11 @@ Namespace ScannerClab
         End Sub
 
         <Fact>
-        Public Sub BadChecksumIsRefusedWithNak()
+        Public Sub BadChecksumIsRefusedWithNakAndResentFrameIsStored()
             dev.Corrupt.Add(0)
             Dim t = host.Read()
             Assert.Equal(1, dev.Naks)
-            Assert.Equal("4009876543210", t.Rows.Cast(Of DataRow).Single()("scan.field1"))
+            Assert.Equal({"4001234567890", "4009876543210"}, t.Rows.Cast(Of DataRow).Select(Function(r) r("scan.field1")))
         End Sub
 
         <Fact>
