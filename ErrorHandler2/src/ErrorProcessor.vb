@@ -468,10 +468,6 @@ Public Class ErrorProcessor
 
         ' Bim Senden kann es zu Fehlern kommen, die mit einer Exception zur Anwendung zurückgemeldet werden.
         Try
-            ' SendAsync returns at once, and the outcome arrives through SendCompleted. Only
-            ' failures from this point on go to mailFailure. Errors while building the message
-            ' above reach the caller.
-            SmtpMail.SendAsync(mail, mail)
             ' Kept so mailSendCompleted can report back. A later call replaces it, so only the
             ' latest receiver is told.
             Me.delegates = delegates
@@ -482,6 +478,10 @@ Public Class ErrorProcessor
             End If
 
             AddHandler SmtpMail.SendCompleted, delegateMethod
+            ' SendAsync returns at once, and the outcome arrives through SendCompleted. Only
+            ' failures from this point on go to mailFailure. Errors while building the message
+            ' above reach the caller.
+            SmtpMail.SendAsync(mail, mail)
 
 
         Catch ex As Exception
