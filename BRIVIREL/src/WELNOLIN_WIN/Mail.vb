@@ -50,12 +50,13 @@ Public Class Mail
     ''' <param name="Attachment">Der Pfad auf einen Attchment ("Pfad/Datei.Endung")</param>
     Public Shared Function Send(Attachment As String) As String
         ' VB string comparison treats Nothing as equal to an empty string. An unset user therefore
-        ' also switches to the built-in account, and this replaces any password and host that were
+        ' also switches to the account in the appSettings MailUserName, MailUserPassword and
+        ' MailServer of the program's .config, and this replaces any password and host that were
         ' set.
         If Username = String.Empty Then
-            Username = "mailer@mail.example"
-            AbsenderPasswort = "<PASSWORD>"
-            AbsenderHost = "auth.smtp.kundenserver.de"
+            Username = Configuration.ConfigurationManager.AppSettings("MailUserName")
+            AbsenderPasswort = Configuration.ConfigurationManager.AppSettings("MailUserPassword")
+            AbsenderHost = Configuration.ConfigurationManager.AppSettings("MailServer")
         End If
         Dim objMsg As New MailMessage
 

@@ -48,6 +48,20 @@ Namespace BRIVIRELTests
         End Sub
 
         <Fact>
+        Public Sub Send_WithoutUserNameUsesAccountFromSettings()
+            Using sink As New TestSupport.SmtpSink(25)
+                WELNOLIN_WIN.Mail.Username = Nothing
+                WELNOLIN_WIN.Mail.Absender = "a@test.local"
+                WELNOLIN_WIN.Mail.Empfänger = "b@test.local"
+                WELNOLIN_WIN.Mail.Betreff = "Ohne Benutzer"
+                Assert.Equal("", WELNOLIN_WIN.Mail.Send(""))
+                Assert.True(sink.WaitFor(1))
+                Assert.Contains("Ohne Benutzer", sink.Messages(0))
+                Assert.Equal("mailer@test.local", WELNOLIN_WIN.Mail.Username)
+            End Using
+        End Sub
+
+        <Fact>
         Public Sub Logger_WritesErrorLogFile()
             IWRLogManager.pProgrammname = "VbTests006"
             WELNOLINLogManager.getInstance().getErrorLogger(GetType(DataTests)).ErrorFormat("Fehler {0}", 42)
